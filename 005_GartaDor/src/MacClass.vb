@@ -1,0 +1,6 @@
+''' <summary>
+''' Has no members and no behavior.
+''' </summary>
+Public Class MacClass
+
+End Class

@@ -1,0 +1,5 @@
+''' <summary>
+''' Declares no members, so an instance carries no state.
+''' </summary>
+Public Class Cisco_IPSec
+End Class

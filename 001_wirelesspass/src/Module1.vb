@@ -536,7 +536,7 @@ Module Module1
         Try
             ' Walks the whole user table so that every column of each row comes back for
             ' WalkToLocalNetUser.
-            snmpdata = snmpinfo.WalkSubTree2(Conf.WirelesscontrollerIP, Conf.WRCommunity, 2, "1.3.6.1.4.1.14179.2.5.10")
+            snmpdata = snmpinfo.WalkSubTree2(Conf.WirelesscontrollerIP, Conf.WRCommunity, 2, "1.3.6.1.4.1.14179.2.5.10", 5000)
             If IsNothing(snmpdata) = False Then
                 Dim sluser As List(Of LocalNetUser) = WalkToLocalNetUser(snmpdata)
                 Dim longestusernamelen As Integer = getLongestHostnameLength(sluser)

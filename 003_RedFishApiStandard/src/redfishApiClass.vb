@@ -409,7 +409,19 @@ Public Class RedfishApiClass
         End Try
     End Function
     Public Function getPowerFromJson(json As String) As Power
-
+        Dim settings As New JsonSerializerSettings()
+        settings.NullValueHandling = NullValueHandling.Ignore
+        Try
+            Dim power As Power = JsonConvert.DeserializeObject(Of Power)(json, settings)
+            Return power
+        Catch ex As Exception
+            Console.ForegroundColor = ConsoleColor.Red
+            Console.WriteLine("getPowerFromJson " & ex.Message.ToString)
+            Console.ResetColor()
+            Return Nothing
+        Finally
+            settings = Nothing
+        End Try
     End Function
 #End Region
 
@@ -824,7 +836,7 @@ Public Class RedfishApiClass
 #End Region
 
 #Region "Chassis/Power"
-    Public Function DiscoverPower(RedfishChassis As Chassis) As Thermal
+    Public Function DiscoverPower(RedfishChassis As Chassis) As Power
         Dim sURI As String = ""
         Dim jsonData As RedFishData
 
@@ -840,7 +852,7 @@ Public Class RedfishApiClass
                     jsonData = getRedfishJsonData(sURI)
                     If jsonData IsNot Nothing Then
                         If jsonData.Status = True Then
-                            Return JsonConvert.DeserializeObject(Of Thermal)(jsonData.JsonData, jsonsettings)
+                            Return JsonConvert.DeserializeObject(Of Power)(jsonData.JsonData, jsonsettings)
 
                         Else
                             Return Nothing
@@ -2296,11 +2308,11 @@ Public Class RedfishApiClass
                 If Not response.ResponseStatus.ToString Is Nothing And Not response.ErrorMessage Is Nothing And Not response.StatusDescription Is Nothing Then
                     result.StatusText = "Error Message: " & response.ResponseStatus.ToString & " " & response.StatusDescription & " : " & response.ErrorMessage.ToString
                 ElseIf Not response.ResponseStatus.ToString Is Nothing And Not response.ErrorMessage Is Nothing Then
-                    result.StatusText = "Error Message: " & response.ResponseStatus & " " & response.ErrorMessage
+                    result.StatusText = "Error Message: " & response.ResponseStatus.ToString & " " & response.ErrorMessage
                 ElseIf Not response.ResponseStatus.ToString Is Nothing And Not response.StatusDescription Is Nothing Then
-                    result.StatusText = "Error Message: " & response.ResponseStatus & " " & response.StatusDescription
+                    result.StatusText = "Error Message: " & response.ResponseStatus.ToString & " " & response.StatusDescription
                 Else
-                    result.StatusText = "Error Message: " & response.ResponseStatus
+                    result.StatusText = "Error Message: " & response.ResponseStatus.ToString
                 End If
 
                 result.Status = False

@@ -764,7 +764,7 @@ Public Class Form1
     End Sub
 
     Private Sub RedfishTest(sender As Object, e As EventArgs)
-        Dim Response As RedFishApiStandard.RedfishRootserviceResult = Nothing
+        Dim Response As RedfishServiceRootResult = Nothing
 
         Try
             If TypeOf sender Is ToolStripMenuItem Then
@@ -780,21 +780,21 @@ Public Class Form1
                     Select Case credential.AuthProtocol
                         Case "HTTP"
 
-                            redfish = New RedFishApiStandard.RedfishApiClass(INET_NTOA(SelectedDevice.IPAddress) & ":" & credential.Port, credential.Username, credential.Password, False, RedFishApiStandard.RedfishApiClass.HTTPProtocol.HTTP)
+                            redfish = New RedFishApiStandard.RedfishApiClass(INET_NTOA(SelectedDevice.IPAddress) & ":" & credential.Port, credential.Username, credential.Password, RedFishApiStandard.RedfishApiClass.HTTPProtocol.HTTP)
 
-                            Response = redfish.redfishDiscoverRootService()
+                            Response = redfish.redfishDiscoverServiceRoot()
 
                         Case "HTTPS"
 
-                            redfish = New RedFishApiStandard.RedfishApiClass(INET_NTOA(SelectedDevice.IPAddress) & ":" & credential.Port, credential.Username, credential.Password, False, RedFishApiStandard.RedfishApiClass.HTTPProtocol.HTTPS)
+                            redfish = New RedFishApiStandard.RedfishApiClass(INET_NTOA(SelectedDevice.IPAddress) & ":" & credential.Port, credential.Username, credential.Password, RedFishApiStandard.RedfishApiClass.HTTPProtocol.HTTPS)
 
-                            Response = redfish.redfishDiscoverRootService()
+                            Response = redfish.redfishDiscoverServiceRoot()
 
                     End Select
 
                     If Not Response Is Nothing Then
                         If Response.Status Then
-                            Dim rootService As RedFishApiStandard.RootService = Response.Root
+                            Dim rootService As ServiceRoot = Response.Root
                             MsgBox((rootService.Product + " " + rootService.Vendor + " " + rootService.RedfishVersion), MsgBoxStyle.Information, "Redfish Test")
                         Else
                             MsgBox(Response.StatusText, MsgBoxStyle.Information, "Redfish Error Test")

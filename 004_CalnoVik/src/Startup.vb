@@ -24,8 +24,8 @@ Module Startup
                 Console.WriteLine("Redfish Test : ")
                 ' The address comes from standard input.
                 address = Console.ReadLine
-                Dim r As New RedFishApiStandard.RedfishApiClass(address, RedfishApiClass.HTTPProtocol.HTTPSprotocol)
-                Dim Result As RedfishRootserviceResult = r.redfishDiscoverRootService
+                Dim r As New RedFishApiStandard.RedfishApiClass(address, RedfishApiClass.HTTPProtocol.HTTPS)
+                Dim Result As RedfishServiceRootResult = r.redfishDiscoverServiceRoot
 
                 ' A missing result and a failed result are reported separately.
                 If Not Result Is Nothing Then

@@ -22,13 +22,13 @@ Public Class frmCredentialWeb
             ' branch relies on SelectedCredential having been set.
             If CreateCredential = True Then
                 Dim objCredential As New FGGeneral.DeviceCredential
-                ' If no protocol was picked, neither case matches, and CredentialType keeps
-                ' whatever a new DeviceCredential starts with.
+                ' If no protocol was picked, neither case matches, and AuthProtocol stays empty.
+                objCredential.CredentialType = FGGeneral.DeviceCredentialType.Redfish
                 Select Case cmbWebProtocol.Text
                     Case "HTTP"
-                        objCredential.CredentialType = FGGeneral.DeviceCredentialType.RedfishHTTP
+                        objCredential.AuthProtocol = "HTTP"
                     Case "HTTPS"
-                        objCredential.CredentialType = FGGeneral.DeviceCredentialType.RedfishHTTPS
+                        objCredential.AuthProtocol = "HTTPS"
                 End Select
                 ' The spinner limits this value to the range 0 through 65535.
                 objCredential.Port = NumericUpDownPort.Value
@@ -46,9 +46,9 @@ Public Class frmCredentialWeb
 
                 Select Case cmbWebProtocol.Text
                     Case "HTTP"
-                        SelectedCredential.CredentialType = FGGeneral.DeviceCredentialType.RedfishHTTP
+                        SelectedCredential.AuthProtocol = "HTTP"
                     Case "HTTPS"
-                        SelectedCredential.CredentialType = FGGeneral.DeviceCredentialType.RedfishHTTPS
+                        SelectedCredential.AuthProtocol = "HTTPS"
                 End Select
                 SelectedCredential.Port = NumericUpDownPort.Value
                 SelectedCredential.Name = txtName.Text
@@ -93,8 +93,8 @@ Public Class frmCredentialWeb
             txtDescription.Text = SelectedCredential.Description
             txtUsername.Text = SelectedCredential.Username
             txtPassword.Text = SelectedCredential.Password
-            Select Case SelectedCredential.CredentialType
-                Case DeviceCredentialType.RedfishHTTP
+            Select Case SelectedCredential.AuthProtocol
+                Case "HTTP"
                     cmbWebProtocol.SelectedIndex = 0
                     ' A port equal to Nothing (0 for a numeric port) is replaced by the protocol's
                     ' default, and that default is also stored on SelectedCredential, not only
@@ -106,7 +106,7 @@ Public Class frmCredentialWeb
                         NumericUpDownPort.Value = SelectedCredential.Port
                     End If
 
-                Case DeviceCredentialType.RedfishHTTPS
+                Case "HTTPS"
                     cmbWebProtocol.SelectedIndex = 1
                     If SelectedCredential.Port = Nothing Then
                         SelectedCredential.Port = 443
@@ -116,7 +116,7 @@ Public Class frmCredentialWeb
                     End If
 
                 Case Else
-                    ' Any other credential type is shown as HTTPS, and the port spinner keeps its
+                    ' Any other protocol is shown as HTTPS, and the port spinner keeps its
                     ' current value.
                     cmbWebProtocol.SelectedIndex = 1
             End Select

@@ -51,7 +51,7 @@ Public Class frmCredentials
             Me.lstViewCredentials.Groups.Add(FGGeneral.DeviceCredentialType.SSH.ToString, "SSH")
             Me.lstViewCredentials.Groups.Add(FGGeneral.DeviceCredentialType.LDAP.ToString, "LDAP")
             Me.lstViewCredentials.Groups.Add(FGGeneral.DeviceCredentialType.LDAPS.ToString, "LDAPS")
-            Me.lstViewCredentials.Groups.Add(FGGeneral.DeviceCredentialType.DTMFRedfish.ToString, "DTMF Redfish")
+            Me.lstViewCredentials.Groups.Add(FGGeneral.DeviceCredentialType.Redfish.ToString, "DTMF Redfish")
 
         Catch ex As Exception
 
@@ -148,7 +148,7 @@ Public Class frmCredentials
 
                         Case DeviceCredentialType.LDAPS
 
-                        Case DeviceCredentialType.DTMFRedfish
+                        Case DeviceCredentialType.Redfish
                             lstItem.SubItems.Add("DTMF Redfish")
                         Case DeviceCredentialType.vCenter
 
@@ -233,7 +233,7 @@ Public Class frmCredentials
 
     Private Sub DTMFRedfishToolstripMenuItem_Click(sender As Object, e As EventArgs) Handles DTMFRedfishToolStripMenuItem.Click
         Try
-            Dim frm As New frmCredentialDTMFRedfish
+            Dim frm As New frmCredentialWeb
             frm.AddCredential()
             AddHandler frm.CredentialAddedSucessfully, AddressOf SaveDeviceCredentials
         Catch ex As Exception

@@ -241,7 +241,7 @@ Public Class netScannerClass
                         For Each RFcred As DeviceCredential In SelectedRFCreds
                             Select Case RFcred.AuthProtocol
                                 Case "HTTP"
-                                    Dim root As RedFishApiStandard.RootService = ScanRedFishDevice(IPAddress, RFcred.Username, RFcred.Password, RFcred.Port, RedFishApiStandard.RedfishApiClass.HTTPProtocol.HTTP)
+                                    Dim root As ServiceRoot = ScanRedFishDevice(IPAddress, RFcred.Username, RFcred.Password, RFcred.Port, RedFishApiStandard.RedfishApiClass.HTTPProtocol.HTTP)
                                     If root Is Nothing Then
                                     Else
                                         DiscoveredDevice.RedfishSupport = True
@@ -251,7 +251,7 @@ Public Class netScannerClass
                                         Exit For
                                     End If
                                 Case "HTTPS"
-                                    Dim root As RedFishApiStandard.RootService = ScanRedFishDevice(IPAddress, RFcred.Username, RFcred.Password, RFcred.Port, RedFishApiStandard.RedfishApiClass.HTTPProtocol.HTTPS)
+                                    Dim root As ServiceRoot = ScanRedFishDevice(IPAddress, RFcred.Username, RFcred.Password, RFcred.Port, RedFishApiStandard.RedfishApiClass.HTTPProtocol.HTTPS)
                                     If root Is Nothing Then
                                     Else
                                         DiscoveredDevice.RedfishSupport = True
@@ -285,10 +285,10 @@ Public Class netScannerClass
     ''' Device carries the numeric address as text, which INET_NTOA turns into dotted form before
     ''' ":" and the port are appended.
     ''' </summary>
-    Public Function ScanRedFishDevice(Device As String, Username As String, Password As String, Port As Integer, Protocol As RedFishApiStandard.RedfishApiClass.HTTPProtocol) As RedFishApiStandard.RootService
+    Public Function ScanRedFishDevice(Device As String, Username As String, Password As String, Port As Integer, Protocol As RedFishApiStandard.RedfishApiClass.HTTPProtocol) As ServiceRoot
         Try
-            Dim newRF As New RedFishApiStandard.RedfishApiClass(INET_NTOA(Device) & ":" & Port, Username, Password, False, Protocol)
-            Dim rootserv As RedFishApiStandard.RedfishRootserviceResult = newRF.redfishDiscoverRootService()
+            Dim newRF As New RedFishApiStandard.RedfishApiClass(INET_NTOA(Device) & ":" & Port, Username, Password, Protocol)
+            Dim rootserv As RedfishServiceRootResult = newRF.redfishDiscoverServiceRoot()
             ' If rootserv is returned but Status is False, no Return runs and the function yields
             ' Nothing, the same as every other failure.
             If rootserv IsNot Nothing Then
@@ -390,7 +390,7 @@ Public Class netScannerClass
             ' outcomes return immediately.
             For Each w As DeviceCredential In Creds
                 If Not IsNothing(w) Then
-                    Dim newWMI As New JALDALIO.WMIClass(w.Username, w.Password, w.Domain, device, False)
+                    Dim newWMI As New NSWMI.WMIClass(w, device, False)
                     If Not IsNothing(newWMI) Then
 
                         If newWMI.IsConnected Then

@@ -531,7 +531,7 @@ Public Class LogfileLogging
             If Not IsNothing(FileTimer) Then
                 FileTimer.Change(5000, 5000)
             End If
-            System.Threading.Monitor.Exit(logFileThreadStart)
+            If System.Threading.Monitor.IsEntered(logFileThreadStart) Then System.Threading.Monitor.Exit(logFileThreadStart)
         End Try
 
     End Sub
@@ -671,7 +671,7 @@ Public Class LogfileLogging
             If Not IsNothing(ArchiveTimer) Then
                 ArchiveTimer.Change(5000, 5000)
             End If
-            System.Threading.Monitor.Exit(ArchiveThreadStart)
+            If System.Threading.Monitor.IsEntered(ArchiveThreadStart) Then System.Threading.Monitor.Exit(ArchiveThreadStart)
             ArchiveQueueData = Nothing
             ArchiveLogfile = Nothing
         End Try
@@ -710,7 +710,7 @@ Public Class LogfileLogging
     End Sub
     ''' <summary>
     ''' Appends one line to LogFilePath\LogfileName and updates the device's FileSize and
-    ''' LastWrite if the device is tracked. FileType Log writes "date device data" and
+    ''' LastWrite if the device is tracked. FileType Log and SYSLOG write "date device data" and
     ''' Monitoring writes the data only. Any other type writes no line but still returns True.
     ''' Returns False on any exception, for example a missing folder.
     ''' </summary>
@@ -727,7 +727,7 @@ Public Class LogfileLogging
                         If IsNothing(Logdata.FileType) Then
                             sw.WriteLine(Logdata.LogDate & " " & Logdata.Device & " " & Logdata.EventData)
                         Else
-                            If Logdata.FileType = LogFileType.Log Then
+                            If Logdata.FileType = LogFileType.Log Or Logdata.FileType = LogFileType.SYSLOG Then
                                 sw.WriteLine(Logdata.LogDate & " " & Logdata.Device & " " & Logdata.EventData)
                             ElseIf Logdata.FileType = LogFileType.Monitoring Then
                                 sw.WriteLine(Logdata.EventData)

@@ -84,7 +84,7 @@ Public Class SNMPAgent
                 Request.Add(New Variable(New ObjectIdentifier(SNMP_Variable.OID)))
             Next
 
-            ReturnSNMPVariables = Messenger.Get(Version, New IPEndPoint(IPAddress.Parse(IPAddress), iPort), New OctetString(Cred.CommunityRead), Request, Cred.Timeout)
+            ReturnSNMPVariables = Messenger.Get(Version, New IPEndPoint(Net.IPAddress.Parse(IPAddress), iPort), New OctetString(Cred.CommunityRead), Request, Cred.Timeout)
             If IsNothing(ReturnSNMPVariables) Then
             Else
                 If ReturnSNMPVariables.Count > 0 Then
@@ -99,7 +99,7 @@ Public Class SNMPAgent
             Return WalkList
         Catch ex As Exception
             If RuntimeInformation.IsOSPlatform(OSPlatform.Windows) Then
-                DebugEventlog.WriteEntry("NetworkAgent_SNMPgetArray_Linux ended with error" & ex.Message.ToString, EventLogEntryType.Error, 501)
+                mddefaults.DebugEventlog.WriteEntry("NetworkAgent_SNMPgetArray_Linux ended with error" & ex.Message.ToString, EventLogEntryType.Error, 501)
             Else
                 Console.WriteLine(Date.Now & " NetworkAgent_SNMPgetArray_Linux ended with error" & ex.Message.ToString)
             End If
@@ -145,7 +145,7 @@ Public Class SNMPAgent
 
             Request.Add(New Variable(New ObjectIdentifier(OID)))
 
-            Variables = Messenger.Get(Version, New IPEndPoint(IPAddress.Parse(IPAddress), iPort), New OctetString(Cred.CommunityRead), Request, Timeout)
+            Variables = Messenger.Get(Version, New IPEndPoint(Net.IPAddress.Parse(IPAddress), iPort), New OctetString(Cred.CommunityRead), Request, Timeout)
             tStopWatch.Stop()
             If IsNothing(Variables) Then
             Else
@@ -208,7 +208,7 @@ Public Class SNMPAgent
 
         Catch ex As Exception
             If RuntimeInformation.IsOSPlatform(OSPlatform.Windows) Then
-                DebugEventlog.WriteEntry("NetworkAgent_SNMP_GET error" & ex.Message.ToString, EventLogEntryType.Error, 601)
+                mddefaults.DebugEventlog.WriteEntry("NetworkAgent_SNMP_GET error" & ex.Message.ToString, EventLogEntryType.Error, 601)
             Else
                 Console.WriteLine("NetworkAgent_SNMP_GET error" & ex.Message.ToString)
             End If
@@ -277,18 +277,18 @@ Public Class SNMPAgent
             ' sent as V2 with the read community.
             If Version = VersionCode.V1 Then
                 If Method = SNMPWalkMethod.GETNEXT Then
-                    ResultCount = Messenger.Walk(Version, New IPEndPoint(IPAddress.Parse(IPAddress), iPort), New OctetString(Cred.CommunityRead), SNMP_WalkOID, ReturnSNMPVariables, Timeout, WalkMode.Default)
+                    ResultCount = Messenger.Walk(Version, New IPEndPoint(Net.IPAddress.Parse(IPAddress), iPort), New OctetString(Cred.CommunityRead), SNMP_WalkOID, ReturnSNMPVariables, Timeout, WalkMode.Default)
                 Else
-                    ResultCount = Messenger.Walk(Version, New IPEndPoint(IPAddress.Parse(IPAddress), iPort), New OctetString(Cred.CommunityRead), SNMP_WalkOID, ReturnSNMPVariables, Timeout, WalkMode.WithinSubtree)
+                    ResultCount = Messenger.Walk(Version, New IPEndPoint(Net.IPAddress.Parse(IPAddress), iPort), New OctetString(Cred.CommunityRead), SNMP_WalkOID, ReturnSNMPVariables, Timeout, WalkMode.WithinSubtree)
                 End If
             Else
                 If Method = SNMPWalkMethod.GETNEXT Then
-                    ResultCount = Messenger.BulkWalk(VersionCode.V2, New IPEndPoint(IPAddress.Parse(IPAddress), iPort), New OctetString(Cred.CommunityRead), New OctetString("1.3.6"), SNMP_WalkOID, ReturnSNMPVariables, Timeout, 10, WalkMode.Default, Nothing, Nothing)
+                    ResultCount = Messenger.BulkWalk(VersionCode.V2, New IPEndPoint(Net.IPAddress.Parse(IPAddress), iPort), New OctetString(Cred.CommunityRead), New OctetString("1.3.6"), SNMP_WalkOID, ReturnSNMPVariables, Timeout, 10, WalkMode.Default, Nothing, Nothing)
                     Diagnostics.Debug.WriteLine("")
                 Else
                     ' 10 is the repetition count per GetBulk request. A subtree of 25 entries
                     ' therefore takes about three requests (10, 10 and 5).
-                    ResultCount = Messenger.BulkWalk(VersionCode.V2, New IPEndPoint(IPAddress.Parse(IPAddress), iPort), New OctetString(Cred.CommunityRead), SNMP_WalkOID, ReturnSNMPVariables, Timeout, 10, WalkMode.WithinSubtree, Nothing, Nothing)
+                    ResultCount = Messenger.BulkWalk(VersionCode.V2, New IPEndPoint(Net.IPAddress.Parse(IPAddress), iPort), New OctetString(Cred.CommunityRead), SNMP_WalkOID, ReturnSNMPVariables, Timeout, 10, WalkMode.WithinSubtree, Nothing, Nothing)
                 End If
             End If
 
@@ -304,7 +304,7 @@ Public Class SNMPAgent
                 Diagnostics.Debug.WriteLine("")
                 If IsNothing(WalkList) Then
                     If RuntimeInformation.IsOSPlatform(OSPlatform.Windows) Then
-                        DebugEventlog.WriteEntry("SNMP_Walk ended but with no variables", EventLogEntryType.Error, 501)
+                        mddefaults.DebugEventlog.WriteEntry("SNMP_Walk ended but with no variables", EventLogEntryType.Error, 501)
                     Else
                         Console.WriteLine(Date.Now.ToString & " SNMP_Walk ended but with no variables")
                     End If
@@ -313,7 +313,7 @@ Public Class SNMPAgent
                     ' An empty subtree also takes this branch and is logged as a success with 0
                     ' variables.
                     If RuntimeInformation.IsOSPlatform(OSPlatform.Windows) Then
-                        DebugEventlog.WriteEntry("SNMP_Walk ended Successfully, returned variables " & WalkList.Count, EventLogEntryType.Information, 503)
+                        mddefaults.DebugEventlog.WriteEntry("SNMP_Walk ended Successfully, returned variables " & WalkList.Count, EventLogEntryType.Information, 503)
                     Else
                         Console.WriteLine(Date.Now.ToString & " SNMP_Walk ended Successfully, returned variables " & WalkList.Count)
                     End If
@@ -324,7 +324,7 @@ Public Class SNMPAgent
             End If
 
             If RuntimeInformation.IsOSPlatform(OSPlatform.Windows) Then
-                DebugEventlog.WriteEntry("SNMP_Walk ended but with no variables", EventLogEntryType.Error, 501)
+                mddefaults.DebugEventlog.WriteEntry("SNMP_Walk ended but with no variables", EventLogEntryType.Error, 501)
             Else
                 Console.WriteLine(Date.Now.ToString & " SNMP_Walk ended but with no variables")
             End If
@@ -333,7 +333,7 @@ Public Class SNMPAgent
 
         Catch ex As Exception
             If RuntimeInformation.IsOSPlatform(OSPlatform.Windows) Then
-                DebugEventlog.WriteEntry("SNMP_Walk ended with error" & ex.Message.ToString, EventLogEntryType.Error, 501)
+                mddefaults.DebugEventlog.WriteEntry("SNMP_Walk ended with error" & ex.Message.ToString, EventLogEntryType.Error, 501)
             Else
                 Console.WriteLine(Date.Now & " SNMP_Walk ended with error" & ex.Message.ToString)
             End If
@@ -365,7 +365,7 @@ Public Class SNMPAgent
             Return tSNMP
         Catch ex As Exception
             If RuntimeInformation.IsOSPlatform(OSPlatform.Windows) Then
-                DebugEventlog.WriteEntry("NetworkAgentSNMPSet error" & ex.Message.ToString, EventLogEntryType.Error, 601)
+                mddefaults.DebugEventlog.WriteEntry("NetworkAgentSNMPSet error" & ex.Message.ToString, EventLogEntryType.Error, 601)
             Else
                 Console.WriteLine("NetworkAgentSNMPSet error" & ex.Message.ToString)
             End If
@@ -444,7 +444,7 @@ Public Class SNMPAgent
 
         Catch ex As Exception
             If RuntimeInformation.IsOSPlatform(OSPlatform.Windows) Then
-                DebugEventlog.WriteEntry("ConvertVariableToSNMPWalkData error" & ex.Message.ToString, EventLogEntryType.Error, 601)
+                mddefaults.DebugEventlog.WriteEntry("ConvertVariableToSNMPWalkData error" & ex.Message.ToString, EventLogEntryType.Error, 601)
             Else
                 Console.WriteLine("ConvertVariableToSNMPWalkData error" & ex.Message.ToString)
             End If

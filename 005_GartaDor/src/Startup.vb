@@ -19,14 +19,14 @@ Module Startup
         Try
             AgentPath = My.Application.Info.DirectoryPath
             ' debug log to eventviewer.
-            initDebugEventlog()
+            mddefaults.initDebugEventlog()
             If AgentPath <> "" Then
 
                 If IO.File.Exists(AgentPath & "\networkagent.conf") Then
 
                     'Lees de configuratie.
                     If LoadConfiguration() Then
-                        DebugEventlog.WriteEntry("Network Agent Configuration Loaded", EventLogEntryType.Information, 503)
+                        mddefaults.DebugEventlog.WriteEntry("Network Agent Configuration Loaded", EventLogEntryType.Information, 503)
 
                         AgentConfiguration.AgentIP = getLocalIPAddress()
 
@@ -198,7 +198,7 @@ Module Startup
                 End If
             End If
         Catch ex As Exception
-            DebugEventlog.WriteEntry("Error in SyslogReceived " & ex.Message.ToString, EventLogEntryType.Error, 504)
+            mddefaults.DebugEventlog.WriteEntry("Error in SyslogReceived " & ex.Message.ToString, EventLogEntryType.Error, 504)
         Finally
             Matchfound = Nothing
         End Try
@@ -245,7 +245,7 @@ Module Startup
 
 
         Catch ex As Exception
-            DebugEventlog.WriteEntry("Error in LoadConfiguration " & ex.Message, System.Diagnostics.EventLogEntryType.Error, 101)
+            mddefaults.DebugEventlog.WriteEntry("Error in LoadConfiguration " & ex.Message, System.Diagnostics.EventLogEntryType.Error, 101)
             Return False
         Finally
             XS = Nothing
@@ -299,7 +299,7 @@ Module Startup
             Return True
 
         Catch ex As Exception
-            DebugEventlog.WriteEntry("Error in SaveSNMPWalk " & ex.Message.ToString, EventLogEntryType.Error, 503)
+            mddefaults.DebugEventlog.WriteEntry("Error in SaveSNMPWalk " & ex.Message.ToString, EventLogEntryType.Error, 503)
             Return False
         End Try
     End Function

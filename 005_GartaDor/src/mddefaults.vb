@@ -46,7 +46,7 @@ Module mddefaults
         Try
             ' A zero or negative port falls back to 3898.
             If AgentConfiguration.Port <= 0 Then AgentConfiguration.Port = 3898
-            If Not GartaDor.wcfNetworkAgentClient.AgentConnected Then
+            If Not wcfNetworkAgentClient.AgentConnected Then
                 ' Stops the timer so a slow connect is not overlapped by another tick. Each normal
                 ' exit from this branch re-arms it with Change(10000, interval).
                 reconnectTimer.Change(-1, -1)
@@ -69,19 +69,19 @@ Module mddefaults
                         AgentConfiguration.ManagementServer = " "
                     End If
                 End If
-                If Not GartaDor.wcfNetworkAgentClient.connectToServer(AgentConfiguration.ManagementServer, AgentConfiguration.Port) Then
-                    GartaDor.wcfNetworkAgentClient.AgentConnected = False
+                If Not wcfNetworkAgentClient.connectToServer(AgentConfiguration.ManagementServer, AgentConfiguration.Port) Then
+                    wcfNetworkAgentClient.AgentConnected = False
                     reconnectTimer.Change(10000, reconnectTimerInterval)
                     Exit Sub
                 Else
                     ' A successful connect alone does not count as connected; the client proxy
                     ' must also exist.
-                    If IsNothing(GartaDor.wcfNetworkAgentClient.nsClient) Then
-                        GartaDor.wcfNetworkAgentClient.AgentConnected = False
+                    If IsNothing(wcfNetworkAgentClient.nsClient) Then
+                        wcfNetworkAgentClient.AgentConnected = False
                         reconnectTimer.Change(10000, reconnectTimerInterval)
                         Exit Sub
                     Else
-                        GartaDor.wcfNetworkAgentClient.AgentConnected = True
+                        wcfNetworkAgentClient.AgentConnected = True
                     End If
                     reconnectTimer.Change(10000, reconnectTimerInterval)
                     Exit Sub
@@ -98,16 +98,16 @@ Module mddefaults
                     If wcfNetworkAgentClient.WaitingForDeviceID Then
                         wcfNetworkAgentClient.CloseAgentConnection()
                         wcfNetworkAgentClient.WaitingForDeviceID = False
-                        GartaDor.wcfNetworkAgentClient.AgentConnected = False
+                        wcfNetworkAgentClient.AgentConnected = False
                     End If
                 End If
             End If
         Catch ex As ServiceModel.EndpointNotFoundException
-            GartaDor.wcfNetworkAgentClient.AgentConnected = False
+            wcfNetworkAgentClient.AgentConnected = False
         Catch ex As ServiceModel.FaultException
-            GartaDor.wcfNetworkAgentClient.AgentConnected = False
+            wcfNetworkAgentClient.AgentConnected = False
         Catch ex As ServiceModel.CommunicationException
-            GartaDor.wcfNetworkAgentClient.AgentConnected = False
+            wcfNetworkAgentClient.AgentConnected = False
         Catch ex As Exception
 
         End Try

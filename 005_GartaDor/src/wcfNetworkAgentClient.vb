@@ -40,9 +40,12 @@ Module wcfNetworkAgentClient
             conText = New InstanceContext(New CallBackEvtelinNetworkAgent)
 
 
+            ' Mono has no reliable sessions: ReliableSession is Nothing there.
+            If Not IsNothing(newBinding.ReliableSession) Then
             newBinding.ReliableSession.Enabled = True
             newBinding.ReliableSession.Ordered = True
             newBinding.ReliableSession.InactivityTimeout = New TimeSpan(0, 10, 0)
+            End If
             newBinding.MaxBufferPoolSize = 2147483647
             newBinding.MaxReceivedMessageSize = 2147483647
             newBinding.MaxBufferSize = 2147483647
@@ -62,7 +65,8 @@ Module wcfNetworkAgentClient
             newBehaviour.UseSynchronizationContext = True
 
             factory.Endpoint.Behaviors.Remove(GetType(CallbackBehaviorAttribute))
-            factory.Endpoint.Behaviors.Add(newBehaviour)
+            ' Mono's CallbackBehaviorAttribute throws NotImplementedException when the channel is created.
+            If Type.GetType("Mono.Runtime") Is Nothing Then factory.Endpoint.Behaviors.Add(newBehaviour)
 
             AddHandler factory.Faulted, AddressOf ClientChannelFaulted
             AddHandler factory.Closed, AddressOf ClientChannelClosed
@@ -164,30 +168,30 @@ Module wcfNetworkAgentClient
 
     Private Sub ClientChannelOpening(sender As Object, e As EventArgs)
 
-        DebugEventlog.WriteEntry("WCF NetworkAgent ClientChannelOpening", EventLogEntryType.Information, 505)
+        mddefaults.DebugEventlog.WriteEntry("WCF NetworkAgent ClientChannelOpening", EventLogEntryType.Information, 505)
 
     End Sub
     Private Sub ClientChannelOpened(sender As Object, e As EventArgs)
 
-        DebugEventlog.WriteEntry("WCF NetworkAgent ClientChannelOpened", EventLogEntryType.Information, 505)
+        mddefaults.DebugEventlog.WriteEntry("WCF NetworkAgent ClientChannelOpened", EventLogEntryType.Information, 505)
 
     End Sub
     Private Sub ClientChannelClosed(sender As Object, e As EventArgs)
 
-        DebugEventlog.WriteEntry("WCF NetworkAgent ClientChannelClosed", EventLogEntryType.Information, 505)
+        mddefaults.DebugEventlog.WriteEntry("WCF NetworkAgent ClientChannelClosed", EventLogEntryType.Information, 505)
 
         AgentConnected = False
 
     End Sub
     Private Sub ClientChannelClosing(sender As Object, e As EventArgs)
 
-        DebugEventlog.WriteEntry("WCF NetworkAgent ClientChannelClosing", EventLogEntryType.Information, 505)
+        mddefaults.DebugEventlog.WriteEntry("WCF NetworkAgent ClientChannelClosing", EventLogEntryType.Information, 505)
 
     End Sub
 
     Private Sub ClientChannelFaulted(sender As Object, e As EventArgs)
 
-        DebugEventlog.WriteEntry("WCF NetworkAgent ClientChannelFaulted", EventLogEntryType.Error, 506)
+        mddefaults.DebugEventlog.WriteEntry("WCF NetworkAgent ClientChannelFaulted", EventLogEntryType.Error, 506)
         AgentConnected = False
 
     End Sub

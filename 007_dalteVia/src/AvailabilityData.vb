@@ -22,7 +22,7 @@ Public Class AvailabilityRule
     Public Function EvaluateAllConditions(AvailData As List(Of AvailabilityData)) As Boolean
 
 
-        For Each Data In AvailData
+        For Each Data As AvailabilityData In AvailData
             PopulateRuleByDevice(Data.Device, Data.Availability)
         Next
         ' True when Conditions is empty. A condition whose device had no reading keeps its earlier
@@ -30,14 +30,14 @@ Public Class AvailabilityRule
         Return Conditions.All(Function(e) e.Status = e.ValueToEvalate)
     End Function
     Public Function EvaluateAnyConditions(AvailData As List(Of AvailabilityData)) As Boolean
-        For Each Data In AvailData
+        For Each Data As AvailabilityData In AvailData
             PopulateRuleByDevice(Data.Device, Data.Availability)
         Next
         ' False when Conditions is empty.
         Return Conditions.Any(Function(e) e.Status = e.ValueToEvalate)
     End Function
 
-    Private Sub PopulateRuleByDevice(ByVal Device As String, ByVal Value As DeviceState)
+    Private Sub PopulateRuleByDevice(ByVal Device As String, ByVal Value As DeviceStatus)
         Try
 
             ' Every condition with this device name gets the reading. With several readings for

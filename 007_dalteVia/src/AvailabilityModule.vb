@@ -398,7 +398,7 @@ Module AvailabilityModule
                 StartTime = StartTime.AddDays(1)
                 days.Add(StartTime)
             Loop While StartTime < StopTime
-            For Each day In days
+            For Each day As Date In days
                 result.Add(CStr(getDataFromAvailabilityArray(day, Data)))
             Next
             Return result
@@ -417,7 +417,7 @@ Module AvailabilityModule
                 StartTime = StartTime.AddDays(1)
                 days.Add(StartTime)
             Loop While StartTime < StopTime
-            For Each day In days
+            For Each day As Date In days
                 result.Add(CStr(getDataFromAvailabilityArrayMaintenance(day, Data)))
             Next
             Return result

@@ -1229,8 +1229,8 @@ Module Cisco_Config_Management
     Public Sub AnalyseDeviceSettingsBeforeCopy(ByVal DeviceList As List(Of DeviceSettings))
         Try
 
-            Dim DevicesUp As Integer = DeviceList.Count(Function(d As DeviceSettings) d.Status = 1 And d.State = DeviceState.Active)
-            Dim DevicesDown As Integer = DeviceList.Count(Function(d As DeviceSettings) d.Status = 0 And d.State = DeviceState.Active)
+            Dim DevicesUp As Integer = DeviceList.AsEnumerable.Count(Function(d As DeviceSettings) d.Status = 1 And d.State = DeviceState.Active)
+            Dim DevicesDown As Integer = DeviceList.AsEnumerable.Count(Function(d As DeviceSettings) d.Status = 0 And d.State = DeviceState.Active)
 
             Console.WriteLine("Device Up " & DevicesUp)
             Console.WriteLine("Device Down " & DevicesDown)

@@ -40,4 +40,26 @@ Public Class DeviceDiscoveryClass
         End Try
     End Function
 
+    ''' <summary>
+    ''' Pings one address (its INET_ATON number) PingCount times, waiting TimeoutSeconds for each
+    ''' reply, when ICMP is on, and raises Discoveret at the first reply.
+    ''' </summary>
+    Private Sub ScanDevice(ByVal Device As Long, ByVal PingCount As Integer, ByVal TimeoutSeconds As Integer)
+        Try
+            If _useIMCP Then
+                Using p As New System.Net.NetworkInformation.Ping
+                    For n As Integer = 1 To PingCount
+                        Dim reply = p.Send(mdSyslogFunctions.INET_NTOA(Device), TimeoutSeconds * 1000)
+                        If reply.Status = System.Net.NetworkInformation.IPStatus.Success Then
+                            RaiseEvent Discoveret()
+                            Exit For
+                        End If
+                    Next
+                End Using
+            End If
+        Catch ex As Exception
+
+        End Try
+    End Sub
+
 End Class

@@ -205,7 +205,7 @@ Module IPStackLocationAPI
         Try
             clientSettings = New MongoClientSettings()
             ' Each call builds its own settings and client, and nothing is kept between lookups.
-            serverAddress = New MongoServerAddress("db.example", 27017)
+            serverAddress = New MongoServerAddress(My.Settings.GeoDBServer, 27017)
             clientSettings.Server = serverAddress
             ' The first argument is the database that holds the user, here the same "geodb" that
             ' is queried.
@@ -251,7 +251,7 @@ Module IPStackLocationAPI
         Try
             clientSettings = New MongoClientSettings()
 
-            serverAddress = New MongoServerAddress("db.example", 27017)
+            serverAddress = New MongoServerAddress(My.Settings.GeoDBServer, 27017)
             clientSettings.Server = serverAddress
 
             clientSettings.Credential = MongoCredential.CreateCredential("geodb",

@@ -23,12 +23,12 @@ Module LDAP
             Cred.CredentialType = FGGeneral.DeviceCredentialType.LDAPS
             Cred.Port = 636
 
-            Dim results = mgr.NetworkAgent_LdapQuery(NetworkAgentID, "dc02.corp.example", 10, Cred, Query, "dc=corp, dc=example", PropertiesToLoad)
+            Dim results = mgr.NetworkAgent_LdapQuery(NetworkAgentID, My.Settings.LDAPServer, 10, Cred, Query, "dc=corp, dc=example", PropertiesToLoad)
             ShowLDAPResult(results.Results)
             Dim results2 As New FGGeneral.LDAPResults
             ShowLDAPResult(results2.Results)
 
-            results = mgr.NetworkAgent_LdapQuery(NetworkAgentID, "10.1.101.202", 10, Cred, Query, "", PropertiesToLoad)
+            results = mgr.NetworkAgent_LdapQuery(NetworkAgentID, My.Settings.LDAPServer2, 10, Cred, Query, "", PropertiesToLoad)
             If Not IsNothing(results) AndAlso results.Status Then
                 ShowLDAPResult(results.Results)
             End If
@@ -56,7 +56,7 @@ Module LDAP
             For Each r As DirectoryServices.SearchResult In rrc
                 For Each prop As String In r.Properties.PropertyNames
                     Dim vc = r.Properties.Item(prop)
-                    For Each val In vc
+                    For Each val As Object In vc
                     Next
                 Next
             Next
@@ -160,7 +160,7 @@ Module LDAP
                     p.PropertyName = prop
                     p.Values = New List(Of FGGeneral.LDAPPropertyValue)
 
-                    For Each val In vc
+                    For Each val As Object In vc
                         Dim v = New FGGeneral.LDAPPropertyValue
                         v.PropertyType = val.GetType.ToString
                         v.Value = val
@@ -365,7 +365,7 @@ Module LDAP
                     p.PropertyName = prop
                     p.Values = New List(Of FGGeneral.LDAPPropertyValue)
 
-                    For Each val In vc
+                    For Each val As Object In vc
                         Dim v = New FGGeneral.LDAPPropertyValue
                         v.PropertyType = val.GetType.ToString
                         v.Value = val

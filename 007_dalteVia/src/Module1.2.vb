@@ -181,8 +181,8 @@ Partial Module Module1
                         totalcount = res.Count
                         ' entPhysicalClass uses the ENTITY-MIB values, where 3 is chassis and 9 is
                         ' module. Every other class counts only toward the total.
-                        chasiscount = res.Count(Function(e) e.entPhysicalClass = 3)
-                        modulecount = res.Count(Function(e) e.entPhysicalClass = 9)
+                        chasiscount = res.AsEnumerable.Count(Function(e) e.entPhysicalClass = 3)
+                        modulecount = res.AsEnumerable.Count(Function(e) e.entPhysicalClass = 9)
 
                         Console.WriteLine("")
                         Console.WriteLine("Total Entity Count " + res.Count().ToString)
@@ -220,8 +220,8 @@ Partial Module Module1
                         Dim modulecount As Integer = 0
 
                         totalcount = res.Count()
-                        chasiscount = res.Count(Function(e) e.entPhysicalClass = 3)
-                        modulecount = res.Count(Function(e) e.entPhysicalClass = 9)
+                        chasiscount = res.AsEnumerable.Count(Function(e) e.entPhysicalClass = 3)
+                        modulecount = res.AsEnumerable.Count(Function(e) e.entPhysicalClass = 9)
 
 
                         ' Class 10 is port in ENTITY-MIB. A port counts as an SFP module only when
@@ -532,8 +532,8 @@ Partial Module Module1
                         dc.CommunityRead = "public"
                         dc.ProtocolVersion = 2
                         dc.CredentialType = FGGeneral.DeviceCredentialType.GenericSNMPv2
-                        Dim deviceip As String = "192.168.150.1"
-                        Dim agentip As String = "192.168.150.1"
+                        Dim deviceip As String = My.Settings.MacTableDevice
+                        Dim agentip As String = My.Settings.MacTableDevice
 
                         ' Both tables are read through the selected agent with a 10000 timeout.
                         ' The ARP table is read first because the loop below resolves MAC
@@ -568,7 +568,7 @@ Partial Module Module1
                                     ' table read above.
                                     If m.IfIndex = i.IfIndex Then
 
-                                        Dim ip As String = getIPfromArpTable(m.PhysAddress, iptoMedia)
+                                        Dim ip As String = getIPfromArpTable(m.PhysAddress, iptoMedia)?.IPAddress
 
                                         If IsNothing(ip) = True Then
 
@@ -583,7 +583,7 @@ Partial Module Module1
                     Case "26"
 
 
-                        Dim d As FGGeneral.DeviceSettings = mgr.getDeviceSettings("192.168.151.1")
+                        Dim d As FGGeneral.DeviceSettings = mgr.getDeviceSettings(My.Settings.CheckSNMPDevice)
 
                         Dim addresslist As List(Of FGGeneral.SNMP_MacAddressTable) = mgr.getSNMP_MacAddresTableAsList(d.DeviceID, 0)
 
@@ -591,7 +591,7 @@ Partial Module Module1
 
                         Dim cpuq As String = "Select SystemUpTime From Win32_PerfFormattedData_PerfOS_System"
 
-                        Dim wmids As DataSet = mgr.WMIQuery("10.1.101.240", cpuq)
+                        Dim wmids As DataSet = mgr.WMIQuery(My.Settings.WMIHost, cpuq)
 
                         If IsNothing(wmids) = True Then Exit Sub
 
@@ -802,7 +802,7 @@ Partial Module Module1
 
                         ' Each hardware class is read separately. A null result prints an error
                         ' line, and the next class is still read.
-                        Dim Voltage As List(Of FGGeneral.Asset_HW_Voltage) = SNMPInfo.SNMP_HW_Discover_Dell_iDrac_Voltage(deviceip, deviceSettings.CredentialSNMP)
+                        Dim Voltage As List(Of FGGeneral.Asset_HW_Voltage) = HW_Asset_Dell.SNMP_HW_Discover_Dell_iDrac_Voltage(NetworkAgentID, deviceip, deviceSettings.CredentialSNMP)
 
                         If IsNothing(Voltage) = False Then
 
@@ -817,7 +817,7 @@ Partial Module Module1
 
                         End If
 
-                        Dim psu As List(Of FGGeneral.Asset_HW_PowerSupply) = SNMPInfo.SNMP_HW_Discover_DelliDrac_PSU(deviceip, deviceSettings.CredentialSNMP)
+                        Dim psu As List(Of FGGeneral.Asset_HW_PowerSupply) = HW_Asset_Dell.SNMP_HW_Discover_DelliDrac_PSU(NetworkAgentID, deviceip, deviceSettings.CredentialSNMP)
 
                         If IsNothing(psu) = False Then
 
@@ -832,7 +832,7 @@ Partial Module Module1
 
                         End If
 
-                        Dim PhyDisk As List(Of FGGeneral.Asset_HW_PhysicalDisk) = SNMPInfo.SNMP_HW_Discover_DelliDrac_Disk(deviceip, deviceSettings.CredentialSNMP)
+                        Dim PhyDisk As List(Of FGGeneral.Asset_HW_PhysicalDisk) = HW_Asset_Dell.SNMP_HW_Discover_DelliDrac_Disk(NetworkAgentID, deviceip, deviceSettings.CredentialSNMP)
 
                         If IsNothing(PhyDisk) = False Then
 
@@ -847,7 +847,7 @@ Partial Module Module1
 
                         End If
 
-                        Dim hwMemory As List(Of FGGeneral.Asset_HW_Memory) = SNMPInfo.SNMP_HW_Discover_DelliDrac_Memory(deviceip, deviceSettings.CredentialSNMP)
+                        Dim hwMemory As List(Of FGGeneral.Asset_HW_Memory) = HW_Asset_Dell.SNMP_HW_Discover_DelliDrac_Memory(NetworkAgentID, deviceip, deviceSettings.CredentialSNMP)
 
                         If IsNothing(hwMemory) = False Then
 
@@ -862,7 +862,7 @@ Partial Module Module1
 
                         End If
 
-                        Dim hwFan As List(Of FGGeneral.Asset_HW_FAN) = SNMPInfo.SNMP_HW_Discover_Dell_iDrac_FAN(deviceip, deviceSettings.CredentialSNMP)
+                        Dim hwFan As List(Of FGGeneral.Asset_HW_FAN) = HW_Asset_Dell.SNMP_HW_Discover_Dell_iDrac_FAN(NetworkAgentID, deviceip, deviceSettings.CredentialSNMP)
 
                         If IsNothing(hwFan) = False Then
 
@@ -877,7 +877,7 @@ Partial Module Module1
 
                         End If
 
-                        Dim hwTemp As List(Of FGGeneral.Asset_HW_Temp) = SNMPInfo.SNMP_HW_Discover_Dell_iDrac_Temp(deviceip, deviceSettings.CredentialSNMP)
+                        Dim hwTemp As List(Of FGGeneral.Asset_HW_Temp) = HW_Asset_Dell.SNMP_HW_Discover_Dell_iDrac_Temp(NetworkAgentID, deviceip, deviceSettings.CredentialSNMP)
 
                         If IsNothing(hwTemp) = False Then
 
@@ -906,7 +906,7 @@ Partial Module Module1
                         Dim SNMPInfo As New LanroZo.SNMP_Info
 
                         ' Unlike the Dell option, a null result here is skipped with no message.
-                        Dim Voltage As List(Of FGGeneral.Asset_HW_Voltage) = SNMPInfo.SNMP_HW_Discover_IBM_IMM_Voltage(deviceip, deviceSettings.CredentialSNMP)
+                        Dim Voltage As List(Of FGGeneral.Asset_HW_Voltage) = HW_Asset_IBM.SNMP_HW_Discover_IBM_IMM_Voltage(NetworkAgentID, deviceip, deviceSettings.CredentialSNMP)
 
                         If IsNothing(Voltage) = False Then
 
@@ -918,7 +918,7 @@ Partial Module Module1
 
                         End If
 
-                        Dim psu As List(Of FGGeneral.Asset_HW_PowerSupply) = SNMPInfo.SNMP_HW_Discover_IBM_IMM_PSU(deviceip, deviceSettings.CredentialSNMP)
+                        Dim psu As List(Of FGGeneral.Asset_HW_PowerSupply) = HW_Asset_IBM.SNMP_HW_Discover_IBM_IMM_PSU(NetworkAgentID, deviceip, deviceSettings.CredentialSNMP)
 
                         If IsNothing(psu) = False Then
 
@@ -930,7 +930,7 @@ Partial Module Module1
 
                         End If
 
-                        Dim PhyDisk As List(Of FGGeneral.Asset_HW_PhysicalDisk) = SNMPInfo.SNMP_HW_Discover_IBM_IMM_Disk(deviceip, deviceSettings.CredentialSNMP)
+                        Dim PhyDisk As List(Of FGGeneral.Asset_HW_PhysicalDisk) = HW_Asset_IBM.SNMP_HW_Discover_IBM_IMM_Disk(NetworkAgentID, deviceip, deviceSettings.CredentialSNMP)
 
                         If IsNothing(PhyDisk) = False Then
 
@@ -942,7 +942,7 @@ Partial Module Module1
 
                         End If
 
-                        Dim hwMemory As List(Of FGGeneral.Asset_HW_Memory) = SNMPInfo.SNMP_HW_Discover_IBM_IMM_Memory(deviceip, deviceSettings.CredentialSNMP)
+                        Dim hwMemory As List(Of FGGeneral.Asset_HW_Memory) = HW_Asset_IBM.SNMP_HW_Discover_IBM_IMM_Memory(NetworkAgentID, deviceip, deviceSettings.CredentialSNMP)
 
                         If IsNothing(hwMemory) = False Then
 
@@ -954,7 +954,7 @@ Partial Module Module1
 
                         End If
 
-                        Dim hwFan As List(Of FGGeneral.Asset_HW_FAN) = SNMPInfo.SNMP_HW_Discover_IBM_IMM_FAN(deviceip, deviceSettings.CredentialSNMP)
+                        Dim hwFan As List(Of FGGeneral.Asset_HW_FAN) = HW_Asset_IBM.SNMP_HW_Discover_IBM_IMM_FAN(NetworkAgentID, deviceip, deviceSettings.CredentialSNMP)
 
                         If IsNothing(hwFan) = False Then
 
@@ -966,7 +966,7 @@ Partial Module Module1
 
                         End If
 
-                        Dim hwTemp As List(Of FGGeneral.Asset_HW_Temp) = SNMPInfo.SNMP_HW_Discover_IBM_IMM_Temp(deviceip, deviceSettings.CredentialSNMP)
+                        Dim hwTemp As List(Of FGGeneral.Asset_HW_Temp) = HW_Asset_IBM.SNMP_HW_Discover_IBM_IMM_Temp(NetworkAgentID, deviceip, deviceSettings.CredentialSNMP)
 
                         If IsNothing(hwTemp) = False Then
 
@@ -977,6 +977,28 @@ Partial Module Module1
                             Next
                         End If
                     Case "38"
+                        Dim deviceip As String
+                        Console.Write("SNMP Walk Device IP : ")
+                        deviceip = Console.ReadLine()
+                        Console.WriteLine("")
+                        Dim deviceSettings As FGGeneral.DeviceSettings = mgr.getDeviceSettings(deviceip)
+                        If IsNothing(deviceSettings) = True OrElse IsNothing(deviceSettings.CredentialSNMP) = True Then Exit Select
+                        Dim PhyDisk As List(Of FGGeneral.Asset_HW_PhysicalDisk) = HW_Asset_HPE.SNMP_HW_Discover_HPE_iLo_Disk(NetworkAgentID, deviceip, deviceSettings.CredentialSNMP)
+                        If IsNothing(PhyDisk) = False Then
+                            For Each v As FGGeneral.Asset_HW_PhysicalDisk In PhyDisk
+                                Console.WriteLine(v.Name + " " + v.StatusString + " " + v.Size.ToString + " " + v.SerialNumber)
+                            Next
+                        Else
+                            Console.WriteLine("Error in AssetPhyssicalDisk")
+                        End If
+                        Dim hwMemory As List(Of FGGeneral.Asset_HW_Memory) = HW_Asset_HPE.SNMP_HW_Discover_HPE_iLo_Memory(NetworkAgentID, deviceip, deviceSettings.CredentialSNMP)
+                        If IsNothing(hwMemory) = False Then
+                            For Each v As FGGeneral.Asset_HW_Memory In hwMemory
+                                Console.WriteLine(v.Name + " " + v.Manufacturer + " " + v.Partnumber + " " + v.SerialNumber + " " + v.Size.ToString + " " + v.StatusString)
+                            Next
+                        Else
+                            Console.WriteLine("Error in AssetMemmory")
+                        End If
 
                     Case "39"
                         LDAP.LDAPTest()

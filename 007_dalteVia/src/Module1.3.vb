@@ -17,7 +17,7 @@ Partial Module Module1
         Try
             ' SingleOrDefault returns Nothing when nothing matches. If more than one entry matches
             ' it throws, the empty Catch swallows that, and the function also returns Nothing.
-            Return ArpTable.Where(Function(x) x.lldpLocChassisID = MacAddress).SingleOrDefault
+            Return ArpTable.Where(Function(x) x.PhysAddress = MacAddress).SingleOrDefault
         Catch ex As Exception
 
         End Try
@@ -32,7 +32,7 @@ Partial Module Module1
         Try
             Dim D As DeviceSettings
 
-            D = mgr.getDeviceSettings("172.31.254.6")
+            D = mgr.getDeviceSettings(My.Settings.CiscoInventoryDevice)
 
             If IsNothing(D) = False Then
                 If String.IsNullOrEmpty(D.SNMP_SysObjectID) = False Then
@@ -305,7 +305,7 @@ Partial Module Module1
             Dim Snmp As New LanroZo.SNMP_Info
 
             Dim D As DeviceSettings
-            D = mgr.getDeviceSettings("192.168.151.1")
+            D = mgr.getDeviceSettings(My.Settings.CheckSNMPDevice)
 
             Dim Cred As DeviceCredential
 

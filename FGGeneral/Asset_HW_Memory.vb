@@ -1,0 +1,16 @@
+''' <summary>
+''' One memory module as read from a server's hardware management controller (iDRAC, IMM, iLO).
+''' </summary>
+<Serializable>
+Public Class Asset_HW_Memory
+    Public Property Index As Long
+    Public Property Name As String
+    Public Property BankLocation As String
+    Public Property Manufacturer As String
+    Public Property Partnumber As String
+    Public Property SerialNumber As String
+    Public Property Size As Long
+    Public Property Speed As Integer
+    Public Property Status As Integer
+    Public Property StatusString As String
+End Class

@@ -1,0 +1,6 @@
+''' <summary>
+''' What a schedule runs.
+''' </summary>
+Public Enum ScheduleActions
+    ExecuteNetworkDevicesScanning = 1
+End Enum

@@ -1,0 +1,6 @@
+''' <summary>
+''' Who uses an update path.
+''' </summary>
+Public Enum UpdatePathtypes
+    NetworkAgent = 1
+End Enum

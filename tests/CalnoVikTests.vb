@@ -1,0 +1,196 @@
+Imports System.IO
+Imports System.Linq
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports CalnoVik
+Imports FGGeneral
+Imports Xunit
+
+''' <summary>
+''' The CalnoVik scanner (004): its console Redfish test, a scan driven through Form1 against the Redfish BMC
+''' stand-in, the credentials screen, the saved lists and the per-device actions.
+''' </summary>
+Public Class CalnoVikTests
+    Implements IClassFixture(Of RedfishBmcFixture), IDisposable
+
+    Private ReadOnly Bmc As RedfishBmcFixture
+    Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "calnoviktests-" & Guid.NewGuid().ToString("N"))
+
+    Public Sub New(fixture As RedfishBmcFixture)
+        Bmc = fixture
+        Directory.CreateDirectory(Dir)
+        Module1.Apppath = Dir
+        Module1.Credentials = New List(Of DeviceCredential)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(Dir, True)
+    End Sub
+
+    Private Shared Function Cred(type As DeviceCredentialType, name As String) As DeviceCredential
+        Return New DeviceCredential With {.ID = Guid.NewGuid().ToString(), .Name = name, .CredentialType = type}
+    End Function
+
+    Private Shared Sub WaitFor(cond As Func(Of Boolean), seconds As Integer)
+        Dim until As Date = Date.Now.AddSeconds(seconds)
+        Do Until cond() OrElse Date.Now > until
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        Assert.True(cond(), "timed out")
+    End Sub
+
+    Private Shared Sub TypeAddress(box As Control, address As String)
+        box.Controls(0).Text = address
+    End Sub
+
+    ''' <summary>Form1 after a scan of the range, run with the Start Scanning button.</summary>
+    Private Shared Function Scan(first As String, last As String) As Form1
+        Dim f As New Form1
+        f.Show()
+        TypeAddress(f.AltaBex1, first)
+        TypeAddress(f.AltaBex2, last)
+        f.cmdStartScanning.PerformClick()
+        WaitFor(Function() f.cmdStartScanning.Enabled, 60)
+        Return f
+    End Function
+
+    Private Shared Function Row(f As Form1, ip As String) As ListViewItem
+        Return f.ListView1.Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems(1).Text = ip)
+    End Function
+
+    Private Shared Sub RightClick(f As Form1, itm As ListViewItem)
+        itm.Selected = True
+        GetType(Form1).GetMethod("ListView1_MouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f.ListView1, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})
+    End Sub
+
+    <Fact>
+    Public Sub C1_ConsoleRedfishRoot()
+        Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CalnoVik.exe")
+        Dim psi As New ProcessStartInfo("mono", """" & exe & """ x") With {.UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
+        Using p As Process = Process.Start(psi)
+            p.StandardInput.WriteLine(Bmc.HttpsHost)
+            p.StandardInput.Close()
+            Dim output As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Assert.Contains("Redfish Root : Contoso BMC Mockup Contoso 1.15.0", output)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub C3_ScanFillsRowsGroupsAndCounters()
+        Dim port As String = Bmc.HttpHost.Split(":"c)(1)
+        Dim rf As DeviceCredential = Cred(DeviceCredentialType.Redfish, "bmc")
+        rf.Username = "admin" : rf.Password = "redfish" : rf.AuthProtocol = "HTTP" : rf.Port = CInt(port)
+        Module1.Credentials.Add(rf)
+        Module1.Credentials.Add(New DeviceCredential With {.CredentialType = DeviceCredentialType.WMI, .Username = "u", .Password = "p", .Domain = "."})
+        Using f As Form1 = Scan("127.0.0.1", "127.0.0.3")
+            Assert.Equal(3, f.ListView1.Items.Count)
+            Dim bmcRow As ListViewItem = Row(f, "127.0.0.1")
+            Assert.Equal("localhost", bmcRow.Text)
+            Assert.Equal("Active", bmcRow.SubItems(4).Text)
+            Assert.Equal("Redfish", bmcRow.SubItems(5).Text)
+            Assert.Equal({"Contoso BMC Mockup", "Contoso", "1.15.0"}, {bmcRow.SubItems(10).Text, bmcRow.SubItems(11).Text, bmcRow.SubItems(12).Text})
+            Assert.Equal("Active devices", bmcRow.Group.Header)
+            Assert.Equal("None", Row(f, "127.0.0.2").SubItems(5).Text)
+            Assert.Equal("3", f.ToolStripStatusActiveDevices.Text)
+            Assert.Equal("Total Scanned 3 of 3", f.ToolStripStatusLabel3.Text)
+            ' WMI is followed through the code only: Mono has no WMI, so the device is not a WMI device
+            Dim device As DiscoveredDevice = CType(bmcRow.Tag, DiscoveredDevice)
+            Assert.False(device.WMISupport)
+            Assert.Equal("STDSYSLOG", device.DeviceType)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub C4_RedfishCredentialFromTheDMTFMenuIsGroupedAndKept()
+        Using creds As New frmCredentials
+            creds.Show()
+            creds.DTMFRedfishToolStripMenuItem.PerformClick()
+            Dim web As frmCredentialWeb = Application.OpenForms.OfType(Of frmCredentialWeb)().Single()
+            web.txtName.Text = "bmc"
+            web.txtUsername.Text = "admin"
+            web.txtPassword.Text = "redfish"
+            web.cmbWebProtocol.SelectedIndex = 1
+            web.NumericUpDownPort.Value = 8443
+            web.cmdApply.PerformClick()
+            Dim itm As ListViewItem = creds.lstViewCredentials.Items.Cast(Of ListViewItem)().Single()
+            Assert.Equal("DTMF Redfish", itm.Group.Header)
+        End Using
+        ' credentials.xml keeps it across a restart
+        Module1.Credentials = Nothing
+        Module1.Credentials = Module1.LoadDeviceCredentials(Path.Combine(Dir, "credentials.xml"))
+        Dim c As DeviceCredential = Module1.Credentials.Single()
+        Assert.Equal({"bmc", "admin", "redfish", "HTTPS"}, {c.Name, c.Username, c.Password, c.AuthProtocol})
+        Assert.Equal(DeviceCredentialType.Redfish, c.CredentialType)
+        Assert.Equal(8443, c.Port)
+    End Sub
+
+    <Fact>
+    Public Sub C5_C6_C7_SaveXmlAndCsvThenLoad()
+        Dim list As New List(Of DiscoveredDevice) From {
+            New DiscoveredDevice With {.IPAddress = Module1.INET_ATON("127.0.0.10"), .DNSName = "ten", .Active = True, .DeviceType = "IOSSWITCH", .SNMP_SystemDescription = "switch"},
+            New DiscoveredDevice With {.IPAddress = Module1.INET_ATON("127.0.0.9"), .Active = False, .RTT = -1}}
+        Module1.SaveDeviceCollection(Path.Combine(Dir, "devices.xml"), list)
+        Module1.SaveCSVReport(Path.Combine(Dir, "report.csv"), list)
+        Assert.Equal({"127.0.0.9;;;;", "127.0.0.10;ten;IOSSWITCH;switch;"}, File.ReadAllLines(Path.Combine(Dir, "report.csv")))
+        Dim loaded As List(Of DiscoveredDevice) = Module1.LoadDiscoveredDeviceList(Path.Combine(Dir, "devices.xml"))
+        Assert.Equal({"ten", Nothing}, loaded.Select(Function(d) d.DNSName).ToArray())
+        Assert.Equal({True, False}, loaded.Select(Function(d) d.Active).ToArray())
+        Assert.Equal(-1L, loaded(1).RTT)
+    End Sub
+
+    <Fact>
+    Public Sub C8_ContextMenuActionsOnAnActiveRow()
+        Module1.Credentials.Add(Cred(DeviceCredentialType.SNMP, "public"))
+        Module1.Credentials.Add(Cred(DeviceCredentialType.Redfish, "bmc"))
+        Module1.Credentials.Add(Cred(DeviceCredentialType.WMI, "windows"))
+        ' putty.exe in the application path is a recorder of its arguments
+        File.WriteAllText(Path.Combine(Dir, "putty.exe"), "#!/bin/sh" & vbLf & "echo ""$@"" >> """ & Dir & "/putty.args""" & vbLf)
+        Process.Start("chmod", "+x """ & Path.Combine(Dir, "putty.exe") & """").WaitForExit()
+        Using f As Form1 = Scan("127.0.0.1", "127.0.0.1")
+            RightClick(f, Row(f, "127.0.0.1"))
+            Assert.Same(f.ContextMenuActions, f.ListView1.ContextMenuStrip)
+            Assert.Equal({"public"}, f.SNMPTestToolStripMenuItem.DropDownItems.Cast(Of ToolStripItem)().Select(Function(i) i.Text).ToArray())
+            Assert.Equal({"bmc"}, f.RedfishTestToolStripMenuItem.DropDownItems.Cast(Of ToolStripItem)().Select(Function(i) i.Text).ToArray())
+            f.SSHToolStripMenuItem.PerformClick()
+            f.TelnetToolStripMenuItem.PerformClick()
+            WaitFor(Function() File.Exists(Path.Combine(Dir, "putty.args")) AndAlso File.ReadAllLines(Path.Combine(Dir, "putty.args")).Length = 2, 10)
+            Assert.Equal({"-ssh @127.0.0.1", "-telnet @127.0.0.1"}, File.ReadAllLines(Path.Combine(Dir, "putty.args")))
+            f.CopyToClipboardToolStripMenuItem.DropDownItems(1).PerformClick()
+            Assert.Equal("127.0.0.1", Clipboard.GetText())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub C9_ColumnSortAndGroups()
+        Using f As Form1 = Scan("127.0.0.1", "127.0.0.3")
+            Dim sortBy = Sub(col As Integer) GetType(Form1).GetMethod("ListView1_ColumnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f.ListView1, New ColumnClickEventArgs(col)})
+            Dim ips = Function() f.ListView1.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).ToArray()
+            sortBy(1)
+            Assert.Equal({"127.0.0.3", "127.0.0.2", "127.0.0.1"}, ips())
+            sortBy(1)
+            Assert.Equal({"127.0.0.1", "127.0.0.2", "127.0.0.3"}, ips())
+            f.chkViewListViewGroups.Checked = False
+            Assert.False(f.ListView1.ShowGroups)
+            f.chkViewListViewGroups.Checked = True
+            Assert.True(f.ListView1.ShowGroups)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub IPSortComparesAddressesAsNumbers()
+        Dim items = {"127.0.0.100", "127.0.0.9", "127.0.0.10"}.Select(Function(ip) New ListViewItem({"", ip})).ToList()
+        items.Sort(AddressOf New ListviewIPAddressItemSorter(1, SortOrder.Ascending).Compare)
+        Assert.Equal({"127.0.0.9", "127.0.0.10", "127.0.0.100"}, items.Select(Function(i) i.SubItems(1).Text).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub MacVendorMatchesTheFirstSixHexDigits()
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MacVendors.xml"), Path.Combine(Dir, "MacVendors.xml"))
+        Module1.LoadMacAdresses()
+        Assert.Equal("VMware", Module1.GetMacPrefix("00:0C:29:AB:CD:EF").Vendor)
+        Assert.Equal("000C29", Module1.GetMacPrefix("00:0C:29:AB:CD:EF").MacPrefix)
+        Assert.Equal("Unknown Vendor", Module1.GetMacPrefix("02:00:00:00:00:01").Vendor)
+    End Sub
+End Class

@@ -10,20 +10,46 @@ Imports Xunit
 ''' The CalnoVik scanner (004): its console Redfish test, a scan driven through Form1 against the Redfish BMC
 ''' stand-in, the credentials screen, the saved lists and the per-device actions.
 ''' </summary>
+''' <summary>
+''' Debian's snmpd on udp:127.0.0.3:161 (tests/data/calnovik/snmpd.conf): 008 asks port 161 of each scanned address.
+''' </summary>
+Public Class CalnoVikSnmpdFixture
+    Implements IDisposable
+
+    Private ReadOnly Agent As Process
+
+    Public Sub New()
+        Dim conf As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "calnovik", "snmpd.conf")
+        Dim psi As New ProcessStartInfo("snmpd", "-f -Lf /dev/null -C -c """ & conf & """ udp:127.0.0.3:161") With {.UseShellExecute = False, .RedirectStandardError = True}
+        Agent = Process.Start(psi)
+        Agent.BeginErrorReadLine()
+        Threading.Thread.Sleep(1000)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Agent.Kill()
+        Agent.WaitForExit()
+    End Sub
+End Class
+
 Public Class CalnoVikTests
-    Implements IClassFixture(Of RedfishBmcFixture), IDisposable
+    Implements IClassFixture(Of RedfishBmcFixture), IClassFixture(Of CalnoVikSnmpdFixture), IDisposable
 
     Private ReadOnly Bmc As RedfishBmcFixture
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "calnoviktests-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly OldDir As String = Environment.CurrentDirectory
 
-    Public Sub New(fixture As RedfishBmcFixture)
+    ''' <summary>The program keeps its files in the current directory: a new one for each test.</summary>
+    Public Sub New(fixture As RedfishBmcFixture, snmpd As CalnoVikSnmpdFixture)
         Bmc = fixture
         Directory.CreateDirectory(Dir)
+        Environment.CurrentDirectory = Dir
         Module1.Apppath = Dir
         Module1.Credentials = New List(Of DeviceCredential)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        Environment.CurrentDirectory = OldDir
         Directory.Delete(Dir, True)
     End Sub
 
@@ -55,13 +81,17 @@ Public Class CalnoVikTests
         Return f
     End Function
 
+    Private Shared Function Lv(f As Form1) As ListView
+        Return CType(f.Controls.Find("ListView1", True)(0), ListView)
+    End Function
+
     Private Shared Function Row(f As Form1, ip As String) As ListViewItem
-        Return f.ListView1.Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems(1).Text = ip)
+        Return Lv(f).Items.Cast(Of ListViewItem)().Single(Function(i) i.SubItems(1).Text = ip)
     End Function
 
     Private Shared Sub RightClick(f As Form1, itm As ListViewItem)
         itm.Selected = True
-        GetType(Form1).GetMethod("ListView1_MouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f.ListView1, New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})
+        GetType(Form1).GetMethod("ListView1_MouseClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {Lv(f), New MouseEventArgs(MouseButtons.Right, 1, 0, 0, 0)})
     End Sub
 
     <Fact>
@@ -83,16 +113,20 @@ Public Class CalnoVikTests
         Dim rf As DeviceCredential = Cred(DeviceCredentialType.Redfish, "bmc")
         rf.Username = "admin" : rf.Password = "redfish" : rf.AuthProtocol = "HTTP" : rf.Port = CInt(port)
         Module1.Credentials.Add(rf)
+        Module1.Credentials.Add(New DeviceCredential With {.CredentialType = DeviceCredentialType.SNMP, .CommunityRead = "public", .ProtocolVersion = 2, .Timeout = 500})
         Module1.Credentials.Add(New DeviceCredential With {.CredentialType = DeviceCredentialType.WMI, .Username = "u", .Password = "p", .Domain = "."})
         Using f As Form1 = Scan("127.0.0.1", "127.0.0.3")
-            Assert.Equal(3, f.ListView1.Items.Count)
+            Assert.Equal(3, Lv(f).Items.Count)
             Dim bmcRow As ListViewItem = Row(f, "127.0.0.1")
             Assert.Equal("localhost", bmcRow.Text)
             Assert.Equal("Active", bmcRow.SubItems(4).Text)
             Assert.Equal("Redfish", bmcRow.SubItems(5).Text)
             Assert.Equal({"Contoso BMC Mockup", "Contoso", "1.15.0"}, {bmcRow.SubItems(10).Text, bmcRow.SubItems(11).Text, bmcRow.SubItems(12).Text})
             Assert.Equal("Active devices", bmcRow.Group.Header)
-            Assert.Equal("None", Row(f, "127.0.0.2").SubItems(5).Text)
+            Dim agentRow As ListViewItem = Row(f, "127.0.0.3")
+            Assert.Equal({"SNMP", "public", "1.3.6.1.4.1.9.1.797", "Catalyst 6000 test agent"}, {agentRow.SubItems(5).Text, agentRow.SubItems(7).Text, agentRow.SubItems(8).Text, agentRow.SubItems(9).Text})
+            Dim agent As DiscoveredDevice = CType(agentRow.Tag, DiscoveredDevice)
+            Assert.Equal({"core-switch", "noc@localhost", "Rack 12", "IOSSWITCH"}, {agent.SNMP_SystemName, agent.SNMP_SystemContact, agent.SNMP_SystemLocation, agent.DeviceType})
             Assert.Equal("3", f.ToolStripStatusActiveDevices.Text)
             Assert.Equal("Total Scanned 3 of 3", f.ToolStripStatusLabel3.Text)
             ' WMI is followed through the code only: Mono has no WMI, so the device is not a WMI device
@@ -145,18 +179,19 @@ Public Class CalnoVikTests
         Module1.Credentials.Add(Cred(DeviceCredentialType.SNMP, "public"))
         Module1.Credentials.Add(Cred(DeviceCredentialType.Redfish, "bmc"))
         Module1.Credentials.Add(Cred(DeviceCredentialType.WMI, "windows"))
-        ' putty.exe in the application path is a recorder of its arguments
-        File.WriteAllText(Path.Combine(Dir, "putty.exe"), "#!/bin/sh" & vbLf & "echo ""$@"" >> """ & Dir & "/putty.args""" & vbLf)
+        ' putty.exe in the application path records its arguments
+        Dim log As String = Path.Combine(Dir, "actions.log")
+        File.WriteAllText(Path.Combine(Dir, "putty.exe"), "#!/bin/sh" & vbLf & "echo ""$@"" >> """ & log & """" & vbLf)
         Process.Start("chmod", "+x """ & Path.Combine(Dir, "putty.exe") & """").WaitForExit()
         Using f As Form1 = Scan("127.0.0.1", "127.0.0.1")
             RightClick(f, Row(f, "127.0.0.1"))
-            Assert.Same(f.ContextMenuActions, f.ListView1.ContextMenuStrip)
+            Assert.Same(f.ContextMenuActions, Lv(f).ContextMenuStrip)
             Assert.Equal({"public"}, f.SNMPTestToolStripMenuItem.DropDownItems.Cast(Of ToolStripItem)().Select(Function(i) i.Text).ToArray())
             Assert.Equal({"bmc"}, f.RedfishTestToolStripMenuItem.DropDownItems.Cast(Of ToolStripItem)().Select(Function(i) i.Text).ToArray())
             f.SSHToolStripMenuItem.PerformClick()
             f.TelnetToolStripMenuItem.PerformClick()
-            WaitFor(Function() File.Exists(Path.Combine(Dir, "putty.args")) AndAlso File.ReadAllLines(Path.Combine(Dir, "putty.args")).Length = 2, 10)
-            Assert.Equal({"-ssh @127.0.0.1", "-telnet @127.0.0.1"}, File.ReadAllLines(Path.Combine(Dir, "putty.args")))
+            WaitFor(Function() File.Exists(log) AndAlso File.ReadAllLines(log).Length = 2, 10)
+            Assert.Equal({"-ssh @127.0.0.1", "-telnet @127.0.0.1"}, File.ReadAllLines(log).OrderBy(Function(l) l))
             f.CopyToClipboardToolStripMenuItem.DropDownItems(1).PerformClick()
             Assert.Equal("127.0.0.1", Clipboard.GetText())
         End Using
@@ -165,16 +200,16 @@ Public Class CalnoVikTests
     <Fact>
     Public Sub C9_ColumnSortAndGroups()
         Using f As Form1 = Scan("127.0.0.1", "127.0.0.3")
-            Dim sortBy = Sub(col As Integer) GetType(Form1).GetMethod("ListView1_ColumnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {f.ListView1, New ColumnClickEventArgs(col)})
-            Dim ips = Function() f.ListView1.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).ToArray()
+            Dim sortBy = Sub(col As Integer) GetType(Form1).GetMethod("ListView1_ColumnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {Lv(f), New ColumnClickEventArgs(col)})
+            Dim ips = Function() Lv(f).Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).ToArray()
             sortBy(1)
             Assert.Equal({"127.0.0.3", "127.0.0.2", "127.0.0.1"}, ips())
             sortBy(1)
             Assert.Equal({"127.0.0.1", "127.0.0.2", "127.0.0.3"}, ips())
             f.chkViewListViewGroups.Checked = False
-            Assert.False(f.ListView1.ShowGroups)
+            Assert.False(Lv(f).ShowGroups)
             f.chkViewListViewGroups.Checked = True
-            Assert.True(f.ListView1.ShowGroups)
+            Assert.True(Lv(f).ShowGroups)
         End Using
     End Sub
 

@@ -140,8 +140,8 @@ Partial Module Module1
                                                     ' Only the second space-separated token is kept as
                                                     ' the cache ID. A value with no space adds nothing,
                                                     ' and an entry without this attribute throws.
-                                                    If Not String.IsNullOrEmpty(_cItm.Attributes.Item("PersistString").Value.ToString) Then
-                                                        Dim _splite() As String = Split(_cItm.Attributes.Item("PersistString").Value.ToString, " ")
+                                                    If Not String.IsNullOrEmpty(_cItm.Attributes("PersistString").Value.ToString) Then
+                                                        Dim _splite() As String = Split(_cItm.Attributes("PersistString").Value.ToString, " ")
                                                         If _splite.Length > 1 Then
                                                             _ReportCacheIDInUse.Add(_splite(1))
                                                         End If

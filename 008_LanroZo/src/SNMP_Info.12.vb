@@ -40,7 +40,7 @@ Partial Public Class SNMP_Info
                     'rttMonEchoAdminSourceAddress
                     If IsNothing(IPSLA_Monitor.rttMonEchoAdminSourceAddress) = False Then
                         If IPSLA_Monitor.rttMonEchoAdminSourceAddress.Length > 0 Then
-                            setSNMPDataValue = New SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.2.1.6" & IPSLA_Monitor.rttMonCtrlAdminIndex, SNMP_DataType.IP_ADDRESS, IPSLA_Monitor.rttMonEchoAdminSourceAddress)
+                            setSNMPDataValue = New SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.2.1.6." & IPSLA_Monitor.rttMonCtrlAdminIndex, SNMP_DataType.IP_ADDRESS, IPSLA_Monitor.rttMonEchoAdminSourceAddress)
                             setSNMPDataValueList.Add(setSNMPDataValue)
                         End If
                     End If
@@ -58,7 +58,7 @@ Partial Public Class SNMP_Info
                     setSNMPDataValueList.Add(setSNMPDataValue)
 
                     'rttMonScheduleAdminRttStartTime
-                    setSNMPDataValue = New SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.5.1.2." & IPSLA_Monitor.rttMonCtrlAdminIndex, SNMP_DataType.Counter64, IPSLA_Monitor.rttMonScheduleAdminRttStartTime)
+                    setSNMPDataValue = New SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.5.1.2." & IPSLA_Monitor.rttMonCtrlAdminIndex, SNMP_DataType.TimeTicks, IPSLA_Monitor.rttMonScheduleAdminRttStartTime)
                     setSNMPDataValueList.Add(setSNMPDataValue)
 
                     'rttMonScheduleAdminRttLife
@@ -94,7 +94,7 @@ Partial Public Class SNMP_Info
                     'rttMonEchoAdminSourceAddress
                     If IsNothing(IPSLA_Monitor.rttMonEchoAdminSourceAddress) = False Then
                         If IPSLA_Monitor.rttMonEchoAdminSourceAddress.Length > 0 Then
-                            setSNMPDataValue = New SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.2.1.6" & IPSLA_Monitor.rttMonCtrlAdminIndex, SNMP_DataType.IP_ADDRESS, IPSLA_Monitor.rttMonEchoAdminSourceAddress)
+                            setSNMPDataValue = New SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.2.1.6." & IPSLA_Monitor.rttMonCtrlAdminIndex, SNMP_DataType.IP_ADDRESS, IPSLA_Monitor.rttMonEchoAdminSourceAddress)
                             setSNMPDataValueList.Add(setSNMPDataValue)
                         End If
                     End If
@@ -104,7 +104,7 @@ Partial Public Class SNMP_Info
                     setSNMPDataValueList.Add(setSNMPDataValue)
 
                     'rttMonScheduleAdminRttStartTime
-                    setSNMPDataValue = New SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.5.1.2." & IPSLA_Monitor.rttMonCtrlAdminIndex, SNMP_DataType.Counter64, IPSLA_Monitor.rttMonScheduleAdminRttStartTime)
+                    setSNMPDataValue = New SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.5.1.2." & IPSLA_Monitor.rttMonCtrlAdminIndex, SNMP_DataType.TimeTicks, IPSLA_Monitor.rttMonScheduleAdminRttStartTime)
                     setSNMPDataValueList.Add(setSNMPDataValue)
 
                     'rttMonScheduleAdminRttLife
@@ -132,7 +132,7 @@ Partial Public Class SNMP_Info
                     'rttMonEchoAdminSourceAddress
                     If IsNothing(IPSLA_Monitor.rttMonEchoAdminSourceAddress) = False Then
                         If IPSLA_Monitor.rttMonEchoAdminSourceAddress.Length > 0 Then
-                            setSNMPDataValue = New SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.2.1.6" & IPSLA_Monitor.rttMonCtrlAdminIndex, SNMP_DataType.IP_ADDRESS, IPSLA_Monitor.rttMonEchoAdminSourceAddress)
+                            setSNMPDataValue = New SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.2.1.6." & IPSLA_Monitor.rttMonCtrlAdminIndex, SNMP_DataType.IP_ADDRESS, IPSLA_Monitor.rttMonEchoAdminSourceAddress)
                             setSNMPDataValueList.Add(setSNMPDataValue)
                         End If
                     End If
@@ -154,7 +154,7 @@ Partial Public Class SNMP_Info
                     setSNMPDataValueList.Add(setSNMPDataValue)
 
                     'rttMonScheduleAdminRttStartTime
-                    setSNMPDataValue = New SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.5.1.2." & IPSLA_Monitor.rttMonCtrlAdminIndex, SNMP_DataType.Counter64, IPSLA_Monitor.rttMonScheduleAdminRttStartTime)
+                    setSNMPDataValue = New SNMP_Data_Value("1.3.6.1.4.1.9.9.42.1.2.5.1.2." & IPSLA_Monitor.rttMonCtrlAdminIndex, SNMP_DataType.TimeTicks, IPSLA_Monitor.rttMonScheduleAdminRttStartTime)
                     setSNMPDataValueList.Add(setSNMPDataValue)
 
                     'rttMonScheduleAdminRttLife
@@ -301,8 +301,7 @@ Partial Public Class SNMP_Info
 
         Dim returnData As New SNMP_Data
         Try
-            ' The loop has no exit condition. It polls every 60 seconds, and returnData is handed
-            ' back only when an exception reaches the catch below.
+            ' One poll: returnData is handed back after the first reading.
             While True
                 Dim SNMPValue As String = SNMPGet(ipaddress, readcommunity, version, "1.3.6.1.4.1.9.9.42.1.2.10.1.2." & MonitorIndex, 5000)
                 Dim SNMPValue2 As String = SNMPGet(ipaddress, readcommunity, version, "1.3.6.1.4.1.9.9.42.1.2.10.1.1." & MonitorIndex, 5000)
@@ -322,7 +321,7 @@ Partial Public Class SNMP_Info
                     returnData.Value = SNMPValue2
                     returnData.DataLoss = 100
                 End If
-                System.Threading.Thread.Sleep(60000)
+                Return returnData
             End While
         Catch ex As Exception
             ' DataType is set only on this path. The polling branches never fill it.

@@ -39,7 +39,9 @@ Partial Public Class SNMP_Info
             Select Case smis.SmiSyntax
                 Case Snmp_pp.SmiSyntax.SMI_INTEGER32
                     result.Value = CInt(smis.ToString)
-                Case Snmp_pp.SmiSyntax.SMI_COUNTER32, Snmp_pp.SmiSyntax.SMI_COUNTER64, Snmp_pp.SmiSyntax.SMI_GAUGE32, Snmp_pp.SmiSyntax.SMI_TIMETICKS
+                Case Snmp_pp.SmiSyntax.SMI_COUNTER32, Snmp_pp.SmiSyntax.SMI_GAUGE32, Snmp_pp.SmiSyntax.SMI_TIMETICKS
+                    result.Value = CType(smis, Snmp_pp.SnmpUInt32).ValueAsInt64
+                Case Snmp_pp.SmiSyntax.SMI_COUNTER64
                     result.Value = CLng(smis.ToString)
                 Case Snmp_pp.SmiSyntax.SMI_OCTETSTRING
                     result.Value = smis.ToString

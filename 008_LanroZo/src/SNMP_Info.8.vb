@@ -240,7 +240,7 @@ Partial Public Class SNMP_Info
                         s_SNMPRttAdmin.rttMonCtrlAdminIndex = CInt(voidsplit)
                         _SNMP_RttAdminCollection.Add(s_SNMPRttAdmin)
                     End If
-                    If fullOID.Contains("1.3.6.1.4.1.9.9.42.1.2.1.1.1") Then
+                    If fullOID.Contains("1.3.6.1.4.1.9.9.42.1.2.1.1.1.") Then
                         _SNMP_RttAdminCollection.set_CtrlAdminIndex(CInt(voidsplit), CInt(valueReceived.ToString))
                     ElseIf fullOID.Contains("1.3.6.1.4.1.9.9.42.1.2.1.1.2") Then
                         _SNMP_RttAdminCollection.set_CtrlAdminOwner(CInt(voidsplit), valueReceived.ToString)

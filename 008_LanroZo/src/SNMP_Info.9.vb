@@ -94,7 +94,7 @@ Partial Public Class SNMP_Info
 
             Dim Cpu As Long
             Dim Value As String
-            Value = SNMPGet(IPAddress, readcommunity, version, "1.3.6.1.4.1.14179.1.1.5.1", 5000)
+            Value = SNMPGet(IPAddress, readcommunity, version, "1.3.6.1.4.1.14179.1.1.5.1.0", 5000)
 
             ' Any value that IsNumeric rejects leaves Cpu at its default of 0.
             If IsNumeric(Value) = True Then
@@ -117,7 +117,7 @@ Partial Public Class SNMP_Info
 
             Dim TotalMem As Long
             Dim Value As String
-            Value = SNMPGet(IPAddress, readcommunity, version, "1.3.6.1.4.1.14179.1.1.5.2", 5000)
+            Value = SNMPGet(IPAddress, readcommunity, version, "1.3.6.1.4.1.14179.1.1.5.2.0", 5000)
             If IsNumeric(Value) = True Then
                 TotalMem = CLng(Value)
             End If
@@ -135,7 +135,7 @@ Partial Public Class SNMP_Info
         Try
             Dim FreeMem As Long
             Dim Value As String
-            Value = SNMPGet(IPAddress, readcommunity, version, "1.3.6.1.4.1.14179.1.1.5.3", 5000)
+            Value = SNMPGet(IPAddress, readcommunity, version, "1.3.6.1.4.1.14179.1.1.5.3.0", 5000)
 
             If IsNumeric(Value) = True Then
                 FreeMem = CLng(Value)

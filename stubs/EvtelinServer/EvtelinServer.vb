@@ -39,6 +39,7 @@ Module EvtelinServer
         Loop
         Try
             Dim host As ServiceHost = StartAgentHost(address, port, jobLines)
+            SyslogServerManagerHost.StartConsoleHost(address)
             Print("EvtelinServer listening on " & host.Description.Endpoints(0).Address.ToString & " with " & NetworkAgentService.Jobs.Count & " job(s)")
             Threading.Thread.Sleep(Threading.Timeout.Infinite)
             Return 0

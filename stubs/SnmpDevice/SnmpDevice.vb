@@ -5,6 +5,7 @@
 '                                                          ipaddress, objectid, string, octet (hex bytes)
 '                                rowstatus <column oid>    SET 4/5 creates the row (reads 1/2), 6 deletes it
 '                                indexstring <column oid>  a created row gets this column = its index as a string
+'                                creatable <entry oid>     SETs may create cells under it (a rowstatus entry is too)
 ' Lines starting with # are comments. Start: snmpd.conf  pass_persist <subtree> /usr/bin/mono SnmpDevice.exe <data file>
 Imports System.IO
 Imports System.Linq
@@ -31,6 +32,7 @@ Public Module Program
     Private ReadOnly Values As New SortedDictionary(Of String, OidValue)(New OidComparer)
     Private ReadOnly RowStatusColumns As New List(Of String)
     Private ReadOnly IndexStringColumns As New List(Of String)
+    Private ReadOnly CreatableEntries As New List(Of String)
 
     Public Function Main(args() As String) As Integer
         If args.Length < 1 Then
@@ -63,6 +65,9 @@ Public Module Program
             Dim parts() As String = line.Split(New Char() {" "c, ChrW(9)}, 3, StringSplitOptions.RemoveEmptyEntries)
             If parts(0) = "rowstatus" Then
                 RowStatusColumns.Add(Norm(parts(1)))
+                CreatableEntries.Add(Norm(parts(1)).Substring(0, Norm(parts(1)).LastIndexOf("."c)))
+            ElseIf parts(0) = "creatable" Then
+                CreatableEntries.Add(Norm(parts(1)))
             ElseIf parts(0) = "indexstring" Then
                 IndexStringColumns.Add(Norm(parts(1)))
             Else
@@ -74,6 +79,10 @@ Public Module Program
     Private Sub DoGet(oid As String)
         If Values.ContainsKey(oid) Then
             SendValue(oid)
+        ElseIf CreatableEntries.Any(Function(e) oid.StartsWith(e & ".")) Then
+            ' An absent cell of a table whose rows SETs may create: snmpd reads the unknown type as "no such
+            ' instance" yet lets a SET create it (after NONE it answers notWritable).
+            Reply("." & oid & vbLf & "none" & vbLf)
         Else
             Reply("NONE")
         End If

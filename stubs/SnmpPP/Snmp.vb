@@ -54,8 +54,29 @@ Namespace Org.Snmp.Snmp_pp
             Return Pdu.FromEngine(response)
         End Function
 
+        ''' <summary>SNMPv3: the user named by the target, from V3MP.Instance.Usm, at the PDU's security level.</summary>
         Private Function InvokeV3(pdu As Pdu, target As UTarget, endpoint As System.Net.IPEndPoint) As SnmpEngine.SnmpPdu
-            Throw New SnmpClassException(SnmpStatusCode.SnmpUnsupportedVersion, "SNMPv3 is not available yet")
+            Dim entry As UsmUserEntry = V3MP.Instance.Usm.Find(target.SecurityName)
+            If entry Is Nothing Then Throw New SnmpClassException(SnmpStatusCode.SnmpUnknownUser, "SNMPv3 user " & target.SecurityName & " is not in the USM database")
+            Dim user As SnmpEngine.UsmUser = entry.ToEngine
+            Try
+                Return SnmpEngine.UsmClient.Request(endpoint, user, CInt(pdu.SecurityLevel), Encoding.UTF8.GetBytes(If(target.ContextName, "")), pdu.ToEngine, target.Timeout, target.Retries)
+            Catch ex As SnmpEngine.SnmpSecurityException
+                Dim status As SnmpStatusCode = SnmpStatusCode.SnmpReport
+                If ex.ReportOid IsNot Nothing AndAlso ex.ReportOid.Length >= 10 Then
+                    Select Case CInt(ex.ReportOid(9))
+                        Case SnmpEngine.V3Message.UnknownUserNames : status = SnmpStatusCode.SnmpUnknownUser
+                        Case SnmpEngine.V3Message.WrongDigests : status = SnmpStatusCode.SnmpAuthenticationFailure
+                        Case SnmpEngine.V3Message.DecryptionErrors : status = SnmpStatusCode.SnmpDecryptionError
+                        Case SnmpEngine.V3Message.NotInTimeWindows : status = SnmpStatusCode.SnmpNotInTimeWindow
+                    End Select
+                ElseIf ex.ReportOid Is Nothing Then
+                    status = SnmpStatusCode.SnmpAuthenticationFailure
+                End If
+                Throw New SnmpClassException(status, ex.Message, ex)
+            Catch ex As ArgumentException
+                Throw New SnmpClassException(SnmpStatusCode.SnmpGeneralError, ex.Message, ex)
+            End Try
         End Function
 
         ''' <summary>Safe to call more than once.</summary>
@@ -109,6 +130,33 @@ Namespace Org.Snmp.Snmp_pp
         Public Priv As PrivProtocol
         Public AuthPassword As String
         Public PrivPassword As String
+
+        Private _engineUser As SnmpEngine.UsmUser
+
+        ''' <summary>The engine's user, made once so its localized keys are kept.</summary>
+        Public Function ToEngine() As SnmpEngine.UsmUser
+            If _engineUser Is Nothing Then
+                Dim authAlg As SnmpEngine.AuthAlgorithm = SnmpEngine.AuthAlgorithm.None
+                Select Case Auth
+                    Case AuthProtocol.HMACMD5 : authAlg = SnmpEngine.AuthAlgorithm.MD5
+                    Case AuthProtocol.HMACSHA : authAlg = SnmpEngine.AuthAlgorithm.SHA1
+                    Case AuthProtocol.HMAC128SHA224 : authAlg = SnmpEngine.AuthAlgorithm.SHA224
+                    Case AuthProtocol.HMAC192SHA256 : authAlg = SnmpEngine.AuthAlgorithm.SHA256
+                    Case AuthProtocol.HMAC256SHA384 : authAlg = SnmpEngine.AuthAlgorithm.SHA384
+                    Case AuthProtocol.HMAC384SHA512 : authAlg = SnmpEngine.AuthAlgorithm.SHA512
+                End Select
+                Dim privAlg As SnmpEngine.PrivAlgorithm = SnmpEngine.PrivAlgorithm.None
+                Select Case Priv
+                    Case PrivProtocol.DES : privAlg = SnmpEngine.PrivAlgorithm.DES
+                    Case PrivProtocol.TripleDES : privAlg = SnmpEngine.PrivAlgorithm.TripleDES
+                    Case PrivProtocol.AES128 : privAlg = SnmpEngine.PrivAlgorithm.AES128
+                    Case PrivProtocol.AES192 : privAlg = SnmpEngine.PrivAlgorithm.AES192
+                    Case PrivProtocol.AES256 : privAlg = SnmpEngine.PrivAlgorithm.AES256
+                End Select
+                _engineUser = New SnmpEngine.UsmUser(Encoding.UTF8.GetBytes(Name), authAlg, Encoding.UTF8.GetBytes(AuthPassword), privAlg, Encoding.UTF8.GetBytes(PrivPassword))
+            End If
+            Return _engineUser
+        End Function
     End Class
 
 End Namespace

@@ -12,13 +12,19 @@ Namespace Org.Snmp.Snmp_pp
         Private ReadOnly _host As String
         Private ReadOnly _port As Integer
 
+        ''' <summary>"host", or "host/port" as ToString writes it.</summary>
         Public Sub New(host As String)
-            Me.New(host, 161)
+            Me.New(If(host, "").Split("/"c)(0), If(If(host, "").Contains("/"), CInt(host.Split("/"c)(1)), 161))
         End Sub
 
+        ''' <summary>A port written in host ("host/port") wins over the port argument.</summary>
         Public Sub New(host As String, port As Integer)
             _host = If(host, "").Trim
             _port = port
+            If _host.Contains("/") Then
+                _port = CInt(_host.Split("/"c)(1))
+                _host = _host.Split("/"c)(0)
+            End If
         End Sub
 
         Public ReadOnly Property Host As String

@@ -24,12 +24,12 @@ Public Class LanroZoTests
 
     ''' <summary>Runs a net-snmp tool (snmpget, snmpwalk) on the fixture's agent and returns its value lines.</summary>
     Private Shared Function Cli(tool As String, community As String, oid As String) As String()
-        Dim psi As New ProcessStartInfo(tool, "-v2c -c " & community & " -On -Oqv 127.0.0.1:" & SnmpdFixture.Port & " " & oid) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim psi As New ProcessStartInfo(tool, "-v2c -c " & community & " -On -Oqv -Ot 127.0.0.1:" & SnmpdFixture.Port & " " & oid) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         psi.EnvironmentVariables("MIBS") = ""
         Using p As Process = Process.Start(psi)
             Dim lines() As String = p.StandardOutput.ReadToEnd().Split({ControlChars.Lf}, StringSplitOptions.RemoveEmptyEntries)
             p.WaitForExit()
-            Return lines.Select(Function(l) l.Trim().Trim(""""c)).ToArray()
+            Return lines.Select(Function(l) l.Trim().Trim(""""c).Trim()).ToArray()
         End Using
     End Function
 
@@ -85,9 +85,10 @@ Public Class LanroZoTests
     End Sub
 
     <Fact>
-    Public Sub MissingObjectIsNoValue()
+    Public Sub AgentErrorsGiveNoValue()
+        ' no such object (v1 noSuchName), and a set on the read-only community
         Assert.False(Info.getSNMP_Data(Agent, "public", "", "1.3.6.1.2.1.1.99.0").Status)
-        Assert.Equal(0, Info.getSNMPCiscoCPU5Min(NoAgent.Replace("16169", CStr(SnmpdFixture.Port)).Replace("127.0.0.1", "127.0.0.1"), "private-none", "", ""))
+        Assert.Equal("", Info.SNMPGet(Agent, "public", 1, "1.3.6.1.4.1.9.9.42.1.2.10.1.2.99"))
         Assert.False(Info.SNMPSet(Agent, "public", 2, "1.3.6.1.2.1.1.6.0", "x", SNMP_DataType.String).Status)
     End Sub
 

@@ -78,7 +78,6 @@ Public Class WirelesspassTests
     Implements IClassFixture(Of MailSinkFixture), IDisposable
 
     Private Const UserTable As String = ".1.3.6.1.4.1.14179.2.5.10.1."
-    Private Const Agent As String = "127.0.0.1/16161"
     Private ReadOnly Mail As MailSinkFixture
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "wirelesspass-" & Guid.NewGuid().ToString("N"))
 
@@ -95,7 +94,7 @@ Public Class WirelesspassTests
     ''' <summary>A settings.xml for this machine: the stand-in controller and the mail sink.</summary>
     Private Function Settings(tag As String, count As Integer, Optional unique As Boolean = False) As Global.wirelesspass.Wirelessconf
         Return New Global.wirelesspass.Wirelessconf With {
-            .WirelesscontrollerIP = Agent, .WRCommunity = "private", .UsernameTag = tag, .UniqueUsers = unique,
+            .WirelesscontrollerIP = SnmpdFixture.Address, .WRCommunity = "private", .UsernameTag = tag, .UniqueUsers = unique,
             .Mailserver = "127.0.0.1:" & Mail.Port, .receptionsEmail = "reception@localhost", .senderEmail = "wlc@localhost",
             .SSID = "Guests", .usertablefilename = "Adgang", .userErrormessage = "Ingen brugere " & tag, .SessionTimeout = 60,
             .WirelessUserCount = count, .WLanID = 1, .WirelessUserDescription = "Wireless Guest User", .NetworkSecurityKey = "",
@@ -122,7 +121,7 @@ Public Class WirelesspassTests
     ''' <summary>One column of a user's row on the controller, read with snmpget ("" when absent).</summary>
     Private Function Column(col As Integer, user As String) As String
         Dim index As String = user.Length & "." & String.Join(".", Encoding.ASCII.GetBytes(user))
-        Dim psi As New ProcessStartInfo("snmpget", "-v2c -c public -Oqv " & Agent.Replace("/", ":") & " " & UserTable & col & "." & index) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim psi As New ProcessStartInfo("snmpget", "-v2c -c public -Oqv " & SnmpdFixture.Host & ":" & SnmpdFixture.Port & " " & UserTable & col & "." & index) With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Using p As Process = Process.Start(psi)
             Dim v As String = p.StandardOutput.ReadToEnd().Trim()
             p.WaitForExit()

@@ -76,13 +76,14 @@ Public NotInheritable Class SnmpClient
         Throw New SnmpTimeoutException("Request to " & endpoint.ToString & " timed out")
     End Function
 
-    ''' <summary>Host name or address text to an endpoint.</summary>
-    Public Shared Function ResolveEndpoint(host As String, port As Integer) As IPEndPoint
+    ''' <summary>Host name or address text to an endpoint; a name resolves to its first IPv4 address, or IPv6 when preferIPv6.</summary>
+    Public Shared Function ResolveEndpoint(host As String, port As Integer, Optional preferIPv6 As Boolean = False) As IPEndPoint
         Dim addr As IPAddress = Nothing
         If Not IPAddress.TryParse(host, addr) Then
             addr = Nothing
+            Dim family As AddressFamily = If(preferIPv6, AddressFamily.InterNetworkV6, AddressFamily.InterNetwork)
             For Each a As IPAddress In Dns.GetHostAddresses(host)
-                If a.AddressFamily = AddressFamily.InterNetwork Then addr = a : Exit For
+                If a.AddressFamily = family Then addr = a : Exit For
             Next
             If addr Is Nothing Then addr = Dns.GetHostAddresses(host)(0)
         End If

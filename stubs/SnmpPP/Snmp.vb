@@ -11,7 +11,7 @@ Namespace Org.Snmp.Snmp_pp
         Private ReadOnly _ipv6 As Boolean
         Private _disposed As Boolean
 
-        ''' <summary>ipv6 = True prefers IPv6 when a host name is resolved.</summary>
+        ''' <summary>ipv6 = True prefers an IPv6 address when a host name is resolved.</summary>
         Public Sub New(ipv6 As Boolean)
             _ipv6 = ipv6
         End Sub
@@ -24,7 +24,7 @@ Namespace Org.Snmp.Snmp_pp
             If addr Is Nothing Then Throw New SnmpClassException(SnmpStatusCode.SnmpGeneralError, "target has no UDP address")
             Dim endpoint As System.Net.IPEndPoint
             Try
-                endpoint = SnmpEngine.SnmpClient.ResolveEndpoint(addr.Host, addr.Port)
+                endpoint = SnmpEngine.SnmpClient.ResolveEndpoint(addr.Host, addr.Port, _ipv6)
             Catch ex As Exception
                 Throw New SnmpClassException(SnmpStatusCode.SnmpGeneralError, "cannot resolve " & addr.Host & ": " & ex.Message, ex)
             End Try

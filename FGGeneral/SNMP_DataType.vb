@@ -30,4 +30,13 @@ Public Enum SNMP_DataType
     Counter64 = 7
     Gauge = 8
     IntegerG32 = 8
+    Counter32 = 6
+    Gauge32 = 8
+    OctetString = 2
+    ' The four numbers of an address as a 4-byte octet string (005's SET path).
+    NetAddress = 9
+    ObjectIdentifier = 10
+    NoSuchInstance = 11
+    NoSuchObject = 12
+    Unknown = 13
 End Enum

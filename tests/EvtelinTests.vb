@@ -146,6 +146,7 @@ Public Class EvtelinTests
 
     Public Sub New(fx As EvtelinFixture)
         Me.Fx = fx
+        initDebugEventlog()
         AgentPath = Path.Combine(fx.Dir, "agent-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(AgentPath)
         AgentConfiguration = New NetworkAgentConfigurationClass With {.ReconnectTime = 3600, .ConnectionTimeout = 60, .ManagementServer = "127.0.0.1", .AgentIP = "127.0.0.1", .NetworkAgentID = ""}

@@ -238,9 +238,13 @@ Public Class GartaDorSnmpTests
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "gartadorsnmp-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Agent As New CallBackEvtelinNetworkAgent
 
-    ''' <summary>v1 and v2c walks are also saved as files in the agent's folder: a scratch one.</summary>
+    ''' <summary>
+    ''' As the service starts: its debug event log set up, and its folder (v1 and v2c walks are also saved
+    ''' there as files) a scratch one.
+    ''' </summary>
     Public Sub New()
         Directory.CreateDirectory(Dir)
+        mddefaults.initDebugEventlog()
         Startup.AgentPath = Dir
     End Sub
 
@@ -274,7 +278,8 @@ Public Class GartaDorSnmpTests
         Assert.Equal("TimeTicks", gets(0).DataType)
 
         Dim subtrees As List(Of SNMP_Walk_Data) = Agent.NetworkAgentSNMPgetnextArray(Host, New List(Of SNMP_Data_Value) From {New SNMP_Data_Value With {.OID = "1.3.6.1.2.1.1.9.1.3"}, New SNMP_Data_Value With {.OID = "1.3.6.1.2.1.1.4"}}, c, 2000)
-        Assert.Equal(walk.Where(Function(w) w.OID.StartsWith("1.3.6.1.2.1.1.9.1.3.") OrElse w.OID.StartsWith("1.3.6.1.2.1.1.4.")).Select(Function(w) w.OID), subtrees.Select(Function(w) w.OID))
+        Dim expected = walk.Where(Function(w) w.OID.StartsWith("1.3.6.1.2.1.1.9.1.3.")).Concat(walk.Where(Function(w) w.OID.StartsWith("1.3.6.1.2.1.1.4.")))
+        Assert.Equal(expected.Select(Function(w) w.OID), subtrees.Select(Function(w) w.OID))
 
         Dim location As String = "rack " & version & " " & Guid.NewGuid().ToString("N").Substring(0, 8)
         Dim setResult As SNMP_Data = Agent.NetworkAgentSNMPset(Host, New List(Of SNMP_Data_Value) From {New SNMP_Data_Value("1.3.6.1.2.1.1.6.0", SNMP_DataType.String, location)}, c, 2000)

@@ -6,6 +6,9 @@
 '                                rowstatus <column oid>    SET 4/5 creates the row (reads 1/2), 6 deletes it
 '                                indexstring <column oid>  a created row gets this column = its index as a string
 '                                creatable <entry oid>     SETs may create cells under it (a rowstatus entry is too)
+'                                onactive <rowstatus column oid> <column oid> <type> <value>
+'                                                          a SET making a row active (1 or 4) then sets this column
+'                                                          of the row, as a device reports a job it has run
 ' Lines starting with # are comments. Start: snmpd.conf  pass_persist <subtree> /usr/bin/mono SnmpDevice.exe <data file>
 Imports System.IO
 Imports System.Linq
@@ -33,6 +36,7 @@ Public Module Program
     Private ReadOnly RowStatusColumns As New List(Of String)
     Private ReadOnly IndexStringColumns As New List(Of String)
     Private ReadOnly CreatableEntries As New List(Of String)
+    Private ReadOnly OnActive As New List(Of String())
 
     Public Function Main(args() As String) As Integer
         If args.Length < 1 Then
@@ -68,6 +72,8 @@ Public Module Program
                 CreatableEntries.Add(Norm(parts(1)).Substring(0, Norm(parts(1)).LastIndexOf("."c)))
             ElseIf parts(0) = "creatable" Then
                 CreatableEntries.Add(Norm(parts(1)))
+            ElseIf parts(0) = "onactive" Then
+                OnActive.Add(line.Split(New Char() {" "c, ChrW(9)}, 5, StringSplitOptions.RemoveEmptyEntries).Skip(1).ToArray())
             ElseIf parts(0) = "indexstring" Then
                 IndexStringColumns.Add(Norm(parts(1)))
             Else
@@ -128,6 +134,11 @@ Public Module Program
                 Case "5"
                     value = "2"
             End Select
+            If value = "1" OrElse value = "4" Then
+                For Each a As String() In OnActive.Where(Function(x) Norm(x(0)) = statusColumn)
+                    Values(Norm(a(1)) & "." & index) = New OidValue With {.Type = a(2).ToLowerInvariant(), .Value = a(3)}
+                Next
+            End If
             For Each ic As String In IndexStringColumns
                 If ic.StartsWith(entry & ".") AndAlso Not Values.ContainsKey(ic & "." & index) Then
                     Values(ic & "." & index) = New OidValue With {.Type = "string", .Value = IndexToText(index)}

@@ -14,7 +14,7 @@ Namespace Org.Snmp.Snmp_pp
 
         ''' <summary>"host", or "host/port" as ToString writes it.</summary>
         Public Sub New(host As String)
-            Me.New(If(host, "").Split("/"c)(0), If(If(host, "").Contains("/"), CInt(host.Split("/"c)(1)), 161))
+            Me.New(host, 161)
         End Sub
 
         ''' <summary>A port written in host ("host/port") wins over the port argument.</summary>

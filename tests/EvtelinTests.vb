@@ -146,7 +146,7 @@ Public Class EvtelinTests
 
     Public Sub New(fx As EvtelinFixture)
         Me.Fx = fx
-        initDebugEventlog()
+        mddefaults.initDebugEventlog()
         AgentPath = Path.Combine(fx.Dir, "agent-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(AgentPath)
         AgentConfiguration = New NetworkAgentConfigurationClass With {.ReconnectTime = 3600, .ConnectionTimeout = 60, .ManagementServer = "127.0.0.1", .AgentIP = "127.0.0.1", .NetworkAgentID = ""}
@@ -361,12 +361,16 @@ Public Class EvtelinTests
         Assert.Equal(contact, Fx.Snmp("snmpget", "1.3.6.1.2.1.1.4.0")(0))
     End Sub
 
+    ''' <summary>
+    ''' The payload has the asked size (32 bytes when 0); TTL is the one of the reply (Linux answers with 64).
+    ''' </summary>
     <Fact>
-    Public Sub PingWithOptionsSendsTheGivenSizeAndDefaultsTo32Bytes()
+    Public Sub PingWithOptionsSendsTheGivenSizeAndReportsTheReplysTtl()
         Dim agent As New CallBackEvtelinNetworkAgent
-        Dim sized As PingReplyStatus = agent.NetworkAgentPingWithOptions("127.0.0.1", 2000, 64, True, 1000)
+        Dim sized As PingReplyStatus = agent.NetworkAgentPingWithOptions("127.0.0.1", 2000, 5, True, 50)
         Assert.True(sized.Status)
-        Assert.Equal(1000, sized.Buffer.Length)
+        Assert.Equal(50, sized.Buffer.Length)
+        Assert.Equal(64, sized.TTL)
         Assert.Equal(32, agent.NetworkAgentPingWithOptions("127.0.0.1", 2000).Buffer.Length)
     End Sub
 

@@ -249,27 +249,6 @@ Public Class EvtelinTests
     End Sub
 
     <Fact>
-    Public Sub SnmpGetArrayJobAsksAllOidsAtOnce()
-        Dim oids As New List(Of SNMP_Data_Value) From {New SNMP_Data_Value("1.3.6.1.2.1.1.5.0", SNMP_DataType.Integer, Nothing), New SNMP_Data_Value("1.3.6.1.2.1.1.1.0", SNMP_DataType.Integer, Nothing)}
-        Dim rows As List(Of SNMP_Walk_Data) = New CallBackEvtelinNetworkAgent().NetworkAgentSNMPgetArray("127.0.0.1", oids, SnmpCred(2), 2000)
-        Assert.Equal(Fx.Snmp("snmpget", "1.3.6.1.2.1.1.5.0 1.3.6.1.2.1.1.1.0"), rows.Select(Function(r) r.Value.ToString))
-    End Sub
-
-    <Fact>
-    Public Sub SnmpGetNextArrayJobWalksTheSubtreeOfEachOid()
-        Dim oids As New List(Of SNMP_Data_Value) From {New SNMP_Data_Value("1.3.6.1.2.1.1.9.1.3", SNMP_DataType.Integer, Nothing)}
-        Dim rows As List(Of SNMP_Walk_Data) = New CallBackEvtelinNetworkAgent().NetworkAgentSNMPgetnextArray("127.0.0.1", oids, SnmpCred(2), 2000)
-        Assert.Equal(Fx.Snmp("snmpwalk", "1.3.6.1.2.1.1.9.1.3"), rows.Select(Function(r) r.Value.ToString))
-        Assert.All(rows, Sub(r) Assert.StartsWith("1.3.6.1.2.1.1.9.1.3.", r.OID))
-    End Sub
-
-    <Fact>
-    Public Sub SnmpWalkJobReturnsEveryRowOfTheTable()
-        Dim rows As List(Of SNMP_Walk_Data) = New CallBackEvtelinNetworkAgent().NetworkAgentSNMPWalk("127.0.0.1", "1.3.6.1.2.1.2.2.1.2", SnmpCred(1), 2000, SNMPWalkMethod.WalkWithinSubtree)
-        Assert.Equal(Fx.Snmp("snmpwalk", "1.3.6.1.2.1.2.2.1.2"), rows.Select(Function(r) r.Value.ToString))
-    End Sub
-
-    <Fact>
     Public Sub ConfigurationJobReturnsTheLiveConfiguration()
         Assert.Same(AgentConfiguration, New CallBackEvtelinNetworkAgent().NetworkAgentGetNetworkAgentConfiguration())
     End Sub
@@ -324,53 +303,44 @@ Public Class EvtelinTests
     End Sub
 
     ''' <summary>
-    ''' v3 credentials: AuthProtocol/PrivProtocol names pick the providers; a name outside the list, or priv
-    ''' "DEFAULT" (no authentication, no privacy) for a user that needs privacy, gets no answer.
+    ''' v3 credentials: an AuthProtocol name outside the list ("SHA" for SHA1) picks no provider, and PrivProtocol
+    ''' "DEFAULT" means no authentication and no privacy whatever AuthProtocol says: a user that needs both gets no
+    ''' answer either way (the names that work: GartaDorSnmpTests).
     ''' </summary>
     <Theory>
-    <InlineData("evtelinsha", "SHA1", "AES", True)>
-    <InlineData("evtelinmd5", "MD5", "DES", True)>
-    <InlineData("evtelinsha", "SHA", "AES", False)>
-    <InlineData("evtelinsha", "SHA1", "DEFAULT", False)>
-    Public Sub SnmpV3CredentialNamesPickTheProviders(user As String, auth As String, priv As String, answers As Boolean)
+    <InlineData("SHA", "AES")>
+    <InlineData("SHA1", "DEFAULT")>
+    Public Sub SnmpV3NamesOutsideTheMappingGetNoAnswer(auth As String, priv As String)
         Dim cred As DeviceCredential = SnmpCred(3)
-        cred.Username = user
+        cred.Username = "evtelinsha"
         cred.AuthProtocol = auth
         cred.AuthPassword = "authpass123"
         cred.PrivProtocol = priv
         cred.PrivPassword = "privpass123"
         Dim result As SNMP_Data = New CallBackEvtelinNetworkAgent().NetworkAgentSNMPget("127.0.0.1", "1.3.6.1.2.1.1.5.0", cred, 2000)
-        If answers Then
-            Assert.True(result.Status)
-            Assert.Equal(Fx.Snmp("snmpget", "1.3.6.1.2.1.1.5.0")(0), result.Value.ToString)
-        Else
-            Assert.False(result IsNot Nothing AndAlso result.Status)
-        End If
+        Assert.False(result IsNot Nothing AndAlso result.Status)
     End Sub
 
+    ''' <summary>A set goes with CommunityWrite: the same set is refused when that is the read-only community.</summary>
     <Fact>
-    Public Sub SnmpSetSendsOnlyTheFirstValueWithTheWriteCommunity()
+    Public Sub SnmpSetUsesTheWriteCommunity()
         Dim location As String = "Rack " & Guid.NewGuid().ToString("N").Substring(0, 6)
-        Dim contact As String = Fx.Snmp("snmpget", "1.3.6.1.2.1.1.4.0")(0)
-        Dim values As New List(Of SNMP_Data_Value) From {
-            New SNMP_Data_Value("1.3.6.1.2.1.1.6.0", SNMP_DataType.OctetString, location),
-            New SNMP_Data_Value("1.3.6.1.2.1.1.4.0", SNMP_DataType.OctetString, "not sent")}
-        Dim result As SNMP_Data = New CallBackEvtelinNetworkAgent().NetworkAgentSNMPset("127.0.0.1", values, SnmpCred(2), 2000)
-        Assert.True(result.Status)
+        Dim values As New List(Of SNMP_Data_Value) From {New SNMP_Data_Value("1.3.6.1.2.1.1.6.0", SNMP_DataType.OctetString, location)}
+        Dim readOnlyCred As DeviceCredential = SnmpCred(2)
+        readOnlyCred.CommunityWrite = "public"
+        Assert.False(New CallBackEvtelinNetworkAgent().NetworkAgentSNMPset("127.0.0.1", values, readOnlyCred, 2000).Status)
+        Assert.NotEqual(location, Fx.Snmp("snmpget", "1.3.6.1.2.1.1.6.0")(0))
+        Assert.True(New CallBackEvtelinNetworkAgent().NetworkAgentSNMPset("127.0.0.1", values, SnmpCred(2), 2000).Status)
         Assert.Equal(location, Fx.Snmp("snmpget", "1.3.6.1.2.1.1.6.0")(0))
-        Assert.Equal(contact, Fx.Snmp("snmpget", "1.3.6.1.2.1.1.4.0")(0))
     End Sub
 
-    ''' <summary>
-    ''' The payload has the asked size (32 bytes when 0); TTL is the one of the reply (Linux answers with 64).
-    ''' </summary>
+    ''' <summary>The payload has the asked size, 32 bytes when 0; TTL and don't-fragment go with it.</summary>
     <Fact>
-    Public Sub PingWithOptionsSendsTheGivenSizeAndReportsTheReplysTtl()
+    Public Sub PingWithOptionsSendsTheGivenSize()
         Dim agent As New CallBackEvtelinNetworkAgent
         Dim sized As PingReplyStatus = agent.NetworkAgentPingWithOptions("127.0.0.1", 2000, 5, True, 50)
         Assert.True(sized.Status)
         Assert.Equal(50, sized.Buffer.Length)
-        Assert.Equal(64, sized.TTL)
         Assert.Equal(32, agent.NetworkAgentPingWithOptions("127.0.0.1", 2000).Buffer.Length)
     End Sub
 

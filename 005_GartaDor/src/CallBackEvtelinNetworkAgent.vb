@@ -986,9 +986,9 @@ Public Class CallBackEvtelinNetworkAgent
                 Port = 161
             End If
             Console.WriteLine(DateTime.Now & " NetworkAgentSNMPSet_SNMPv2 " & IPAddress & " Timeout: " & Timeout & " " & SNMPValues.Item(0).Value.ToString)
-            ' Only the first entry in SNMPValues is set, and later entries are ignored. An empty
-            ' list throws at Item(0) and is reported through the Catch.
-            VarToGet.Add(ConvertSNMPValueDataToLextmVar(SNMPValues(0)))
+            ' Every entry in SNMPValues goes into the one Set request, in list order. An empty
+            ' list throws at Item(0) above and is reported through the Catch.
+            VarToGet.AddRange(SNMPValues.Select(Function(v) ConvertSNMPValueDataToLextmVar(v)))
             Endpoint = New Net.IPEndPoint(Net.IPAddress.Parse(IPAddress), Port)
             ' Sets use CommunityWrite, not CommunityRead. Messenger.Set throws on an error status
             ' or a timeout, so reaching the next line means the agent accepted the value.

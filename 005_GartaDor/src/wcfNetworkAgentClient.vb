@@ -18,7 +18,8 @@ Module wcfNetworkAgentClient
 
         Try
             If Not IsNothing(factory) Then
-                If factory.State = CommunicationState.Faulted Then
+                ' Mono's Close throws on a factory that is already closed (after NetworkAgentDisconnect).
+                If factory.State = CommunicationState.Faulted OrElse factory.State = CommunicationState.Closed Then
                     factory.Abort()
                 Else
                     factory.Close()

@@ -909,7 +909,7 @@ Module Cisco_Config_Management
         For Each d As DeviceSettings In devices
             Console.WriteLine("IP : " & d.IPAddress & " " & d.SNMP_SysObjectID)
             ' The prefix test also matches hosts whose last octet is 250 to 255, not only 25.
-            If d.IPAddress.StartsWith("10.1.101.25") Then
+            If d.IPAddress.StartsWith(My.Settings.ASABackupNetwork) Then
                 If Not String.IsNullOrEmpty(d.CredentialWeb_ID) Then
                     If IsNothing(d.CredentialWeb) = False Then
                         Console.WriteLine("Backup Configuration " & d.IPAddress)
@@ -968,7 +968,7 @@ Module Cisco_Config_Management
 
         For Each d As DeviceSettings In devices
             Console.WriteLine("IP : " & d.IPAddress & " " & d.SNMP_SysObjectID)
-            If d.IPAddress.StartsWith("10.1.101.") Then
+            If d.IPAddress.StartsWith(My.Settings.CiscoBackupNetwork) Then
                 If Not String.IsNullOrEmpty(d.CredentialSNMP_ID) Then
                     If IsNothing(d.CredentialSNMP) = False Then
                         Console.WriteLine("Backup Configuration " & d.IPAddress)
@@ -1078,7 +1078,7 @@ Module Cisco_Config_Management
             For Each d As DeviceSettings In devices
                 Console.WriteLine("IP : " & d.IPAddress & " " & d.SNMP_SysObjectID)
 
-                If d.IPAddress = "10.1.101.9" Then
+                If d.IPAddress = My.Settings.CiscoBackupDevice Then
                     If Not String.IsNullOrEmpty(d.CredentialSNMP_ID) Then
                         If IsNothing(d.CredentialSNMP) = False Then
                             Console.WriteLine("Backup Configuration " & d.IPAddress)
@@ -1296,7 +1296,7 @@ Module Cisco_Config_Management
             For Each d As DeviceSettings In devices
                 Console.WriteLine("IP : " & d.IPAddress & " " & d.SNMP_SysObjectID)
 
-                If d.IPAddress = "10.1.101.9" Then
+                If d.IPAddress = My.Settings.CiscoBackupDevice Then
                     If Not String.IsNullOrEmpty(d.CredentialSNMP_ID) Then
                         If IsNothing(d.CredentialSNMP) = False Then
                             Console.WriteLine("Backup Configuration " & d.IPAddress)

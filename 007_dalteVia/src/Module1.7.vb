@@ -62,6 +62,7 @@ Partial Module Module1
                             dRow.lldpRemManAddrIfSubtype = CInt(row.Value)
 
                             dRow.lldpRemLocalPortNum = CInt(OIDPart(1))
+                            dRow.lldpRemIndex = CInt(OIDPart(2))
 
                             ' The index after the column is
                             ' timeMark.localPortNum.remIndex.addrSubtype.addrLength.addressBytes,

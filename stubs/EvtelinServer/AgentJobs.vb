@@ -167,7 +167,10 @@ Public Module AgentJobs
         If TypeOf Value Is String OrElse t.IsPrimitive OrElse t.IsEnum OrElse TypeOf Value Is Date OrElse TypeOf Value Is Decimal Then
             Return Value.ToString
         End If
-        If TypeOf Value Is Byte() Then Return BitConverter.ToString(CType(Value, Byte()))
+        If TypeOf Value Is Byte() Then
+            Dim bytes As Byte() = CType(Value, Byte())
+            Return If(bytes.Length > 64, bytes.Length & " bytes", BitConverter.ToString(bytes))
+        End If
         Dim text As New Text.StringBuilder
         If TypeOf Value Is DataSet Then
             Dim ds As DataSet = CType(Value, DataSet)
@@ -188,11 +191,18 @@ Public Module AgentJobs
             Next
             Return text.ToString
         End If
+        ' Plain properties on the first line, lists after it, each on lines of its own.
         Dim parts As New List(Of String)
         For Each prop As PropertyInfo In t.GetProperties(BindingFlags.Public Or BindingFlags.Instance)
-            If prop.GetIndexParameters.Length = 0 Then parts.Add(prop.Name & "=" & Describe(prop.GetValue(Value), Indent & "  "))
+            If prop.GetIndexParameters.Length > 0 Then Continue For
+            Dim propText As String = Describe(prop.GetValue(Value), Indent & "  ")
+            If propText.Contains(vbLf) Then
+                text.Append(vbLf & Indent & prop.Name & "=" & propText)
+            Else
+                parts.Add(prop.Name & "=" & propText)
+            End If
         Next
-        Return String.Join(" ", parts)
+        Return String.Join(" ", parts) & text.ToString
     End Function
 
 End Module

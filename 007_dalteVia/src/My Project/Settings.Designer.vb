@@ -85,6 +85,33 @@ Namespace My
                 Return CType(Me("GeoDBServer"),String)
             End Get
         End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("10.1.101.9")>  _
+        Public ReadOnly Property CiscoBackupDevice() As String
+            Get
+                Return CType(Me("CiscoBackupDevice"),String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("10.1.101.")>  _
+        Public ReadOnly Property CiscoBackupNetwork() As String
+            Get
+                Return CType(Me("CiscoBackupNetwork"),String)
+            End Get
+        End Property
+
+        <Global.System.Configuration.ApplicationScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("10.1.101.25")>  _
+        Public ReadOnly Property ASABackupNetwork() As String
+            Get
+                Return CType(Me("ASABackupNetwork"),String)
+            End Get
+        End Property
     End Class
 End Namespace
 

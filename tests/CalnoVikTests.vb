@@ -32,8 +32,9 @@ Public Class CalnoVikSnmpdFixture
     End Sub
 End Class
 
+<Collection("redfish")>
 Public Class CalnoVikTests
-    Implements IClassFixture(Of RedfishBmcFixture), IClassFixture(Of CalnoVikSnmpdFixture), IDisposable
+    Implements IClassFixture(Of CalnoVikSnmpdFixture), IDisposable
 
     Private ReadOnly Bmc As RedfishBmcFixture
     Private ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "calnoviktests-" & Guid.NewGuid().ToString("N"))

@@ -87,14 +87,15 @@ Public Class DalteViaDevices
     End Function
 
     ''' <summary>Runs mono dalteVia.exe 127.0.0.3 with Input typed on stdin ("|" = Enter); stopped after Seconds.</summary>
-    Public Function Run(Input As String, Optional Seconds As Integer = 60) As String
-        Dim psi As New ProcessStartInfo("mono", "dalteVia.exe " & ServerAddress) With {.WorkingDirectory = ProgramDir, .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
+    Public Function Run(Input As String, Optional Seconds As Integer = 60, Optional Server As String = ServerAddress, Optional NetNs As String = Nothing) As String
+        Dim psi As New ProcessStartInfo(If(NetNs Is Nothing, "mono", "ip"), If(NetNs Is Nothing, "", "netns exec " & NetNs & " mono ") & "dalteVia.exe " & Server) With {.WorkingDirectory = ProgramDir, .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         Using p As Process = Process.Start(psi)
             Dim output = p.StandardOutput.ReadToEndAsync()
             p.StandardInput.Write(Input.Replace("|", vbLf))
             p.StandardInput.Close()
-            If Not p.WaitForExit(Seconds * 1000) Then p.Kill()
+            ' SIGTERM, so that Mono writes out what the endless jobs (15) printed
+            If Not p.WaitForExit(Seconds * 1000) Then Process.Start("kill", "-TERM " & p.Id).WaitForExit()
             p.WaitForExit()
             Return output.Result
         End Using
@@ -121,6 +122,32 @@ Public Class DalteViaDeviceTests
 
     Public Sub New(f As DalteViaDevices)
         D = f
+    End Sub
+
+    ' D2: network discovery
+
+    <Fact>
+    Public Sub Job1_ScansTheRangeThroughTheAgent()
+        Dim output As String = D.Run("1|1|127.0.0.10|127.0.0.14|n|y|y|n|n|")
+        Assert.Contains("Devices Found : 5", output)
+        Assert.Contains("NetworkAgent_SNMPGet " & DalteViaDevices.AgentID & " 127.0.0.11 1.3.6.1.2.1.1.2.0", D.ServerLog)
+    End Sub
+
+    <Fact>
+    Public Sub Discovery_PingAndSNMPSystemGroupOfEachAddress()
+        ' as option 1 sets the scan up, through the agent
+        Dim scanner As New dalteVia.netScannerClass
+        scanner.ScanSettings = New DiscoverySettings With {.NetworkAgentID = DalteViaDevices.AgentID, .SNMPTimeout = 10, .ICMPTimeout = 25,
+            .StartIP = mdSyslogFunctions.INET_ATON("127.0.0.11"), .EndIP = mdSyslogFunctions.INET_ATON("127.0.0.12"), .useIcmp = True, .useSNMP = True,
+            .Credentials = dalteVia.Module1.mgr.GetAllDeviceCredentials}
+        scanner.Scan()
+        Assert.Equal(2, scanner.DeviceCollection.DiscoveredDevices)
+        Dim sw As DiscoveredDevice = scanner.DeviceCollection.Single(Function(x) x.IPAddress = mdSyslogFunctions.INET_ATON("127.0.0.11"))
+        Assert.True(sw.SNMPSupport)
+        Assert.Equal("1.3.6.1.4.1.9.1.1208", sw.SNMP_OID)
+        Assert.Equal("core-switch", sw.SNMP_SystemName)
+        Assert.Equal("c-snmp-1", sw.CredentialSNMP_ID)
+        Assert.False(scanner.DeviceCollection.Single(Function(x) x.IPAddress = mdSyslogFunctions.INET_ATON("127.0.0.12")).SNMPSupport)
     End Sub
 
     ' D4: switch jobs through the agent
@@ -225,12 +252,46 @@ Public Class DalteViaDeviceTests
         Assert.Equal("FAILED", missing.StatusText)
     End Sub
 
+    <Fact>
+    Public Sub Job24_PathMTUStopsAtTheLinkMTU()
+        ' a network namespace whose loopback link has MTU 1480, with a server stand-in (and its agent) of its own
+        Dim ns As String = "dvmtu" & Process.GetCurrentProcess.Id
+        Process.Start("ip", "netns add " & ns).WaitForExit()
+        Process.Start("ip", "netns exec " & ns & " ip link set lo up mtu 1480").WaitForExit()
+        Dim psi As New ProcessStartInfo("ip", "netns exec " & ns & " mono EvtelinServer.exe") With {
+            .WorkingDirectory = Path.Combine(D.Root, "stubs", "EvtelinServer", "bin", "Debug", "net48"), .UseShellExecute = False, .RedirectStandardOutput = True}
+        psi.EnvironmentVariables("EVTELIN_AGENT") = Path.Combine(D.Root, "005_GartaDor", "src", "bin", "Debug", "net48", "GartaDor.exe")
+        Dim output As String
+        Try
+            Using server As Process = Process.Start(psi)
+                Thread.Sleep(4000)
+                output = D.Run("1|24|127.0.0.5|", Server:="127.0.0.1", NetNs:=ns)
+                server.Kill()
+            End Using
+        Finally
+            Process.Start("ip", "netns del " & ns).WaitForExit()
+        End Try
+        Assert.Contains("Max MTU = 1458 Success", output)
+        Assert.Contains("Max MTU = 1480 Success", output)
+        ' Mono's Ping throws "Message too long" where Windows reports PacketTooBig: the agent sends no buffer back
+        ' and the loop ends there without a line
+        Assert.DoesNotContain("Max MTU = 1481", output)
+    End Sub
+
     ' D4: VPN, MAC/ARP
 
     <Fact>
     Public Sub Job15_VPNMonitorPrintsIkeAndIPsecTunnels()
-        Dim output As String = D.Run("1|15|127.0.0.13|", Seconds:=20)
-        Assert.Contains("Ike Index 1 Status Up Peer : 127.0.0.51", output)
+        ' the peers' country comes from the geo stand-in (MongoDB wire protocol) on 127.0.0.1:27017
+        Dim psi As New ProcessStartInfo("mono", "MongoGeo.exe --address 127.0.0.1 --port 27017") With {
+            .WorkingDirectory = Path.Combine(D.Root, "stubs", "MongoGeo", "bin", "Debug", "net48"), .UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim output As String
+        Using geo As Process = Process.Start(psi)
+            Thread.Sleep(2000)
+            output = D.Run("1|15|127.0.0.13|", Seconds:=20)
+            geo.Kill()
+        End Using
+        Assert.Contains("Ike Index 1 Status Up Peer : 192.0.2.10 [Germany] Connection Time : 1d 0h 0m 0s", output)
         Assert.Contains("     Hash :  SHA Encryption : AES256 Auth : PreSharedKey", output)
         Assert.Contains("Index 2 InEncryption : 3DES Auth : PreSharedKey InOctets 52428800 OutOctets 10485760", output)
     End Sub
@@ -239,7 +300,7 @@ Public Class DalteViaDeviceTests
     Public Sub IPsecTables_AddressesFromRawOctetsAndColumnsJoinedOnTheTunnel()
         Dim ike As List(Of IPSEC_Tunnel) = dalteVia.SNMPModule.WalkToIPSEC_TunnelTable(dalteVia.Module1.mgr.NetworkAgent_SNMPWalk(DalteViaDevices.AgentID, "127.0.0.13", "1.3.6.1.4.1.9.9.171.1.2.3.1", Cred, 3000))
         Dim second As IPSEC_Tunnel = Assert.Single(ike.Where(Function(t) t.TunnelIndex = 2))
-        Assert.Equal("127.0.0.52", second.TunRemoteAddr)
+        Assert.Equal("198.51.100.20", second.TunRemoteAddr)
         Assert.Equal("127.0.0.13", second.TunLocalAddr)
         Assert.Equal(3, second.TunEncryptAlgo)
         Dim p2 As List(Of secTunnelEntryPhaseTwo) = dalteVia.SNMPModule.WalkToPhaseTwo_TunnelTable(dalteVia.Module1.mgr.NetworkAgent_SNMPWalk(DalteViaDevices.AgentID, "127.0.0.13", "1.3.6.1.4.1.9.9.171.1.3.2.1", Cred, 3000))
@@ -313,6 +374,40 @@ Public Class DalteViaDeviceTests
         Dim output As String = D.Run("1|38|127.0.0.34|")
         Assert.Contains("Port 1I Box 1 Bay 1  572325 WFK0XY12", output)
         Assert.Contains("PROC 1 DIMM 2 HPE 815100-B21 4CE0AB13 33554432 ", output)
+    End Sub
+
+    ' D4: LDAP
+
+    <Fact>
+    Public Sub Job39_LDAPQueriesReachTheDirectoryThroughTheAgent()
+        ' slapd with the small directory of tests/data/daltevia/slapd on 127.0.0.1:636 (both LDAP servers of the job)
+        Dim data As String = Path.Combine(D.Root, "tests", "data", "daltevia", "slapd")
+        Dim state As String = Path.Combine(Path.GetTempPath(), "slapd-dv-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(Path.Combine(state, "db"))
+        File.WriteAllText(Path.Combine(state, "slapd.conf"), File.ReadAllText(Path.Combine(data, "slapd.conf.in")).Replace("@DATA@", data).Replace("@STATE@", state))
+        Process.Start("slapadd", "-f " & Path.Combine(state, "slapd.conf") & " -l " & Path.Combine(data, "directory.ldif")).WaitForExit()
+        Dim psi As New ProcessStartInfo("slapd", "-f " & Path.Combine(state, "slapd.conf") & " -h ldap://127.0.0.1:636/ -d 256") With {.UseShellExecute = False, .RedirectStandardError = True}
+        Dim log As New Text.StringBuilder
+        Try
+            Using slapd As Process = Process.Start(psi)
+                AddHandler slapd.ErrorDataReceived, Sub(s, e)
+                                                        SyncLock log
+                                                            log.AppendLine(e.Data)
+                                                        End SyncLock
+                                                    End Sub
+                slapd.BeginErrorReadLine()
+                Thread.Sleep(1000)
+                D.Run("1|39|")
+                slapd.Kill()
+                slapd.WaitForExit()
+            End Using
+        Finally
+            Directory.Delete(state, True)
+        End Try
+        ' The job binds as corp\administrator, an Active Directory logon name that is no LDAP DN, so slapd refuses
+        ' the bind (and the job prints nothing by design).
+        Assert.Equal(2, log.ToString.Split({"do_bind: invalid dn (corp\administrator)"}, StringSplitOptions.None).Length - 1)
+        Assert.Contains("NetworkAgent_LdapQuery " & DalteViaDevices.AgentID & " 127.0.0.1 (samaccountname=administrator)", D.ServerLog)
     End Sub
 
     ' D4: NetScaler

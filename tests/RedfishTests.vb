@@ -97,8 +97,14 @@ Public Class RedfishBmcFixture
     End Sub
 End Class
 
+' One BMC stand-in and one trusted CA for every class that needs them: Mono keeps the first trust store it reads.
+<CollectionDefinition("redfish")>
+Public Class RedfishCollection
+    Implements ICollectionFixture(Of RedfishBmcFixture)
+End Class
+
+<Collection("redfish")>
 Public Class RedfishTests
-    Implements IClassFixture(Of RedfishBmcFixture)
 
     Private ReadOnly Bmc As RedfishBmcFixture
 

@@ -17,6 +17,7 @@ Public Class DalteViaDevices
     Public Const ServerAddress As String = "127.0.0.3"
     Public Const AgentID As String = "4f6b2c1e-3a1d-4c55-9b0e-7d2f5a8e1c01"
     Public ReadOnly Root As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", ".."))
+    Public ReadOnly ServerExe As String = Path.Combine(Root, "stubs", "EvtelinServer", "bin", "Debug", "net48", "EvtelinServer.exe")
     Public ReadOnly ProgramDir As String = Path.Combine(Path.GetTempPath(), "daltevia-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly StateDir As String = Path.Combine(Path.GetTempPath(), "snmpd-dv-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Snmpd As Process
@@ -34,16 +35,16 @@ Public Class DalteViaDevices
         Snmpd = Start(psi, "NET-SNMP version", New Text.StringBuilder)
 
         ' the server stand-in, with the agent from 005's build output
-        Dim serverDir As String = Path.Combine(Root, "stubs", "EvtelinServer", "bin", "Debug", "net48")
-        psi = New ProcessStartInfo("mono", "EvtelinServer.exe --address " & ServerAddress) With {
-            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .WorkingDirectory = serverDir}
+        ' (run in the temporary folder, where the agent leaves its walk files)
+        Directory.CreateDirectory(ProgramDir)
+        psi = New ProcessStartInfo("mono", ServerExe & " --address " & ServerAddress) With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True, .WorkingDirectory = ProgramDir}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         psi.EnvironmentVariables("EVTELIN_AGENT") = Path.Combine(Root, "005_GartaDor", "src", "bin", "Debug", "net48", "GartaDor.exe")
         Server = Start(psi, "EvtelinServer listening", ServerOut)
 
         ' dalteVia with the addresses of this machine
         Dim buildDir As String = Path.Combine(Root, "007_dalteVia", "src", "bin", "Debug", "net48")
-        Directory.CreateDirectory(ProgramDir)
         For Each f As String In Directory.GetFiles(buildDir)
             File.Copy(f, Path.Combine(ProgramDir, Path.GetFileName(f)))
         Next
@@ -79,10 +80,10 @@ Public Class DalteViaDevices
         Return p
     End Function
 
-    ''' <summary>What the server stand-in (and the agent in it) printed so far.</summary>
-    Public Function ServerLog() As String
+    ''' <summary>What the server stand-in (and the agent in it) printed, from character From on.</summary>
+    Public Function ServerLog(Optional From As Integer = 0) As String
         SyncLock ServerOut
-            Return ServerOut.ToString
+            Return ServerOut.ToString(From, ServerOut.Length - From)
         End SyncLock
     End Function
 
@@ -128,9 +129,10 @@ Public Class DalteViaDeviceTests
 
     <Fact>
     Public Sub Job1_ScansTheRangeThroughTheAgent()
+        Dim before As Integer = D.ServerLog.Length
         Dim output As String = D.Run("1|1|127.0.0.10|127.0.0.14|n|y|y|n|n|")
         Assert.Contains("Devices Found : 5", output)
-        Assert.Contains("NetworkAgent_SNMPGet " & DalteViaDevices.AgentID & " 127.0.0.11 1.3.6.1.2.1.1.2.0", D.ServerLog)
+        Assert.Contains("NetworkAgent_SNMPGet " & DalteViaDevices.AgentID & " 127.0.0.11 1.3.6.1.2.1.1.2.0", D.ServerLog(before))
     End Sub
 
     <Fact>
@@ -186,8 +188,9 @@ Public Class DalteViaDeviceTests
 
     <Fact>
     Public Sub Job23_InventoryGetsOfTheInventoryDevice()
+        Dim before As Integer = D.ServerLog.Length
         D.Run("1|23|")
-        Assert.Contains("NetworkAgent_SNMPGet " & DalteViaDevices.AgentID & " 127.0.0.11 1.3.6.1.2.1.47.1.1.1.1.11.22", D.ServerLog)
+        Assert.Contains("NetworkAgent_SNMPGet " & DalteViaDevices.AgentID & " 127.0.0.11 1.3.6.1.2.1.47.1.1.1.1.11.22", D.ServerLog(before))
     End Sub
 
     <Fact>
@@ -200,10 +203,11 @@ Public Class DalteViaDeviceTests
 
     <Fact>
     Public Sub Job30_31_WalksThroughTheServerAndTheDevicesAgent()
+        Dim before As Integer = D.ServerLog.Length
         D.Run("1|30|127.0.0.11|")
         D.Run("1|31|127.0.0.32|")
-        Assert.Contains("NetworkAgent_SNMPWalk " & DalteViaDevices.AgentID & " 127.0.0.11 1.3.6.1.2.1.31.1.1.1.15", D.ServerLog)
-        Assert.Contains("NetworkAgent_SNMPWalk " & DalteViaDevices.AgentID & " 127.0.0.32 1.3.6", D.ServerLog)
+        Assert.Contains("NetworkAgent_SNMPWalk " & DalteViaDevices.AgentID & " 127.0.0.11 1.3.6.1.2.1.31.1.1.1.15", D.ServerLog(before))
+        Assert.Contains("NetworkAgent_SNMPWalk " & DalteViaDevices.AgentID & " 127.0.0.32 1.3.6" & vbLf, D.ServerLog(before))
     End Sub
 
     ' D4: configuration backups
@@ -234,9 +238,10 @@ Public Class DalteViaDeviceTests
 
     <Fact>
     Public Sub Job8_14_CLICopyGoesToTheServersCLI()
+        Dim before As Integer = D.ServerLog.Length
         D.Run("1|8|")
         D.Run("1|14|")
-        Dim log As String = D.ServerLog
+        Dim log As String = D.ServerLog(before)
         Assert.Contains("getPIX_CLI 127.0.0.14:16161 copy+%2fnoconfirm+running-config+ftp", log)
         Assert.Contains("getPIX_CLI 127.0.0.13:8443 copy+%2fnoconfirm+running-config+ftp", log)
     End Sub
@@ -258,8 +263,8 @@ Public Class DalteViaDeviceTests
         Dim ns As String = "dvmtu" & Process.GetCurrentProcess.Id
         Process.Start("ip", "netns add " & ns).WaitForExit()
         Process.Start("ip", "netns exec " & ns & " ip link set lo up mtu 1480").WaitForExit()
-        Dim psi As New ProcessStartInfo("ip", "netns exec " & ns & " mono EvtelinServer.exe") With {
-            .WorkingDirectory = Path.Combine(D.Root, "stubs", "EvtelinServer", "bin", "Debug", "net48"), .UseShellExecute = False, .RedirectStandardOutput = True}
+        Dim psi As New ProcessStartInfo("ip", "netns exec " & ns & " mono " & D.ServerExe) With {
+            .WorkingDirectory = D.ProgramDir, .UseShellExecute = False, .RedirectStandardOutput = True}
         psi.EnvironmentVariables("EVTELIN_AGENT") = Path.Combine(D.Root, "005_GartaDor", "src", "bin", "Debug", "net48", "GartaDor.exe")
         Dim output As String
         Try
@@ -346,6 +351,17 @@ Public Class DalteViaDeviceTests
         Assert.Equal(1, man.lldpRemIndex)
         Assert.Equal("127.0.0.21", man.lldpRemManAddr)
         Assert.Equal("1.3.6.1.4.1.9.5.1", man.lldpRemManAddrOID)
+    End Sub
+
+    <Fact>
+    Public Sub CDPRows_ColumnsJoinOnTheDeviceIndex()
+        Dim cdp As List(Of SNMP_CiscoCDPCacheEntry) = dalteVia.Module1.NetworkAgent_getCiscoCDPCacheTable(DalteViaDevices.AgentID, "127.0.0.11", Cred, 3000)
+        Dim ap As SNMP_CiscoCDPCacheEntry = cdp.Single(Function(c) c.cdpCacheDeviceIndex = 2)
+        Assert.Equal(10102, ap.cdpCacheIfIndex)
+        Assert.Equal("127.0.0.22", ap.cdpCacheAddress)
+        Assert.Equal("ap-floor2", ap.cdpCacheDeviceId)
+        Assert.Equal("GigabitEthernet0", ap.cdpCacheDevicePort)
+        Assert.Equal("cisco AIR-AP2802I-E-K9", ap.cdpCachePlatform)
     End Sub
 
     ' D4: hardware health

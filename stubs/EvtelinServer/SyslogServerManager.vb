@@ -62,8 +62,9 @@ Public Class SyslogServerManager
                 Try
                     Dim asm As Reflection.Assembly = Reflection.Assembly.LoadFrom(AgentPath)
                     Agent = Activator.CreateInstance(asm.GetType("GartaDor.CallBackEvtelinNetworkAgent", True))
-                    ' What the agent's service start sets up for its jobs: its folder and its debug event log.
-                    asm.GetType("GartaDor.Startup", True).GetField("AgentPath").SetValue(Nothing, IO.Path.GetDirectoryName(AgentPath))
+                    ' What the agent's service start sets up for its jobs: its folder (here the folder this stand-in
+                    ' runs in, where the agent leaves its SNMPWalk_* files) and its debug event log.
+                    asm.GetType("GartaDor.Startup", True).GetField("AgentPath").SetValue(Nothing, Environment.CurrentDirectory)
                     asm.GetType("GartaDor.mddefaults", True).GetMethod("initDebugEventlog").Invoke(Nothing, Nothing)
                 Catch ex As Exception
                     Print("Cannot load the agent from " & AgentPath & ": " & ex.Message)

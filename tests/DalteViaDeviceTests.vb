@@ -433,7 +433,7 @@ Public Class DalteViaDeviceTests
     <InlineData("41", "svc-web01" & vbTab & "3" & vbTab & "2" & vbTab & "12" & vbTab & "svc-web01" & vbTab & "80")>
     <InlineData("42", "sg-app?127.0.0.43?8443" & vbTab & "7" & vbTab & "21" & vbTab & "sg-app" & vbTab & "127.0.0.43" & vbTab & "8443")>
     <InlineData("43", "vs-web" & vbTab & "1500" & vbTab & "40" & vbTab & "1" & vbTab & "svc-web01" & vbTab & "svc-web01")>
-    <InlineData("44", "vs-web" & vbTab & "300" & vbTab & "0" & vbTab & "1" & vbTab & "svc-web02" & vbTab & "svc-web02")>
+    <InlineData("44", "vs-web" & vbTab & "127.0.0.40" & vbTab & "443" & vbTab & "7" & vbTab & "12" & vbTab & "1800")>
     Public Sub Job40_44_NetScalerTables(Choice As String, Line As String)
         Dim output As String = D.Run("1|" & Choice & "|127.0.0.31|")
         Assert.Contains(Line, output)

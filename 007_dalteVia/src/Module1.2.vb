@@ -1205,26 +1205,21 @@ Partial Module Module1
                         If IsNothing(deviceSettings) = False Then
 
                             If IsNothing(deviceSettings.CredentialSNMP) = False Then
-                                Dim vserverList As List(Of FGGeneral.Citrix_vServerService) = Citrix_Netscaler.getSNMP_Citrix_Netscaler_vServerService_NetworkAgent(NetworkAgentID, deviceSettings.IPAddress, deviceSettings.CredentialSNMP)
+                                Dim vserverList As List(Of FGGeneral.Citrix_vServer) = Citrix_Netscaler.getSNMP_Citrix_Netscaler_vServer_NetworkAgent(NetworkAgentID, deviceSettings.IPAddress, deviceSettings.CredentialSNMP)
 
-                                vserverList = vserverList.OrderByDescending(Function(g) g.ServiceHits).ToList
+                                vserverList = vserverList.OrderByDescending(Function(g) g.TotalRequests).ToList
 
-                                Dim longesttext As Integer = Citrix_Netscaler.getLongestTextLengthLength(vserverList.Select(Function(s) s.FullName).ToList)
-
-                                Dim longestservice As Integer = Citrix_Netscaler.getLongestTextLengthLength(vserverList.Select(Function(s) s.ServiceName).ToList)
-
-                                Dim longestfullname As Integer = Citrix_Netscaler.getLongestTextLengthLength(vserverList.Select(Function(s) s.ServiceFullName).ToList)
+                                Dim longesttext As Integer = Citrix_Netscaler.getLongestTextLengthLength(vserverList.Select(Function(s) s.Name).ToList)
 
                                 Console.WriteLine("")
-                                Console.WriteLine("vServerService List count " + vserverList.Count.ToString)
+                                Console.WriteLine("vServer List count " + vserverList.Count.ToString)
                                 Console.WriteLine("")
 
-                                For Each s As FGGeneral.Citrix_vServerService In vserverList
+                                For Each s As FGGeneral.Citrix_vServer In vserverList
 
-                                    Console.Write(Citrix_Netscaler.getStringByLength(s.FullName, longesttext))
-                                    Console.Write(Chr(9) + s.ServiceHits.ToString + Chr(9) + s.PersistentHits.ToString + Chr(9) + s.Weight.ToString)
-                                    Console.Write(Chr(9) + Citrix_Netscaler.getStringByLength(s.ServiceFullName, longestfullname))
-                                    Console.WriteLine(Chr(9) + Citrix_Netscaler.getStringByLength(s.ServiceName, longestservice))
+                                    Console.Write(Citrix_Netscaler.getStringByLength(s.Name, longesttext))
+                                    Console.Write(Chr(9) + s.IPAddress + Chr(9) + s.Port.ToString + Chr(9) + s.State.ToString)
+                                    Console.WriteLine(Chr(9) + s.CurClntConnections.ToString + Chr(9) + s.TotalRequests.ToString)
 
 
                                 Next

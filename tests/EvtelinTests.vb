@@ -177,6 +177,7 @@ Public Class EvtelinTests
             Assert.Contains("<NetworkAgentID>" & id & "</NetworkAgentID>", File.ReadAllText(Path.Combine(AgentPath, "networkagent.conf")))
             StartReconnect(Nothing)     ' closes the registration session
             Assert.False(AgentConnected)
+            Threading.Thread.Sleep(2000)    ' as the service's reconnect timer, which ticks 10 s later
             StartReconnect(Nothing)     ' logs on with the new ID
             Assert.Contains("Logon " & id, server.WaitFor("Logon "))
             Assert.True(AgentConnected)

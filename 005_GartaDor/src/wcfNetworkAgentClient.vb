@@ -43,9 +43,9 @@ Module wcfNetworkAgentClient
 
             ' Mono has no reliable sessions: ReliableSession is Nothing there.
             If Not IsNothing(newBinding.ReliableSession) Then
-            newBinding.ReliableSession.Enabled = True
-            newBinding.ReliableSession.Ordered = True
-            newBinding.ReliableSession.InactivityTimeout = New TimeSpan(0, 10, 0)
+                newBinding.ReliableSession.Enabled = True
+                newBinding.ReliableSession.Ordered = True
+                newBinding.ReliableSession.InactivityTimeout = New TimeSpan(0, 10, 0)
             End If
             newBinding.MaxBufferPoolSize = 2147483647
             newBinding.MaxReceivedMessageSize = 2147483647

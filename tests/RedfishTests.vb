@@ -241,7 +241,8 @@ Public Class RedfishTests
         Dim rf As New RedfishApiClass(Bmc.UntrustedHost, "admin", "redfish", RedfishApiClass.HTTPProtocol.https)
         Dim res = rf.redfishDiscoverServiceRoot()
         Assert.False(res.Status)
-        Assert.Contains("ssl", res.StatusText.ToLower())
+        ' Mono's TLS reports the refused certificate either itself or as the server's side of the aborted handshake.
+        Assert.Matches("CERTIFICATE_VERIFY_FAILED|Authentication failed", res.StatusText)
     End Sub
 
     <Fact>

@@ -33,7 +33,7 @@ Public Class LanroZoTests
         End Using
     End Function
 
-    ' ---- issue 2: system group, versions, walk, set, timeout ----
+    ' ---- system group, versions, walk, set, timeout ----
 
     <Fact>
     Public Sub SystemGroupGetsReturnTheAgentsValues()
@@ -92,7 +92,7 @@ Public Class LanroZoTests
         Assert.False(Info.SNMPSet(Agent, "public", 2, "1.3.6.1.2.1.1.6.0", "x", SNMP_DataType.String).Status)
     End Sub
 
-    ' ---- issue 4: L4 - L11 ----
+    ' ---- interfaces, counters, CPU and memory, Cisco tables, discovery, writes, v3, OID names ----
 
     <Fact>
     Public Sub L4_InterfaceInventory()

@@ -278,9 +278,8 @@ Public Class DalteViaDeviceTests
         End Try
         Assert.Contains("Max MTU = 1458 Success", output)
         Assert.Contains("Max MTU = 1480 Success", output)
-        ' Mono's Ping throws "Message too long" where Windows reports PacketTooBig: the agent sends no buffer back
-        ' and the loop ends there without a line
-        Assert.DoesNotContain("Max MTU = 1481", output)
+        Assert.Contains("Max MTU = 1481 PacketTooBig", output)
+        Assert.DoesNotContain("Max MTU = 1482", output)
     End Sub
 
     ' D4: VPN, MAC/ARP

@@ -45,6 +45,12 @@ Module NetworkFunctions
             If Not IsNothing(pingResults.Address) Then thisStatus.IPAddress = pingResults.Address.ToString
             If Not IsNothing(pingResults.Options) Then thisStatus.TTL = pingResults.Options.Ttl
             Return thisStatus
+        Catch ex As Net.Sockets.SocketException When ex.SocketErrorCode = Net.Sockets.SocketError.MessageSize
+            ' Mono throws here where Windows answers PacketTooBig for a don't-fragment packet above the path MTU.
+            thisStatus.Status = False
+            thisStatus.StatusText = IPStatus.PacketTooBig.ToString
+            thisStatus.Buffer = New Byte() {}
+            Return thisStatus
         Catch ex As Exception
             thisStatus.Status = False
             thisStatus.StatusText = ex.Message

@@ -255,96 +255,62 @@ Namespace Lextm.SharpSnmpLib
         End Operator
     End Class
 
-    Public NotInheritable Class Counter32
+    ''' <summary>The unsigned types (Counter32, Gauge32, Counter64, TimeTicks): one value, encoded under the type's BER tag.</summary>
+    Public MustInherit Class UnsignedData
         Implements ISnmpData
-        Private ReadOnly _value As UInteger
+        Protected ReadOnly _value As ULong
+        Private ReadOnly _type As SnmpType
 
-        Public Sub New(value As UInteger)
+        Protected Sub New(type As SnmpType, value As ULong)
+            _type = type
             _value = value
         End Sub
 
         Public ReadOnly Property TypeCode As SnmpType Implements ISnmpData.TypeCode
             Get
-                Return SnmpType.Counter32
+                Return _type
             End Get
         End Property
 
         Public Function ToBytes() As Byte() Implements ISnmpData.ToBytes
-            Return Ber.Tlv(BerTag.Counter32, Ber.UnsignedContent(_value))
+            Return Ber.Tlv(CByte(_type), Ber.UnsignedContent(_value))
         End Function
 
         Public Overrides Function ToString() As String
             Return _value.ToString(CultureInfo.InvariantCulture)
         End Function
+    End Class
+
+    Public NotInheritable Class Counter32
+        Inherits UnsignedData
+        Public Sub New(value As UInteger)
+            MyBase.New(SnmpType.Counter32, value)
+        End Sub
     End Class
 
     Public NotInheritable Class Gauge32
-        Implements ISnmpData
-        Private ReadOnly _value As UInteger
-
+        Inherits UnsignedData
         Public Sub New(value As UInteger)
-            _value = value
+            MyBase.New(SnmpType.Gauge32, value)
         End Sub
-
-        Public ReadOnly Property TypeCode As SnmpType Implements ISnmpData.TypeCode
-            Get
-                Return SnmpType.Gauge32
-            End Get
-        End Property
-
-        Public Function ToBytes() As Byte() Implements ISnmpData.ToBytes
-            Return Ber.Tlv(BerTag.Gauge32, Ber.UnsignedContent(_value))
-        End Function
-
-        Public Overrides Function ToString() As String
-            Return _value.ToString(CultureInfo.InvariantCulture)
-        End Function
     End Class
 
     Public NotInheritable Class Counter64
-        Implements ISnmpData
-        Private ReadOnly _value As ULong
-
+        Inherits UnsignedData
         Public Sub New(value As ULong)
-            _value = value
+            MyBase.New(SnmpType.Counter64, value)
         End Sub
-
-        Public ReadOnly Property TypeCode As SnmpType Implements ISnmpData.TypeCode
-            Get
-                Return SnmpType.Counter64
-            End Get
-        End Property
-
-        Public Function ToBytes() As Byte() Implements ISnmpData.ToBytes
-            Return Ber.Tlv(BerTag.Counter64, Ber.UnsignedContent(_value))
-        End Function
-
-        Public Overrides Function ToString() As String
-            Return _value.ToString(CultureInfo.InvariantCulture)
-        End Function
     End Class
 
     ''' <summary>Hundredths of a second.</summary>
     Public NotInheritable Class TimeTicks
-        Implements ISnmpData
-        Private ReadOnly _value As UInteger
-
+        Inherits UnsignedData
         Public Sub New(value As UInteger)
-            _value = value
+            MyBase.New(SnmpType.TimeTicks, value)
         End Sub
 
         Public Function ToUInt32() As UInteger
-            Return _value
-        End Function
-
-        Public ReadOnly Property TypeCode As SnmpType Implements ISnmpData.TypeCode
-            Get
-                Return SnmpType.TimeTicks
-            End Get
-        End Property
-
-        Public Function ToBytes() As Byte() Implements ISnmpData.ToBytes
-            Return Ber.Tlv(BerTag.TimeTicks, Ber.UnsignedContent(_value))
+            Return CUInt(_value)
         End Function
 
         Public Overrides Function ToString() As String

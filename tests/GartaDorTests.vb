@@ -183,6 +183,7 @@ Public Class GartaDorTests
         Dim received As New Concurrent.BlockingCollection(Of SyslogPacket)
         Dim server As New AsyncServer("127.0.0.1", port)
         AddHandler server.SyslogReceived, Sub(s) received.Add(s)
+        Startup.AllowedIP = New List(Of IPAddress) From {IPAddress.Any}
         Assert.True(server.Start())
         Try
             Dim before As Date = Date.Now
@@ -218,6 +219,38 @@ Public Class GartaDorTests
             SendSyslog(port, "<14>again")
             Assert.True(received.TryTake(p1, 5000))
             Assert.Equal("again", p1.ToString)
+        Finally
+            server.StopSyslogServer()
+        End Try
+    End Sub
+
+    ''' <summary>AllowedIP as the agent fills it from networkagent.conf: a listed sender, another one, then 0.0.0.0 (any).</summary>
+    <Fact>
+    Public Sub OnlySendersThatAllowedIPHoldsAreHandedOn()
+        Dim port As Integer = FreeUdpPort()
+        Dim received As New Concurrent.BlockingCollection(Of SyslogPacket)
+        Dim server As New AsyncServer("0.0.0.0", port)
+        AddHandler server.SyslogReceived, Sub(s) received.Add(s)
+        Dim sendFrom = Sub(source As String, text As String)
+                           Using u As New UdpClient(New IPEndPoint(IPAddress.Parse(source), 0))
+                               Dim data As Byte() = Encoding.UTF8.GetBytes(text)
+                               u.Send(data, data.Length, New IPEndPoint(IPAddress.Loopback, port))
+                           End Using
+                       End Sub
+        Dim p As SyslogPacket = Nothing
+        Startup.AllowedIP = New List(Of IPAddress) From {IPAddress.Parse("127.0.0.62")}
+        Assert.True(server.Start())
+        Try
+            sendFrom("127.0.0.63", "not allowed")
+            sendFrom("127.0.0.62", "allowed")
+            Assert.True(received.TryTake(p, 5000))
+            Assert.Equal("127.0.0.62 allowed", p.IPAddress & " " & p.ToString)
+            Assert.False(received.TryTake(p, 500))
+
+            Startup.AllowedIP.Add(IPAddress.Any)
+            sendFrom("127.0.0.63", "any")
+            Assert.True(received.TryTake(p, 5000))
+            Assert.Equal("127.0.0.63 any", p.IPAddress & " " & p.ToString)
         Finally
             server.StopSyslogServer()
         End Try
@@ -298,6 +331,16 @@ Public Class GartaDorSnmpTests
         Dim sysName As SNMP_Data = Agent.NetworkAgentSNMPget(Host, "1.3.6.1.2.1.1.5.0", Cred(3, user, auth, priv), 2000)
         Assert.True(sysName.Status, sysName.StatusText)
         Assert.Equal(Dns.GetHostName(), sysName.Value)
+    End Sub
+
+    <Fact>
+    Public Sub V3SetSendsEveryValueOfItsList()
+        Dim c As DeviceCredential = Cred(3)
+        Dim tag As String = Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim setResult As SNMP_Data = Agent.NetworkAgentSNMPset(Host, New List(Of SNMP_Data_Value) From {
+            New SNMP_Data_Value("1.3.6.1.2.1.1.6.0", SNMP_DataType.String, "room " & tag), New SNMP_Data_Value("1.3.6.1.2.1.1.4.0", SNMP_DataType.String, "ops " & tag)}, c, 2000)
+        Assert.True(setResult.Status, setResult.StatusText)
+        Assert.Equal({"room " & tag, "ops " & tag}, {"1.3.6.1.2.1.1.6.0", "1.3.6.1.2.1.1.4.0"}.Select(Function(o) Agent.NetworkAgentSNMPget(Host, o, c, 2000).Value))
     End Sub
 
     <Fact>

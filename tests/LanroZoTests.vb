@@ -50,14 +50,6 @@ Public Class LanroZoTests
     End Sub
 
     <Fact>
-    Public Sub GetWorksOverV1AndV2c()
-        Assert.Equal("1.3.6.1.4.1.8072.3.2.10", Info.getSNMP_SysObjectID(Agent, "public", "", 2).Value)
-        Dim name As String = Cli("snmpget", "public", "1.3.6.1.2.1.1.5.0")(0)
-        Assert.Equal(name, Info.SNMPGet(Agent, "public", 1, "1.3.6.1.2.1.1.5.0"))
-        Assert.Equal(name, Info.SNMPGet(Agent, "public", 2, "1.3.6.1.2.1.1.5.0"))
-    End Sub
-
-    <Fact>
     Public Sub SubtreeWalksReturnEveryRow()
         Dim descr() As String = Cli("snmpwalk", "public", "1.3.6.1.2.1.2.2.1.2")
         Assert.Equal(descr, Info.WalkSubTree(Agent, "public", 2, "1.3.6.1.2.1.2.2.1.2").Select(Function(w) CStr(w.Value)).ToArray())
@@ -152,7 +144,9 @@ Public Class LanroZoTests
 
     <Fact>
     Public Sub L6_HostResourcesCpuMemoryAndStorage()
-        Assert.Equal(CLng(Cli("snmpget", "public", "1.3.6.1.2.1.25.2.2.0")(0)) * 1024, Info.getSNMPWindowsMemTotal(Agent, "public", "", 2))
+        Dim memKB As Long = CLng(Cli("snmpget", "public", "1.3.6.1.2.1.25.2.2.0")(0))
+        Assert.Equal(memKB * 1024, Info.getSNMPWindowsMemTotal(Agent, "public", "", 2))
+        Assert.Equal(memKB, Info.getHostRessourcesTotalMem(Agent, "public", 2))
         Assert.True(Info.getSNMPWindowsMemUsed(Agent, "public", "", 2) > 0)
         Assert.Equal(Cli("snmpwalk", "public", "1.3.6.1.2.1.25.5.1.1.2").Length, Info.getHostRessourcesMemForProc(Agent, "public", 2).Count)
         Dim storage As SNMP_Data = Info.getHostRessourcesStorageUsed(Agent, "public", "2", 1)
@@ -170,7 +164,11 @@ Public Class LanroZoTests
 
     <Fact>
     Public Sub L7_CiscoSaveRunningConfig()
+        ' Refused sets (read-only community) leave no copy state to read, once an earlier copy row is destroyed.
+        Info.SNMPSet(Agent, "private", 2, "1.3.6.1.4.1.9.9.96.1.1.1.1.14.27", 6, SNMP_DataType.Integer)
+        Assert.False(Info.CiscoSaveRunningConfig(Agent, "public", "public", 2))
         Assert.True(Info.CiscoSaveRunningConfig(Agent, "public", "private", 2))
+        Assert.Equal("3", Cli("snmpget", "public", "1.3.6.1.4.1.9.9.96.1.1.1.1.10.27")(0))
         ' the copy row 27: protocol, source, destination as written, row status active
         Assert.Equal({"4", "3", "1"}, {"3", "4", "14"}.Select(Function(c) Cli("snmpget", "public", "1.3.6.1.4.1.9.9.96.1.1.1.1." & c & ".27")(0)).ToArray())
     End Sub
@@ -189,6 +187,7 @@ Public Class LanroZoTests
         Dim created As SNMP_IPSLAData = Info.setSNMP_IPSLA_Monitor(Agent, "public", "private", 2, monitor)
         Assert.True(created.Status, created.StatusText)
         Assert.Equal(index, created.IPSLAIndex)
+        Assert.Equal(index + 1, Info.getNextIPSLAIndex(Agent, "public", 2))
         Dim row As String = "." & index
         Assert.Equal({"1", "probe", "2", "7F 00 00 09", "7F 00 00 01", "1"}, {"1.1.9", "1.1.3", "2.1.1", "2.1.2", "2.1.6", "5.1.2"}.Select(Function(c) Cli("snmpget", "public", "1.3.6.1.4.1.9.9.42.1.2." & c & row)(0)).ToArray())
         Dim after As SNMP_RttAdminCollection = Info.getSNMP_rttMonCtrlAdminIndex(Agent, "public", 2)

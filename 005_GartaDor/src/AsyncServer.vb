@@ -6,7 +6,8 @@ Imports FGGeneral
 
 ''' <summary>
 ''' UDP syslog receiver on one address and port ("Any" for all addresses). Each datagram becomes a
-''' SyslogPacket, raised through SyslogReceived on the socket's I/O thread, one at a time.
+''' SyslogPacket, raised through SyslogReceived on the socket's I/O thread, one at a time, when
+''' Startup.AllowedIP holds its sender or IPAddress.Any.
 ''' </summary>
 Public Class AsyncServer
     Private mUdpClient As UdpClient
@@ -97,7 +98,7 @@ Public Class AsyncServer
             RaiseEvent AsyncServerError("ReceiveCallback", ex.Message)
         End Try
         Try
-            If Not IsNothing(Data) AndAlso Data.Length > 0 Then
+            If Not IsNothing(Data) AndAlso Data.Length > 0 AndAlso (AllowedIP.Contains(IPAddress.Any) OrElse AllowedIP.Contains(Sender.Address)) Then
                 RaiseEvent SyslogReceived(ParseSyslogPacket(Sender.Address.ToString, Data, Date.Now))
             End If
         Catch ex As Exception

@@ -1095,9 +1095,9 @@ Public Class CallBackEvtelinNetworkAgent
             Else
                 Port = Cred.Port
             End If
-            ' As in the v2 set, only SNMPValues(0) is sent, and an empty list throws into the
-            ' Catch.
-            VarToSet.Add(ConvertSNMPValueDataToLextmVar(SNMPValues(0)))
+            ' As in the v2 set, every entry in SNMPValues goes into the one Set request, in list
+            ' order. An empty list throws at Item(0) above and is reported through the Catch.
+            VarToSet.AddRange(SNMPValues.Select(Function(v) ConvertSNMPValueDataToLextmVar(v)))
             endpoint = New Net.IPEndPoint(Net.IPAddress.Parse(IPAddress), Port)
             'Security parameters discovery
             reportMsg = Lextm.SharpSnmpLib.Messaging.Messenger.GetNextDiscovery(Lextm.SharpSnmpLib.SnmpType.GetRequestPdu).GetResponse(Timeout, endpoint)
@@ -1138,8 +1138,8 @@ Public Class CallBackEvtelinNetworkAgent
                 Return RetVal
             End If
 
-            If response.Pdu.Variables.Count = 1 Then
-                ' A successful set echoes the written variable, which is returned with Status
+            If response.Pdu.Variables.Count = VarToSet.Count Then
+                ' A successful set echoes the written variables; the first is returned with Status
                 ' True.
                 RetVal = ConvertLextmVarToSNMPData(response.Pdu.Variables(0))
 

@@ -316,8 +316,8 @@ Partial Public Class SNMP_Info
     End Function
     Public Function getHostRessourcesTotalMem(ipAddress As String, Community As String, Version As Integer) As Long
         Try
-
-
+            ' hrMemorySize in kilobytes, as the agent reports it. No answer ("") falls into the Catch.
+            Return CLng(SNMPGet(ipAddress, Community, Version, "1.3.6.1.2.1.25.2.2.0"))
         Catch ex As Exception
             Return Nothing
         End Try

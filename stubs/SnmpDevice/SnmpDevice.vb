@@ -6,6 +6,8 @@
 '                                rowstatus <column oid>    SET 4/5 creates the row (reads 1/2), 6 deletes it
 '                                indexstring <column oid>  a created row gets this column = its index as a string
 '                                creatable <entry oid>     SETs may create cells under it (a rowstatus entry is too)
+'                                default <column oid> <type> [<value>]
+'                                                          a created row gets this column while it has none
 '                                onactive <rowstatus column oid> <column oid> <type> <value>
 '                                                          a SET making a row active (1 or 4) then sets this column
 '                                                          of the row, as a device reports a job it has run
@@ -37,6 +39,7 @@ Public Module Program
     Private ReadOnly IndexStringColumns As New List(Of String)
     Private ReadOnly CreatableEntries As New List(Of String)
     Private ReadOnly OnActive As New List(Of String())
+    Private ReadOnly Defaults As New List(Of String())
 
     Public Function Main(args() As String) As Integer
         If args.Length < 1 Then
@@ -74,6 +77,8 @@ Public Module Program
                 CreatableEntries.Add(Norm(parts(1)))
             ElseIf parts(0) = "onactive" Then
                 OnActive.Add(line.Split(New Char() {" "c, ChrW(9)}, 5, StringSplitOptions.RemoveEmptyEntries).Skip(1).ToArray())
+            ElseIf parts(0) = "default" Then
+                Defaults.Add(line.Split(New Char() {" "c, ChrW(9)}, 4, StringSplitOptions.RemoveEmptyEntries).Skip(1).ToArray())
             ElseIf parts(0) = "indexstring" Then
                 IndexStringColumns.Add(Norm(parts(1)))
             Else
@@ -143,6 +148,9 @@ Public Module Program
                 If ic.StartsWith(entry & ".") AndAlso Not Values.ContainsKey(ic & "." & index) Then
                     Values(ic & "." & index) = New OidValue With {.Type = "string", .Value = IndexToText(index)}
                 End If
+            Next
+            For Each d As String() In Defaults.Where(Function(x) Norm(x(0)).StartsWith(entry & ".") AndAlso Not Values.ContainsKey(Norm(x(0)) & "." & index))
+                Values(Norm(d(0)) & "." & index) = New OidValue With {.Type = d(1).ToLowerInvariant(), .Value = If(d.Length > 2, d(2), "")}
             Next
         End If
         Values(oid) = New OidValue With {.Type = type, .Value = value}

@@ -11,6 +11,14 @@ Public Class Asset_HW_Memory
     Public Property SerialNumber As String
     Public Property Size As Long
     Public Property Speed As Integer
-    Public Property Status As Integer
+    ''' <summary>The controller's status, a number (Dell, HPE) or a text (IBM); StatusString is the same value.</summary>
+    Public Property Status As String
     Public Property StatusString As String
+        Get
+            Return Status
+        End Get
+        Set(value As String)
+            Status = value
+        End Set
+    End Property
 End Class

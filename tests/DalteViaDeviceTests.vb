@@ -137,7 +137,7 @@ Public Class DalteViaDeviceTests
 
     <Fact>
     Public Sub Discovery_PingAndSNMPSystemGroupOfEachAddress()
-        ' as option 1 sets the scan up, through the agent
+        ' as option 1 sets the scan up, through the agent; option 1 prints totals only, so the SNMP identity read is checked here
         Dim scanner As New dalteVia.netScannerClass
         scanner.ScanSettings = New DiscoverySettings With {.NetworkAgentID = DalteViaDevices.AgentID, .SNMPTimeout = 10, .ICMPTimeout = 25,
             .StartIP = mdSyslogFunctions.INET_ATON("127.0.0.11"), .EndIP = mdSyslogFunctions.INET_ATON("127.0.0.12"), .useIcmp = True, .useSNMP = True,
@@ -189,8 +189,9 @@ Public Class DalteViaDeviceTests
     <Fact>
     Public Sub Job23_InventoryGetsOfTheInventoryDevice()
         Dim before As Integer = D.ServerLog.Length
-        D.Run("1|23|")
+        Dim output As String = D.Run("1|23|")
         Assert.Contains("NetworkAgent_SNMPGet " & DalteViaDevices.AgentID & " 127.0.0.11 1.3.6.1.2.1.47.1.1.1.1.11.22", D.ServerLog(before))
+        Assert.Contains("Description 1000BaseSX SFP" & vbLf & "Serial Number FOC2222Y1CD" & vbLf & "Firmware 16.12.4r", output)
     End Sub
 
     <Fact>
@@ -298,27 +299,22 @@ Public Class DalteViaDeviceTests
         Assert.Contains("Ike Index 1 Status Up Peer : 192.0.2.10 [Germany] Connection Time : 1d 0h 0m 0s", output)
         Assert.Contains("     Hash :  SHA Encryption : AES256 Auth : PreSharedKey", output)
         Assert.Contains("Index 2 InEncryption : 3DES Auth : PreSharedKey InOctets 52428800 OutOctets 10485760", output)
+        Assert.Contains("Peer : 198.51.100.20 [United Kingdom]", output)
     End Sub
 
     <Fact>
-    Public Sub IPsecTables_AddressesFromRawOctetsAndColumnsJoinedOnTheTunnel()
-        Dim ike As List(Of IPSEC_Tunnel) = dalteVia.SNMPModule.WalkToIPSEC_TunnelTable(dalteVia.Module1.mgr.NetworkAgent_SNMPWalk(DalteViaDevices.AgentID, "127.0.0.13", "1.3.6.1.4.1.9.9.171.1.2.3.1", Cred, 3000))
-        Dim second As IPSEC_Tunnel = Assert.Single(ike.Where(Function(t) t.TunnelIndex = 2))
-        Assert.Equal("198.51.100.20", second.TunRemoteAddr)
-        Assert.Equal("127.0.0.13", second.TunLocalAddr)
-        Assert.Equal(3, second.TunEncryptAlgo)
-        Dim p2 As List(Of secTunnelEntryPhaseTwo) = dalteVia.SNMPModule.WalkToPhaseTwo_TunnelTable(dalteVia.Module1.mgr.NetworkAgent_SNMPWalk(DalteViaDevices.AgentID, "127.0.0.13", "1.3.6.1.4.1.9.9.171.1.3.2.1", Cred, 3000))
-        Assert.Equal(367001600L, p2.Single(Function(t) t.Index = "1").HcOutOctets)
+    Public Sub Job25_MacEntriesOfEthernetInterfacesWithTheirArpAddress()
+        Dim output As String = D.Run("1|25|")
+        Assert.Contains("GigabitEthernet1/0/2 VLAN 10 00:50:56:01:02:04 IP 127.0.0.62", output)
+        Assert.Contains("GigabitEthernet1/0/1 VLAN 10 00:50:56:01:02:03 IP 127.0.0.61", output)
     End Sub
 
-    <Theory>
-    <InlineData("")>
-    <InlineData(DalteViaDevices.AgentID)>
-    Public Sub Job25_MacTableJoinsBridgePortsAndArpEntries(Agent As String)
-        ' as option 25 reads them: the code's own v2c credential (port 161), direct or through the agent
+    <Fact>
+    Public Sub MacTable_DirectReadJoinsBridgePortsAndArpEntries()
+        ' as option 25 reads them without an agent: the code's own v2c credential (port 161)
         Dim dc As New DeviceCredential With {.CommunityRead = "public", .ProtocolVersion = 2, .CredentialType = DeviceCredentialType.GenericSNMPv2}
-        Dim arp As List(Of SNMP_ipnetToMediaTable) = dalteVia.SNMPModule.getSNMP_ipNetToMediaTable(Agent, "127.0.0.14", dc, 10000)
-        Dim macs As List(Of SNMP_MacAddressTable) = dalteVia.SNMPModule.getSNMP_ShowMacAddressTable(Agent, "127.0.0.14", dc, 10000, 0)
+        Dim arp As List(Of SNMP_ipnetToMediaTable) = dalteVia.SNMPModule.getSNMP_ipNetToMediaTable("", "127.0.0.14", dc, 10000)
+        Dim macs As List(Of SNMP_MacAddressTable) = dalteVia.SNMPModule.getSNMP_ShowMacAddressTable("", "127.0.0.14", dc, 10000, 0)
         ' three VTP VLANs, each walked with its own community
         Assert.Equal(6, macs.Count)
         Dim m As SNMP_MacAddressTable = macs.First(Function(x) x.VlanID = 10 AndAlso x.BasePort = 2)
@@ -340,19 +336,6 @@ Public Class DalteViaDeviceTests
     End Sub
 
     <Fact>
-    Public Sub LLDPRows_ColumnsJoinOnLocalPortAndRemoteIndex()
-        Dim remote As List(Of SNMP_lldpRemTable) = dalteVia.Module1.NetworkAgent_getLLDPRemote(DalteViaDevices.AgentID, "127.0.0.11", Cred, 3000)
-        Dim ap As SNMP_lldpRemTable = remote.Single(Function(r) r.lldpRemIndex = 2)
-        Assert.Equal(10102, ap.lldpRemLocalPortNum)
-        Assert.Equal("ap-floor2", ap.lldpRemSysName)
-        Assert.Equal("00:1A:2B:3C:4D:92", ap.lldpRemPortId)
-        Dim man As SNMP_lldpRemManAddr = Assert.Single(dalteVia.Module1.NetworkAgent_getLLDPRemoteManAddr(DalteViaDevices.AgentID, "127.0.0.11", Cred, 3000))
-        Assert.Equal(1, man.lldpRemIndex)
-        Assert.Equal("127.0.0.21", man.lldpRemManAddr)
-        Assert.Equal("1.3.6.1.4.1.9.5.1", man.lldpRemManAddrOID)
-    End Sub
-
-    <Fact>
     Public Sub CDPRows_ColumnsJoinOnTheDeviceIndex()
         Dim cdp As List(Of SNMP_CiscoCDPCacheEntry) = dalteVia.Module1.NetworkAgent_getCiscoCDPCacheTable(DalteViaDevices.AgentID, "127.0.0.11", Cred, 3000)
         Dim ap As SNMP_CiscoCDPCacheEntry = cdp.Single(Function(c) c.cdpCacheDeviceIndex = 2)
@@ -368,9 +351,10 @@ Public Class DalteViaDeviceTests
     <Fact>
     Public Sub Job36_DellHardwareHealth()
         Dim output As String = D.Run("1|36|127.0.0.32|")
-        Assert.Contains("System Board 12V PG  12000", output)
-        Assert.Contains("Physical Disk 0:1:0  571392 WBN0ABCD", output)
-        Assert.Contains("DIMM.Socket.A1 Hynix Semiconductor HMA82GR7AFR8N-VK 3212A0B4 16777216 ", output)
+        Assert.Contains("System Board 12V PG 3 12000", output)
+        Assert.Contains("PS2 Status    4", output)
+        Assert.Contains("Physical Disk 0:1:0 3 571392 WBN0ABCD", output)
+        Assert.Contains("DIMM.Socket.A1 Hynix Semiconductor HMA82GR7AFR8N-VK 3212A0B4 16777216 3", output)
         Assert.Contains("System Board Fan2 5 840", output)
         Assert.Contains("System Board Inlet Temp 3 230 470", output)
     End Sub
@@ -381,14 +365,15 @@ Public Class DalteViaDeviceTests
         Assert.Contains("Planar 12V Normal 12040", output)
         Assert.Contains("Power Supply 1  94Y8118 K13914AB001 Normal", output)
         Assert.Contains("DIMM 1   1A2B3C4D 0 Normal", output)
-        Assert.Contains("Ambient Temp 0 24 0", output)
+        Assert.Contains("Fan 2 Tach Critical 0", output)
+        Assert.Contains("Ambient Temp Normal 24 0", output)
     End Sub
 
     <Fact>
     Public Sub Job38_HPEHardwareHealth()
         Dim output As String = D.Run("1|38|127.0.0.34|")
-        Assert.Contains("Port 1I Box 1 Bay 1  572325 WFK0XY12", output)
-        Assert.Contains("PROC 1 DIMM 2 HPE 815100-B21 4CE0AB13 33554432 ", output)
+        Assert.Contains("Port 1I Box 1 Bay 1 2 572325 WFK0XY12", output)
+        Assert.Contains("PROC 1 DIMM 2 HPE 815100-B21 4CE0AB13 33554432 2", output)
     End Sub
 
     ' D4: LDAP

@@ -70,7 +70,8 @@ Public Class DalteViaTests
                 Dim output = p.StandardOutput.ReadToEndAsync()
                 p.StandardInput.Write(Input.Replace("|", vbLf))
                 p.StandardInput.Close()
-                If Not p.WaitForExit(Seconds * 1000) Then p.Kill()
+                ' SIGTERM, so that Mono writes out what the endless jobs (22) printed
+                If Not p.WaitForExit(Seconds * 1000) Then Process.Start("kill", "-TERM " & p.Id).WaitForExit()
                 p.WaitForExit()
                 Return output.Result
             End Using
@@ -168,9 +169,9 @@ Public Class DalteViaTests
 
     <Fact>
     Public Sub Job18_AsksTheMonitorAvailabilityOfLastMonth()
-        Run("1|18|")
+        Dim output As String = Run("1|18|")
         Assert.Contains("getMonitorAvailabilityStatus 1716 LastMonth", ServerLog)
-        Assert.Contains("97.25%", ServerLog)
+        Assert.Contains("Monitor 1716 LastMonth Availability 97.25%", output)
     End Sub
 
     <Fact>
@@ -197,8 +198,10 @@ Public Class DalteViaTests
 
     <Fact>
     Public Sub Job22_PollsTheScannerList()
-        Run("1|22|", Seconds:=4)
+        Server.Data.Schedules.Add(New ScheduleSettings With {.Action = ScheduleActions.ExecuteNetworkDevicesScanning, .Description = "nightly scan"})
+        Dim output As String = Run("1|22|", Seconds:=4)
         Assert.Contains("NetScanner_getNetworkScannerlistInfo", ServerLog)
+        Assert.Contains("Scanner nightly scan", output)
     End Sub
 
     <Fact>
@@ -229,6 +232,28 @@ Public Class DalteViaTests
     End Sub
 
     ' Rules the jobs rest on
+
+    Private Shared Function LDAPProp(Name As String, ParamArray Values As Object()) As LDAPProperty
+        Return New LDAPProperty With {.PropertyName = Name, .Values = Values.Select(Function(v) New LDAPPropertyValue With {.PropertyType = v.GetType.ToString, .Value = v}).ToList}
+    End Function
+
+    ''' <summary>Option 39 prints what the agent's query returns; timestamps at 0 and expiring accounts are left out.</summary>
+    <Fact>
+    Public Sub LDAPResult_EachPropertyIsPrintedWithItsValues()
+        Dim r As New LDAPResult With {.LDAPProperties = New List(Of LDAPProperty) From {
+            LDAPProp("sAMAccountName", "administrator"), LDAPProp("accountExpires", Int64.MaxValue), LDAPProp("lastLogon", 0L), LDAPProp("pwdLastSet", 132000000000000000L),
+            LDAPProp("whenCreated", "20240131235959.0Z"), LDAPProp("memberOf", "cn=admins", "cn=users"), LDAPProp("description", Text.Encoding.Default.GetBytes("built-in"))}}
+        Dim printed As New StringWriter
+        Dim consoleOut As TextWriter = Console.Out
+        Console.SetOut(printed)
+        Try
+            dalteVia.LDAP.ShowLDAPResult(New List(Of LDAPResult) From {r})
+        Finally
+            Console.SetOut(consoleOut)
+        End Try
+        Assert.Equal({"sAMAccountName : administrator", "accountExpires : 9223372036854775807", "pwdLastSet : 132000000000000000", "whenCreated : " & CStr(New Date(2024, 1, 31, 23, 59, 59)),
+                      "memberOf : cn=admins", "memberOf : cn=users", "description : built-in"}, printed.ToString.Split({Environment.NewLine}, StringSplitOptions.RemoveEmptyEntries))
+    End Sub
 
     <Fact>
     Public Sub SLAPeriod_ReportTimeRanges()

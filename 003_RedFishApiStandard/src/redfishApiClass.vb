@@ -409,19 +409,7 @@ Public Class RedfishApiClass
         End Try
     End Function
     Public Function getPowerFromJson(json As String) As Power
-        Dim settings As New JsonSerializerSettings()
-        settings.NullValueHandling = NullValueHandling.Ignore
-        Try
-            Dim power As Power = JsonConvert.DeserializeObject(Of Power)(json, settings)
-            Return power
-        Catch ex As Exception
-            Console.ForegroundColor = ConsoleColor.Red
-            Console.WriteLine("getPowerFromJson " & ex.Message.ToString)
-            Console.ResetColor()
-            Return Nothing
-        Finally
-            settings = Nothing
-        End Try
+        Return getChassisPowerFromJson(json)
     End Function
 #End Region
 
@@ -2245,7 +2233,7 @@ Public Class RedfishApiClass
             ' The token header is added only when a non-empty value is passed in. Nothing in this
             ' method fills it from _RedfishSession.
             If Not String.IsNullOrEmpty(AuthAccessToken) Then
-                request.AddHeader("X-auth-access-token", AuthAccessToken)
+                request.AddHeader("X-Auth-Token", AuthAccessToken)
             End If
 
             Dim resp As Task(Of RestResponse) = client.ExecuteAsync(request)

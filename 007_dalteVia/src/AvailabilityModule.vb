@@ -302,7 +302,8 @@ Module AvailabilityModule
 
     Public Sub MonitorAvailabilitySet()
         Try
-            mgr.getMonitorAvailabilityStatus(1716, PredefinedReportTime.LastMonth)
+            Dim Availability As AvailabilityByMonitor = mgr.getMonitorAvailabilityStatus(1716, PredefinedReportTime.LastMonth)
+            Console.WriteLine("Monitor " & Availability.MonitorID & " " & Availability.TimeRange.ToString & " Availability " & Availability.AvailabilityPercent & "%")
 
         Catch ex As Exception
 

@@ -6,8 +6,8 @@ Partial Module Module1
 
     ''' <summary>
     ''' Sets mgr to the management server's ISyslogServerManager, published over .NET Remoting at
-    ''' tcp://ServerName:ServerPort/SyslogServerManager. The channel is registered once. A user name,
-    ''' when given, goes with every call as the channel's credentials. AgentPort is the server's port
+    ''' tcp://ServerName:ServerPort/SyslogServerManager. The channel is registered once. The console
+    ''' passes no user name or password, and the channel sends none. AgentPort is the server's port
     ''' for the network agents; the console does not use it. Activator.GetObject only builds the
     ''' proxy, so a server that does not answer shows at the first call.
     ''' </summary>
@@ -25,12 +25,6 @@ Partial Module Module1
 
             mgr = CType(Activator.GetObject(GetType(ISyslogServerManager), "tcp://" & ServerName & ":" & ServerPort.ToString & "/SyslogServerManager"), ISyslogServerManager)
             SyslogServerManager = mgr
-
-            If Not String.IsNullOrEmpty(Username) Then
-                Dim sinkProps As IDictionary = ChannelServices.GetChannelSinkProperties(mgr)
-                sinkProps("username") = Username
-                sinkProps("password") = Password
-            End If
         Catch ex As Exception
             Console.WriteLine("Error connecting to server " + ex.Message)
             mgr = Nothing

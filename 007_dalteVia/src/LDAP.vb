@@ -411,17 +411,21 @@ Module LDAP
                 For Each p In r.LDAPProperties
                     Select Case p.PropertyName.ToLower
                         Case "samaccountname", "displayname", "cn", "sn", "userpassword", "badpwdcount", "logoncount", "admincount"
+                            Console.WriteLine(p.PropertyName & " : " & p.Values(0).Value.ToString)
                         Case "accountexpires"
                             Dim bli = CType(p.Values(0).Value, Int64)
                             If bli = 0 OrElse bli <> Int64.MaxValue Then
                                 Continue For
                             End If
+                            Console.WriteLine(p.PropertyName & " : " & bli)
                         Case "lastlogon"
                             Dim dv = CType(p.Values(0).Value, Int64)
                             If dv <= 0 Then Continue For
+                            Console.WriteLine(p.PropertyName & " : " & dv)
                         Case "lastlogoff"
                             Dim dv = CType(p.Values(0).Value, Int64)
                             If dv <= 0 Then Continue For
+                            Console.WriteLine(p.PropertyName & " : " & dv)
                         Case "whencreated"
                             Dim u As Date
                             If p.Values(0).PropertyType = "System.String" Then
@@ -430,6 +434,7 @@ Module LDAP
                                 u = CType(p.Values(0).Value, Date)
                             End If
                             If u = Nothing Then Continue For
+                            Console.WriteLine(p.PropertyName & " : " & u)
                         Case "whenchanged"
                             Dim u As DateTime
                             If p.Values(0).PropertyType = "System.String" Then
@@ -438,21 +443,27 @@ Module LDAP
                                 u = DirectCast(p.Values(0).Value, DateTime)
                             End If
                             If u = Nothing Then Continue For
+                            Console.WriteLine(p.PropertyName & " : " & u)
                         Case "pwdlastset"
                             Dim i = CType(p.Values(0).Value, Int64)
                             If i <= 0 Then Continue For
+                            Console.WriteLine(p.PropertyName & " : " & i)
                         Case "lockouttime"
                             Dim i = CType(p.Values(0).Value, Int64)
                             If i <= 0 Then Continue For
+                            Console.WriteLine(p.PropertyName & " : " & i)
                         Case "badpasswordtime"
                             Dim i = CType(p.Values(0).Value, Int64)
+                            Console.WriteLine(p.PropertyName & " : " & i)
                         Case Else
                             For Each v In p.Values
                                 Select Case v.PropertyType
                                     Case "System.String"
+                                        Console.WriteLine(p.PropertyName & " : " & v.Value.ToString)
                                     Case "System.Byte[]"
                                         Dim current_code_page = Console.OutputEncoding.CodePage
                                         Dim default_encoding = System.Text.Encoding.Default
+                                        Console.WriteLine(p.PropertyName & " : " & default_encoding.GetString(CType(v.Value, Byte())))
                                 End Select
 
                             Next

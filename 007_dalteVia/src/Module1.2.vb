@@ -505,7 +505,7 @@ Partial Module Module1
                             If IsNothing(sc) = False Then
 
                                 For Each s As FGGeneral.ScannerDeviceCollectionInfo In sc
-
+                                    Console.WriteLine("Scanner " & s.Description)
                                 Next
                                 Threading.Thread.Sleep(10000)
 
@@ -571,9 +571,10 @@ Partial Module Module1
                                         Dim ip As String = getIPfromArpTable(m.PhysAddress, iptoMedia)?.IPAddress
 
                                         If IsNothing(ip) = True Then
-
+                                            ip = "none"
 
                                         End If
+                                        Console.WriteLine(i.IfDescr & " VLAN " & m.VlanID & " " & m.PhysAddress & " IP " & ip)
 
                                     End If
                                 Next

@@ -44,9 +44,9 @@ Partial Module Module1
                                 SNMPGetOctetStringByDeviceSettings(D, "1.3.6.1.2.1.47.1.1.1.1.9.22")
                             End If
 
-                            SNMPGetOctetStringByDeviceSettings(D, "1.3.6.1.2.1.47.1.1.1.1.2.149")
-                            SNMPGetOctetStringByDeviceSettings(D, "1.3.6.1.2.1.47.1.1.1.1.11.22")
-                            SNMPGetOctetStringByDeviceSettings(D, "1.3.6.1.2.1.47.1.1.1.1.9.22")
+                            Console.WriteLine("Description " & SNMPGetOctetStringByDeviceSettings(D, "1.3.6.1.2.1.47.1.1.1.1.2.149"))
+                            Console.WriteLine("Serial Number " & SNMPGetOctetStringByDeviceSettings(D, "1.3.6.1.2.1.47.1.1.1.1.11.22"))
+                            Console.WriteLine("Firmware " & SNMPGetOctetStringByDeviceSettings(D, "1.3.6.1.2.1.47.1.1.1.1.9.22"))
 
                         End If
                     End If

@@ -227,9 +227,12 @@ Public Class netScannerClass
                     End If
                 End If
                 newDiscoveredDevice.Active = True
-                Me.DeviceCollection.DiscoveredDevices += 1
+                ' The two scan threads share the counters and the list.
+                SyncLock Me.DeviceCollection
+                    Me.DeviceCollection.DiscoveredDevices += 1
 
-                Me.DeviceCollection.Add(newDiscoveredDevice)
+                    Me.DeviceCollection.Add(newDiscoveredDevice)
+                End SyncLock
 
                 RaiseEvent DeviceFound(newDiscoveredDevice)
             Else
@@ -240,8 +243,10 @@ Public Class netScannerClass
                 newDiscoveredDevice.IPAddress = IPAddress
                 newDiscoveredDevice.NetworkAgentID = _Settings.NetworkAgentID
                 newDiscoveredDevice.RTT = -1
-                Me.DeviceCollection.NotDiscoveredetDevices += 1
-                Me.DeviceCollection.Add(newDiscoveredDevice)
+                SyncLock Me.DeviceCollection
+                    Me.DeviceCollection.NotDiscoveredetDevices += 1
+                    Me.DeviceCollection.Add(newDiscoveredDevice)
+                End SyncLock
                 RaiseEvent DeviceNotFound(newDiscoveredDevice)
 
             End If

@@ -124,8 +124,7 @@ Module RedfishBmc
     End Sub
 
     ''' <summary>
-    ''' Basic credentials, or the token of a session not yet deleted. The token is taken from X-Auth-Token and from
-    ''' X-auth-access-token, the name RedFishApiStandard sends it under.
+    ''' Basic credentials, or the token (X-Auth-Token) of a session not yet deleted.
     ''' </summary>
     Private Function Authorized(req As HttpListenerRequest) As Boolean
         Dim auth As String = req.Headers("Authorization")
@@ -137,7 +136,6 @@ Module RedfishBmc
             End Try
         End If
         Dim token As String = req.Headers("X-Auth-Token")
-        If String.IsNullOrEmpty(token) Then token = req.Headers("X-auth-access-token")
         If Not String.IsNullOrEmpty(token) Then
             SyncLock Sessions
                 Return Sessions.ContainsValue(token)
@@ -155,6 +153,8 @@ Module RedfishBmc
         ctx.Response.StatusCode = status
         If data.Length > 0 Then ctx.Response.ContentType = "application/json"
         ctx.Response.Headers("OData-Version") = "4.0"
+        ' Each connection is closed after its response: Mono's HttpListener slows down with many kept-open TLS ones.
+        ctx.Response.KeepAlive = False
         ctx.Response.ContentLength64 = data.Length
         ctx.Response.OutputStream.Write(data, 0, data.Length)
         ctx.Response.Close()

@@ -200,25 +200,19 @@ Public Class CalnoVikTests
 
     <Fact>
     Public Sub C9_ColumnSortAndGroups()
-        Using f As Form1 = Scan("127.0.0.1", "127.0.0.3")
+        ' .8 to .10: addresses sort as numbers, not as text
+        Using f As Form1 = Scan("127.0.0.8", "127.0.0.10")
             Dim sortBy = Sub(col As Integer) GetType(Form1).GetMethod("ListView1_ColumnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {Lv(f), New ColumnClickEventArgs(col)})
             Dim ips = Function() Lv(f).Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text).ToArray()
             sortBy(1)
-            Assert.Equal({"127.0.0.3", "127.0.0.2", "127.0.0.1"}, ips())
+            Assert.Equal({"127.0.0.10", "127.0.0.9", "127.0.0.8"}, ips())
             sortBy(1)
-            Assert.Equal({"127.0.0.1", "127.0.0.2", "127.0.0.3"}, ips())
+            Assert.Equal({"127.0.0.8", "127.0.0.9", "127.0.0.10"}, ips())
             f.chkViewListViewGroups.Checked = False
             Assert.False(Lv(f).ShowGroups)
             f.chkViewListViewGroups.Checked = True
             Assert.True(Lv(f).ShowGroups)
         End Using
-    End Sub
-
-    <Fact>
-    Public Sub IPSortComparesAddressesAsNumbers()
-        Dim items = {"127.0.0.100", "127.0.0.9", "127.0.0.10"}.Select(Function(ip) New ListViewItem({"", ip})).ToList()
-        items.Sort(AddressOf New ListviewIPAddressItemSorter(1, SortOrder.Ascending).Compare)
-        Assert.Equal({"127.0.0.9", "127.0.0.10", "127.0.0.100"}, items.Select(Function(i) i.SubItems(1).Text).ToArray())
     End Sub
 
     <Fact>

@@ -1,8 +1,8 @@
 ' Stand-in for the MongoDB server of the geo lookup (the "geodb" database that dalteVia's IPStackLocationAPI queries):
 ' a TcpListener that speaks the MongoDB wire protocol (OP_QUERY/OP_REPLY for the first handshake, OP_MSG after it),
-' authenticates with SCRAM-SHA-1 or SCRAM-SHA-256 against the users of its data file, and answers find and aggregate
-' ($match with equality, $eq, $ne, $gt, $gte, $lt, $lte and $and; $sort, $skip, $limit) from the collections of that
-' file, read once at start. Nothing is written back.
+' authenticates with SCRAM-SHA-256 against the users of its data file, and answers aggregate ($match with equality
+' and $gte; $sort, $limit), what the lookup's driver sends, from the collections of that file, read once at start.
+' Nothing is written back.
 '
 ' MongoGeo.exe [--data FILE] [--address 127.0.0.1] [--port 27017]
 ' The data file (geodb.json beside the exe by default) is one JSON object (MongoDB extended JSON):
@@ -30,14 +30,11 @@ Module MongoGeo
     Private Class Connection
         Public Id As Integer
         Public Authenticated As Boolean
-        Public Mechanism As String
         Public UserName As String
         Public ClientFirstBare As String
         Public ServerFirst As String
         Public Nonce As String
         Public SaltedPassword As Byte()
-        Public SkipEmptyExchange As Boolean
-        Public ServerFinalSent As Boolean
     End Class
 
     Function Main(args As String()) As Integer
@@ -205,24 +202,18 @@ Module MongoGeo
         Console.WriteLine("[" & conn.Id & "] " & name & If(cmd(0).IsString, " " & cmd(0).AsString, ""))
         Try
             Select Case name
-                Case "hello", "isMaster", "ismaster"
+                Case "hello", "isMaster"
                     Return Hello(conn, cmd, name = "hello")
                 Case "saslStart"
                     Return SaslStart(conn, cmd)
                 Case "saslContinue"
                     Return SaslContinue(conn, cmd)
-                Case "ping", "endSessions"
-                    Return New BsonDocument("ok", 1.0)
-                Case "find", "aggregate"
+                Case "aggregate"
                     If Not conn.Authenticated Then Return CommandError(13, "Unauthorized", "command " & name & " requires authentication")
                     Dim ns As String = cmd("$db").AsString & "." & cmd(0).AsString
                     Dim docs As IEnumerable(Of BsonDocument) = New List(Of BsonDocument)
                     If cmd("$db").AsString = DatabaseName AndAlso Collections.ContainsKey(cmd(0).AsString) Then docs = Collections(cmd(0).AsString)
-                    If name = "find" Then
-                        docs = Find(docs, cmd)
-                    Else
-                        docs = Aggregate(docs, cmd("pipeline").AsBsonArray)
-                    End If
+                    docs = Aggregate(docs, cmd("pipeline").AsBsonArray)
                     Dim cursor As New BsonDocument From {{"firstBatch", New BsonArray(docs)}, {"id", 0L}, {"ns", ns}}
                     Return New BsonDocument From {{"cursor", cursor}, {"ok", 1.0}}
                 Case Else
@@ -256,7 +247,7 @@ Module MongoGeo
         reply("readOnly") = False
         ' "db.user": the mechanisms that user can authenticate with
         If cmd.Contains("saslSupportedMechs") AndAlso cmd("saslSupportedMechs").AsString = DatabaseName & "." & UserOf(cmd("saslSupportedMechs").AsString) AndAlso Users.ContainsKey(UserOf(cmd("saslSupportedMechs").AsString)) Then
-            reply("saslSupportedMechs") = New BsonArray From {"SCRAM-SHA-1", "SCRAM-SHA-256"}
+            reply("saslSupportedMechs") = New BsonArray From {"SCRAM-SHA-256"}
         End If
         reply("ok") = 1.0
         Return reply
@@ -271,10 +262,8 @@ Module MongoGeo
     ''' </summary>
     Private Function SaslStart(conn As Connection, cmd As BsonDocument) As BsonDocument
         conn.Authenticated = False
-        conn.ServerFinalSent = False
-        conn.Mechanism = cmd("mechanism").AsString
-        If conn.Mechanism <> "SCRAM-SHA-1" And conn.Mechanism <> "SCRAM-SHA-256" Then
-            Return CommandError(334, "MechanismUnavailable", "Received authentication for mechanism " & conn.Mechanism & " which is unknown or not enabled")
+        If cmd("mechanism").AsString <> "SCRAM-SHA-256" Then
+            Return CommandError(334, "MechanismUnavailable", "Received authentication for mechanism " & cmd("mechanism").AsString & " which is unknown or not enabled")
         End If
         Dim clientFirst As String = Encoding.UTF8.GetString(cmd("payload").AsByteArray)
         conn.ClientFirstBare = clientFirst.Substring(clientFirst.IndexOf(","c, clientFirst.IndexOf(","c) + 1) + 1)
@@ -283,52 +272,38 @@ Module MongoGeo
         If cmd("$db").AsString <> DatabaseName OrElse Not Users.ContainsKey(conn.UserName) Then
             Return CommandError(18, "AuthenticationFailed", "Authentication failed.")
         End If
-        conn.SkipEmptyExchange = cmd.Contains("options") AndAlso cmd("options").AsBsonDocument.GetValue("skipEmptyExchange", False).ToBoolean()
 
         Dim salt As Byte() = RandomBytes(16)
-        Dim iterations As Integer = If(conn.Mechanism = "SCRAM-SHA-1", 10000, 15000)
-        Dim password As String = Users(conn.UserName)
-        ' SCRAM-SHA-1 in MongoDB salts the hex MD5 of "user:mongo:password", not the password itself
-        If conn.Mechanism = "SCRAM-SHA-1" Then
-            Using md5 As MD5 = MD5.Create()
-                password = BitConverter.ToString(md5.ComputeHash(Encoding.UTF8.GetBytes(conn.UserName & ":mongo:" & password))).Replace("-", "").ToLowerInvariant()
-            End Using
-        End If
-        conn.SaltedPassword = Hi(conn.Mechanism, Encoding.UTF8.GetBytes(password), salt, iterations)
+        conn.SaltedPassword = Hi(Encoding.UTF8.GetBytes(Users(conn.UserName)), salt, 15000)
         conn.Nonce = attrs("r") & Convert.ToBase64String(RandomBytes(24))
-        conn.ServerFirst = "r=" & conn.Nonce & ",s=" & Convert.ToBase64String(salt) & ",i=" & iterations
+        conn.ServerFirst = "r=" & conn.Nonce & ",s=" & Convert.ToBase64String(salt) & ",i=15000"
         Return SaslReply(False, conn.ServerFirst)
     End Function
 
     ''' <summary>
     ''' SCRAM client-final "c=biws,r=nonce,p=proof": checks the proof against the stored key and answers
-    ''' "v=server signature". Without skipEmptyExchange the client sends one more empty message to end it.
+    ''' "v=server signature", which ends the conversation (the driver asks for skipEmptyExchange).
     ''' </summary>
     Private Function SaslContinue(conn As Connection, cmd As BsonDocument) As BsonDocument
         Dim payload As String = Encoding.UTF8.GetString(cmd("payload").AsByteArray)
-        If conn.ServerFinalSent Then
-            conn.ServerFinalSent = False
-            Return SaslReply(True, "")
-        End If
         If conn.ServerFirst Is Nothing Then Return CommandError(17, "ProtocolError", "No SASL session state found")
         Dim attrs As Dictionary(Of String, String) = ScramAttributes(payload)
         Dim withoutProof As String = payload.Substring(0, payload.LastIndexOf(",p="))
         Dim authMessage As Byte() = Encoding.UTF8.GetBytes(conn.ClientFirstBare & "," & conn.ServerFirst & "," & withoutProof)
-        Dim clientKey As Byte() = Hmac(conn.Mechanism, conn.SaltedPassword, Encoding.UTF8.GetBytes("Client Key"))
-        Dim storedKey As Byte() = Hash(conn.Mechanism, clientKey)
-        Dim clientSignature As Byte() = Hmac(conn.Mechanism, storedKey, authMessage)
+        Dim clientKey As Byte() = Hmac(conn.SaltedPassword, Encoding.UTF8.GetBytes("Client Key"))
+        Dim storedKey As Byte() = Hash(clientKey)
+        Dim clientSignature As Byte() = Hmac(storedKey, authMessage)
         Dim proof As Byte() = Convert.FromBase64String(attrs("p"))
         For i As Integer = 0 To proof.Length - 1
             proof(i) = proof(i) Xor clientSignature(i Mod clientSignature.Length)
         Next
         conn.ServerFirst = Nothing
-        If attrs("r") <> conn.Nonce OrElse Convert.ToBase64String(Hash(conn.Mechanism, proof)) <> Convert.ToBase64String(storedKey) Then
+        If attrs("r") <> conn.Nonce OrElse Convert.ToBase64String(Hash(proof)) <> Convert.ToBase64String(storedKey) Then
             Return CommandError(18, "AuthenticationFailed", "Authentication failed.")
         End If
         conn.Authenticated = True
-        Dim serverKey As Byte() = Hmac(conn.Mechanism, conn.SaltedPassword, Encoding.UTF8.GetBytes("Server Key"))
-        conn.ServerFinalSent = Not conn.SkipEmptyExchange
-        Return SaslReply(conn.SkipEmptyExchange, "v=" & Convert.ToBase64String(Hmac(conn.Mechanism, serverKey, authMessage)))
+        Dim serverKey As Byte() = Hmac(conn.SaltedPassword, Encoding.UTF8.GetBytes("Server Key"))
+        Return SaslReply(True, "v=" & Convert.ToBase64String(Hmac(serverKey, authMessage)))
     End Function
 
     Private Function SaslReply(done As Boolean, payload As String) As BsonDocument
@@ -351,39 +326,31 @@ Module MongoGeo
         Return bytes
     End Function
 
-    Private Function Hmac(mechanism As String, key As Byte(), data As Byte()) As Byte()
-        Using h As HMAC = If(mechanism = "SCRAM-SHA-256", CType(New HMACSHA256(key), HMAC), New HMACSHA1(key))
+    Private Function Hmac(key As Byte(), data As Byte()) As Byte()
+        Using h As New HMACSHA256(key)
             Return h.ComputeHash(data)
         End Using
     End Function
 
-    Private Function Hash(mechanism As String, data As Byte()) As Byte()
-        Using h As HashAlgorithm = If(mechanism = "SCRAM-SHA-256", CType(SHA256.Create(), HashAlgorithm), SHA1.Create())
+    Private Function Hash(data As Byte()) As Byte()
+        Using h As SHA256 = SHA256.Create()
             Return h.ComputeHash(data)
         End Using
     End Function
 
     ''' <summary>
-    ''' PBKDF2 with the mechanism's HMAC: U1 = HMAC(password, salt + INT(1)), Ui = HMAC(password, Ui-1), all XORed.
+    ''' PBKDF2 with HMAC-SHA-256: U1 = HMAC(password, salt + INT(1)), Ui = HMAC(password, Ui-1), all XORed.
     ''' </summary>
-    Private Function Hi(mechanism As String, password As Byte(), salt As Byte(), iterations As Integer) As Byte()
-        Dim u As Byte() = Hmac(mechanism, password, salt.Concat(New Byte() {0, 0, 0, 1}).ToArray())
+    Private Function Hi(password As Byte(), salt As Byte(), iterations As Integer) As Byte()
+        Dim u As Byte() = Hmac(password, salt.Concat(New Byte() {0, 0, 0, 1}).ToArray())
         Dim result As Byte() = CType(u.Clone(), Byte())
         For i As Integer = 2 To iterations
-            u = Hmac(mechanism, password, u)
+            u = Hmac(password, u)
             For j As Integer = 0 To result.Length - 1
                 result(j) = result(j) Xor u(j)
             Next
         Next
         Return result
-    End Function
-
-    Private Function Find(docs As IEnumerable(Of BsonDocument), cmd As BsonDocument) As IEnumerable(Of BsonDocument)
-        docs = docs.Where(Function(d) Matches(d, cmd.GetValue("filter", New BsonDocument).AsBsonDocument))
-        If cmd.Contains("sort") Then docs = Sort(docs, cmd("sort").AsBsonDocument)
-        If cmd.Contains("skip") Then docs = docs.Skip(cmd("skip").ToInt32())
-        If cmd.Contains("limit") AndAlso cmd("limit").ToInt32() <> 0 Then docs = docs.Take(Math.Abs(cmd("limit").ToInt32()))
-        Return docs.ToList()
     End Function
 
     Private Function Aggregate(docs As IEnumerable(Of BsonDocument), pipeline As BsonArray) As IEnumerable(Of BsonDocument)
@@ -392,7 +359,6 @@ Module MongoGeo
             Select Case stage.GetElement(0).Name
                 Case "$match" : docs = docs.Where(Function(d) Matches(d, spec.AsBsonDocument))
                 Case "$sort" : docs = Sort(docs, spec.AsBsonDocument)
-                Case "$skip" : docs = docs.Skip(spec.ToInt32())
                 Case "$limit" : docs = docs.Take(spec.ToInt32())
                 Case Else : Throw New Exception("Unrecognized pipeline stage name: '" & stage.GetElement(0).Name & "'")
             End Select
@@ -414,10 +380,6 @@ Module MongoGeo
 
     Private Function Matches(doc As BsonDocument, filter As BsonDocument) As Boolean
         For Each el As BsonElement In filter
-            If el.Name = "$and" Then
-                If Not el.Value.AsBsonArray.All(Function(f) Matches(doc, f.AsBsonDocument)) Then Return False
-                Continue For
-            End If
             Dim value As BsonValue = doc.GetValue(el.Name, BsonNull.Value)
             If el.Value.IsBsonDocument AndAlso el.Value.AsBsonDocument.ElementCount > 0 AndAlso el.Value.AsBsonDocument.GetElement(0).Name.StartsWith("$") Then
                 For Each op As BsonElement In el.Value.AsBsonDocument
@@ -438,11 +400,7 @@ Module MongoGeo
         Dim c As Integer = value.CompareTo(operand)
         Select Case op
             Case "$eq" : Return sameKind AndAlso c = 0
-            Case "$ne" : Return Not (sameKind AndAlso c = 0)
-            Case "$gt" : Return sameKind AndAlso c > 0
             Case "$gte" : Return sameKind AndAlso c >= 0
-            Case "$lt" : Return sameKind AndAlso c < 0
-            Case "$lte" : Return sameKind AndAlso c <= 0
             Case Else : Throw New Exception("unknown operator: " & op)
         End Select
     End Function

@@ -8,13 +8,12 @@ Public Enum AuthAlgorithm
     None = 0
     MD5 = 1
     SHA1 = 2
-    SHA224 = 3
     SHA256 = 4
     SHA384 = 5
     SHA512 = 6
 End Enum
 
-''' <summary>USM privacy protocols. The 192/256-bit AES keys are extended as net-snmp does (Blumenthal); the *Reeder values extend as the Reeder draft does (net-snmp's AES-192-C/AES-256-C).</summary>
+''' <summary>USM privacy protocols. The 192/256-bit AES keys are extended as net-snmp does (Blumenthal).</summary>
 Public Enum PrivAlgorithm
     None = 0
     DES = 1
@@ -22,8 +21,6 @@ Public Enum PrivAlgorithm
     AES128 = 3
     AES192 = 4
     AES256 = 5
-    AES192Reeder = 6
-    AES256Reeder = 7
 End Enum
 
 ''' <summary>An SNMPv3 user with its protocols and passwords; localized keys are kept per engine.</summary>
@@ -81,8 +78,6 @@ Public NotInheritable Class UsmCrypto
                 Using h As MD5 = MD5.Create : Return h.ComputeHash(data) : End Using
             Case AuthAlgorithm.SHA1
                 Using h As SHA1 = SHA1.Create : Return h.ComputeHash(data) : End Using
-            Case AuthAlgorithm.SHA224
-                Return Sha224.ComputeHash(data)
             Case AuthAlgorithm.SHA256
                 Using h As New SHA256Managed : Return h.ComputeHash(data) : End Using
             Case AuthAlgorithm.SHA384
@@ -98,11 +93,10 @@ Public NotInheritable Class UsmCrypto
         Return If(alg = AuthAlgorithm.SHA384 OrElse alg = AuthAlgorithm.SHA512, 128, 64)
     End Function
 
-    ''' <summary>Length of msgAuthenticationParameters: 12 for MD5/SHA1 (RFC 3414), 16/24/32/48 for SHA-224/256/384/512 (RFC 7860).</summary>
+    ''' <summary>Length of msgAuthenticationParameters: 12 for MD5/SHA1 (RFC 3414), 24/32/48 for SHA-256/384/512 (RFC 7860).</summary>
     Public Shared Function MacLength(alg As AuthAlgorithm) As Integer
         Select Case alg
             Case AuthAlgorithm.MD5, AuthAlgorithm.SHA1 : Return 12
-            Case AuthAlgorithm.SHA224 : Return 16
             Case AuthAlgorithm.SHA256 : Return 24
             Case AuthAlgorithm.SHA384 : Return 32
             Case AuthAlgorithm.SHA512 : Return 48
@@ -158,21 +152,21 @@ Public NotInheritable Class UsmCrypto
     Public Shared Function PrivKeyLength(priv As PrivAlgorithm) As Integer
         Select Case priv
             Case PrivAlgorithm.DES, PrivAlgorithm.AES128 : Return 16
-            Case PrivAlgorithm.AES192, PrivAlgorithm.AES192Reeder : Return 24
-            Case PrivAlgorithm.TripleDES, PrivAlgorithm.AES256, PrivAlgorithm.AES256Reeder : Return 32
+            Case PrivAlgorithm.AES192 : Return 24
+            Case PrivAlgorithm.TripleDES, PrivAlgorithm.AES256 : Return 32
             Case Else : Return 0
         End Select
     End Function
 
     ''' <summary>
     ''' The localized privacy key, extended where the hash is shorter than the cipher needs: for AES-192/256 by appending
-    ''' H(key so far) (Blumenthal draft, as net-snmp does); for 3DES and the Reeder AES variants by appending the key
-    ''' localized from the key so far used as a password (Reeder draft).
+    ''' H(key so far) (Blumenthal draft, as net-snmp does); for 3DES by appending the key localized from the key so far
+    ''' used as a password (Reeder draft).
     ''' </summary>
     Public Shared Function PrivacyKey(auth As AuthAlgorithm, priv As PrivAlgorithm, password As Byte(), engineId As Byte()) As Byte()
         Dim need As Integer = PrivKeyLength(priv)
         Dim key As New List(Of Byte)(LocalizeKey(auth, PasswordToKey(auth, password), engineId))
-        Dim reeder As Boolean = (priv = PrivAlgorithm.TripleDES OrElse priv = PrivAlgorithm.AES192Reeder OrElse priv = PrivAlgorithm.AES256Reeder)
+        Dim reeder As Boolean = (priv = PrivAlgorithm.TripleDES)
         Dim last As Byte() = key.ToArray
         While key.Count < need
             If reeder Then
@@ -269,72 +263,4 @@ Public NotInheritable Class UsmCrypto
         Return result
     End Function
 
-End Class
-
-''' <summary>SHA-224 (FIPS 180-4), which .NET Framework lacks: SHA-256 with its own initial values, cut to 28 bytes.</summary>
-Friend NotInheritable Class Sha224
-
-    Private Shared ReadOnly K As UInteger() = {
-        &H428A2F98UI, &H71374491UI, &HB5C0FBCFUI, &HE9B5DBA5UI, &H3956C25BUI, &H59F111F1UI, &H923F82A4UI, &HAB1C5ED5UI,
-        &HD807AA98UI, &H12835B01UI, &H243185BEUI, &H550C7DC3UI, &H72BE5D74UI, &H80DEB1FEUI, &H9BDC06A7UI, &HC19BF174UI,
-        &HE49B69C1UI, &HEFBE4786UI, &HFC19DC6UI, &H240CA1CCUI, &H2DE92C6FUI, &H4A7484AAUI, &H5CB0A9DCUI, &H76F988DAUI,
-        &H983E5152UI, &HA831C66DUI, &HB00327C8UI, &HBF597FC7UI, &HC6E00BF3UI, &HD5A79147UI, &H6CA6351UI, &H14292967UI,
-        &H27B70A85UI, &H2E1B2138UI, &H4D2C6DFCUI, &H53380D13UI, &H650A7354UI, &H766A0ABBUI, &H81C2C92EUI, &H92722C85UI,
-        &HA2BFE8A1UI, &HA81A664BUI, &HC24B8B70UI, &HC76C51A3UI, &HD192E819UI, &HD6990624UI, &HF40E3585UI, &H106AA070UI,
-        &H19A4C116UI, &H1E376C08UI, &H2748774CUI, &H34B0BCB5UI, &H391C0CB3UI, &H4ED8AA4AUI, &H5B9CCA4FUI, &H682E6FF3UI,
-        &H748F82EEUI, &H78A5636FUI, &H84C87814UI, &H8CC70208UI, &H90BEFFFAUI, &HA4506CEBUI, &HBEF9A3F7UI, &HC67178F2UI}
-
-    Private Sub New()
-    End Sub
-
-    Private Shared Function Rotr(x As UInteger, n As Integer) As UInteger
-        Return (x >> n) Or (x << (32 - n))
-    End Function
-
-    Public Shared Function ComputeHash(data As Byte()) As Byte()
-        Dim h As UInteger() = {&HC1059ED8UI, &H367CD507UI, &H3070DD17UI, &HF70E5939UI, &HFFC00B31UI, &H68581511UI, &H64F98FA7UI, &HBEFA4FA4UI}
-        Dim bitLen As ULong = CULng(data.LongLength) * 8UL
-        Dim total As Long = ((data.LongLength + 9 + 63) \ 64) * 64
-        Dim msg(CInt(total) - 1) As Byte
-        Buffer.BlockCopy(data, 0, msg, 0, data.Length)
-        msg(data.Length) = &H80
-        For i As Integer = 0 To 7
-            msg(msg.Length - 1 - i) = CByte((bitLen >> (8 * i)) And &HFFUL)
-        Next
-        Dim w(63) As UInteger
-        For chunk As Integer = 0 To msg.Length - 1 Step 64
-            For i As Integer = 0 To 15
-                w(i) = (CUInt(msg(chunk + 4 * i)) << 24) Or (CUInt(msg(chunk + 4 * i + 1)) << 16) Or (CUInt(msg(chunk + 4 * i + 2)) << 8) Or CUInt(msg(chunk + 4 * i + 3))
-            Next
-            For i As Integer = 16 To 63
-                Dim s0 As UInteger = Rotr(w(i - 15), 7) Xor Rotr(w(i - 15), 18) Xor (w(i - 15) >> 3)
-                Dim s1 As UInteger = Rotr(w(i - 2), 17) Xor Rotr(w(i - 2), 19) Xor (w(i - 2) >> 10)
-                w(i) = CUInt((CULng(w(i - 16)) + s0 + w(i - 7) + s1) And &HFFFFFFFFUL)
-            Next
-            Dim a As UInteger = h(0), b As UInteger = h(1), c As UInteger = h(2), d As UInteger = h(3)
-            Dim e As UInteger = h(4), f As UInteger = h(5), g As UInteger = h(6), hh As UInteger = h(7)
-            For i As Integer = 0 To 63
-                Dim S1e As UInteger = Rotr(e, 6) Xor Rotr(e, 11) Xor Rotr(e, 25)
-                Dim ch As UInteger = (e And f) Xor ((Not e) And g)
-                Dim t1 As UInteger = CUInt((CULng(hh) + S1e + ch + K(i) + w(i)) And &HFFFFFFFFUL)
-                Dim S0a As UInteger = Rotr(a, 2) Xor Rotr(a, 13) Xor Rotr(a, 22)
-                Dim maj As UInteger = (a And b) Xor (a And c) Xor (b And c)
-                Dim t2 As UInteger = CUInt((CULng(S0a) + maj) And &HFFFFFFFFUL)
-                hh = g : g = f : f = e
-                e = CUInt((CULng(d) + t1) And &HFFFFFFFFUL)
-                d = c : c = b : b = a
-                a = CUInt((CULng(t1) + t2) And &HFFFFFFFFUL)
-            Next
-            h(0) = CUInt((CULng(h(0)) + a) And &HFFFFFFFFUL) : h(1) = CUInt((CULng(h(1)) + b) And &HFFFFFFFFUL)
-            h(2) = CUInt((CULng(h(2)) + c) And &HFFFFFFFFUL) : h(3) = CUInt((CULng(h(3)) + d) And &HFFFFFFFFUL)
-            h(4) = CUInt((CULng(h(4)) + e) And &HFFFFFFFFUL) : h(5) = CUInt((CULng(h(5)) + f) And &HFFFFFFFFUL)
-            h(6) = CUInt((CULng(h(6)) + g) And &HFFFFFFFFUL) : h(7) = CUInt((CULng(h(7)) + hh) And &HFFFFFFFFUL)
-        Next
-        Dim result(27) As Byte
-        For i As Integer = 0 To 6
-            result(4 * i) = CByte(h(i) >> 24) : result(4 * i + 1) = CByte((h(i) >> 16) And &HFFUI)
-            result(4 * i + 2) = CByte((h(i) >> 8) And &HFFUI) : result(4 * i + 3) = CByte(h(i) And &HFFUI)
-        Next
-        Return result
-    End Function
 End Class

@@ -39,34 +39,21 @@ Namespace Org.Snmp.Snmp_pp
 
     ''' <summary>SNMPv3 authentication protocols.</summary>
     Public Enum AuthProtocol
-        None = 0
-        HMACMD5 = 1
         HMACSHA = 2
-        HMAC128SHA224 = 3
-        HMAC192SHA256 = 4
-        HMAC256SHA384 = 5
-        HMAC384SHA512 = 6
     End Enum
 
     ''' <summary>SNMPv3 privacy protocols.</summary>
     Public Enum PrivProtocol
-        None = 0
         DES = 1
-        TripleDES = 2
-        AES128 = 3
-        AES192 = 4
-        AES256 = 5
     End Enum
 
     Public Enum SecurityModel
-        Version1 = 1
-        Version2 = 2
         Version3 = 3
     End Enum
 
+    ''' <summary>USM security levels, valued as the engine takes them.</summary>
     Public Enum SecurityLevel
         NoAuthNoPriv = 1
-        AuthNoPriv = 2
         AuthPriv = 3
     End Enum
 

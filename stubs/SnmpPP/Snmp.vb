@@ -137,22 +137,9 @@ Namespace Org.Snmp.Snmp_pp
         Public Function ToEngine() As SnmpEngine.UsmUser
             If _engineUser Is Nothing Then
                 Dim authAlg As SnmpEngine.AuthAlgorithm = SnmpEngine.AuthAlgorithm.None
-                Select Case Auth
-                    Case AuthProtocol.HMACMD5 : authAlg = SnmpEngine.AuthAlgorithm.MD5
-                    Case AuthProtocol.HMACSHA : authAlg = SnmpEngine.AuthAlgorithm.SHA1
-                    Case AuthProtocol.HMAC128SHA224 : authAlg = SnmpEngine.AuthAlgorithm.SHA224
-                    Case AuthProtocol.HMAC192SHA256 : authAlg = SnmpEngine.AuthAlgorithm.SHA256
-                    Case AuthProtocol.HMAC256SHA384 : authAlg = SnmpEngine.AuthAlgorithm.SHA384
-                    Case AuthProtocol.HMAC384SHA512 : authAlg = SnmpEngine.AuthAlgorithm.SHA512
-                End Select
+                If Auth = AuthProtocol.HMACSHA Then authAlg = SnmpEngine.AuthAlgorithm.SHA1
                 Dim privAlg As SnmpEngine.PrivAlgorithm = SnmpEngine.PrivAlgorithm.None
-                Select Case Priv
-                    Case PrivProtocol.DES : privAlg = SnmpEngine.PrivAlgorithm.DES
-                    Case PrivProtocol.TripleDES : privAlg = SnmpEngine.PrivAlgorithm.TripleDES
-                    Case PrivProtocol.AES128 : privAlg = SnmpEngine.PrivAlgorithm.AES128
-                    Case PrivProtocol.AES192 : privAlg = SnmpEngine.PrivAlgorithm.AES192
-                    Case PrivProtocol.AES256 : privAlg = SnmpEngine.PrivAlgorithm.AES256
-                End Select
+                If Priv = PrivProtocol.DES Then privAlg = SnmpEngine.PrivAlgorithm.DES
                 _engineUser = New SnmpEngine.UsmUser(Encoding.UTF8.GetBytes(Name), authAlg, Encoding.UTF8.GetBytes(AuthPassword), privAlg, Encoding.UTF8.GetBytes(PrivPassword))
             End If
             Return _engineUser

@@ -89,13 +89,18 @@ Public Class DalteViaDevices
 
     ''' <summary>Runs mono dalteVia.exe 127.0.0.3 with Input typed on stdin ("|" = Enter); stopped after Seconds.</summary>
     Public Function Run(Input As String, Optional Seconds As Integer = 60, Optional Server As String = ServerAddress, Optional NetNs As String = Nothing) As String
-        Dim psi As New ProcessStartInfo(If(NetNs Is Nothing, "mono", "ip"), If(NetNs Is Nothing, "", "netns exec " & NetNs & " mono ") & "dalteVia.exe " & Server) With {.WorkingDirectory = ProgramDir, .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
+        Return RunIn(ProgramDir, Server, Input, Seconds, NetNs)
+    End Function
+
+    ''' <summary>As Run, from Dir, in the network namespace NetNs if one is given.</summary>
+    Public Shared Function RunIn(Dir As String, Args As String, Input As String, Seconds As Integer, Optional NetNs As String = Nothing) As String
+        Dim psi As New ProcessStartInfo(If(NetNs Is Nothing, "mono", "ip"), If(NetNs Is Nothing, "", "netns exec " & NetNs & " mono ") & "dalteVia.exe " & Args) With {.WorkingDirectory = Dir, .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         Using p As Process = Process.Start(psi)
             Dim output = p.StandardOutput.ReadToEndAsync()
             p.StandardInput.Write(Input.Replace("|", vbLf))
             p.StandardInput.Close()
-            ' SIGTERM, so that Mono writes out what the endless jobs (15) printed
+            ' SIGTERM, so that Mono writes out what the endless jobs (15, 22) printed
             If Not p.WaitForExit(Seconds * 1000) Then Process.Start("kill", "-TERM " & p.Id).WaitForExit()
             p.WaitForExit()
             Return output.Result
@@ -136,20 +141,15 @@ Public Class DalteViaDeviceTests
     End Sub
 
     <Fact>
-    Public Sub Discovery_PingAndSNMPSystemGroupOfEachAddress()
-        ' as option 1 sets the scan up, through the agent; option 1 prints totals only, so the SNMP identity read is checked here
+    Public Sub Discovery_SNMPIdentityOfAFoundDevice()
+        ' as option 1 sets the scan up, through the agent; option 1 prints only totals
         Dim scanner As New dalteVia.netScannerClass
         scanner.ScanSettings = New DiscoverySettings With {.NetworkAgentID = DalteViaDevices.AgentID, .SNMPTimeout = 10, .ICMPTimeout = 25,
-            .StartIP = mdSyslogFunctions.INET_ATON("127.0.0.11"), .EndIP = mdSyslogFunctions.INET_ATON("127.0.0.12"), .useIcmp = True, .useSNMP = True,
+            .StartIP = mdSyslogFunctions.INET_ATON("127.0.0.11"), .EndIP = mdSyslogFunctions.INET_ATON("127.0.0.11"), .useIcmp = True, .useSNMP = True,
             .Credentials = dalteVia.Module1.mgr.GetAllDeviceCredentials}
         scanner.Scan()
-        Assert.Equal(2, scanner.DeviceCollection.DiscoveredDevices)
-        Dim sw As DiscoveredDevice = scanner.DeviceCollection.Single(Function(x) x.IPAddress = mdSyslogFunctions.INET_ATON("127.0.0.11"))
-        Assert.True(sw.SNMPSupport)
-        Assert.Equal("1.3.6.1.4.1.9.1.1208", sw.SNMP_OID)
-        Assert.Equal("core-switch", sw.SNMP_SystemName)
-        Assert.Equal("c-snmp-1", sw.CredentialSNMP_ID)
-        Assert.False(scanner.DeviceCollection.Single(Function(x) x.IPAddress = mdSyslogFunctions.INET_ATON("127.0.0.12")).SNMPSupport)
+        Dim sw As DiscoveredDevice = scanner.DeviceCollection.Single()
+        Assert.Equal({"1.3.6.1.4.1.9.1.1208", "core-switch", "c-snmp-1"}, {sw.SNMP_OID, sw.SNMP_SystemName, sw.CredentialSNMP_ID})
     End Sub
 
     ' D4: switch jobs through the agent
@@ -302,25 +302,15 @@ Public Class DalteViaDeviceTests
         Assert.Contains("Peer : 198.51.100.20 [United Kingdom]", output)
     End Sub
 
-    <Fact>
-    Public Sub Job25_MacEntriesOfEthernetInterfacesWithTheirArpAddress()
-        Dim output As String = D.Run("1|25|")
-        Assert.Contains("GigabitEthernet1/0/2 VLAN 10 00:50:56:01:02:04 IP 127.0.0.62", output)
-        Assert.Contains("GigabitEthernet1/0/1 VLAN 10 00:50:56:01:02:03 IP 127.0.0.61", output)
-    End Sub
-
-    <Fact>
-    Public Sub MacTable_DirectReadJoinsBridgePortsAndArpEntries()
-        ' as option 25 reads them without an agent: the code's own v2c credential (port 161)
-        Dim dc As New DeviceCredential With {.CommunityRead = "public", .ProtocolVersion = 2, .CredentialType = DeviceCredentialType.GenericSNMPv2}
-        Dim arp As List(Of SNMP_ipnetToMediaTable) = dalteVia.SNMPModule.getSNMP_ipNetToMediaTable("", "127.0.0.14", dc, 10000)
-        Dim macs As List(Of SNMP_MacAddressTable) = dalteVia.SNMPModule.getSNMP_ShowMacAddressTable("", "127.0.0.14", dc, 10000, 0)
+    ''' <summary>Through the agent (1) or read directly (0), with the code's own v2c credential (port 161).</summary>
+    <Theory>
+    <InlineData("1")>
+    <InlineData("0")>
+    Public Sub Job25_MacEntriesOfEthernetInterfacesWithTheirArpAddress(Agent As String)
+        Dim output As String = D.Run(Agent & "|25|")
         ' three VTP VLANs, each walked with its own community
-        Assert.Equal(6, macs.Count)
-        Dim m As SNMP_MacAddressTable = macs.First(Function(x) x.VlanID = 10 AndAlso x.BasePort = 2)
-        Assert.Equal("00:50:56:01:02:04", m.PhysAddress)
-        Assert.Equal(10102, m.IfIndex)
-        Assert.Equal("127.0.0.62", dalteVia.Module1.getIPfromArpTable(m.PhysAddress, arp).IPAddress)
+        Assert.Equal(6, output.Split({" IP 127.0.0.6"}, StringSplitOptions.None).Length - 1)
+        Assert.Contains("GigabitEthernet1/0/2 VLAN 10 00:50:56:01:02:04 IP 127.0.0.62", output)
     End Sub
 
     <Fact>

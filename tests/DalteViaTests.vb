@@ -60,21 +60,11 @@ Public Class DalteViaTests
 
     ''' <summary>Runs mono dalteVia.exe with Input typed on stdin and returns what it printed; stopped after Seconds.</summary>
     Private Function Run(Input As String, Optional Args As String = "127.0.0.1", Optional Seconds As Integer = 30) As String
-        Dim psi As New ProcessStartInfo("mono", "dalteVia.exe " & Args) With {.WorkingDirectory = DalteViaServer.BinDir, .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardOutput = True}
-        psi.EnvironmentVariables("MONO_IOMAP") = "all"
         Dim log As New StringWriter
         Dim consoleOut As TextWriter = Console.Out
         Console.SetOut(log)
         Try
-            Using p As Process = Process.Start(psi)
-                Dim output = p.StandardOutput.ReadToEndAsync()
-                p.StandardInput.Write(Input.Replace("|", vbLf))
-                p.StandardInput.Close()
-                ' SIGTERM, so that Mono writes out what the endless jobs (22) printed
-                If Not p.WaitForExit(Seconds * 1000) Then Process.Start("kill", "-TERM " & p.Id).WaitForExit()
-                p.WaitForExit()
-                Return output.Result
-            End Using
+            Return DalteViaDevices.RunIn(DalteViaServer.BinDir, Args, Input, Seconds)
         Finally
             Console.SetOut(consoleOut)
             ServerLog = log.ToString

@@ -39,21 +39,10 @@ Public Class EvtelinFixture
         Dim data As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "data", "evtelin")
         File.WriteAllText(Path.Combine(ldapDir, "slapd.conf"), File.ReadAllText(Path.Combine(data, "slapd.conf")).Replace("/tmp/evtelin-slapd", ldapDir))
         Process.Start(New ProcessStartInfo("slapadd", "-f slapd.conf -l """ & Path.Combine(data, "directory.ldif") & """") With {.WorkingDirectory = ldapDir, .UseShellExecute = False}).WaitForExit()
-        Dim t As New TcpListener(IPAddress.Loopback, 0)
-        t.Start()
-        LdapPort = CType(t.LocalEndpoint, IPEndPoint).Port
-        t.Stop()
+        LdapPort = FreeTcpPort()
         Slapd = Process.Start(New ProcessStartInfo("slapd", "-d 0 -f slapd.conf -h ldap://127.0.0.1:" & LdapPort & "/") With {.WorkingDirectory = ldapDir, .UseShellExecute = False, .RedirectStandardError = True})
         Slapd.BeginErrorReadLine()
-        For i As Integer = 1 To 50
-            Try
-                Using c As New TcpClient("127.0.0.1", LdapPort)
-                End Using
-                Exit For
-            Catch ex As SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
+        WaitForTcpPort(LdapPort)
     End Sub
 
     ''' <summary>The values Net-SNMP's own tool reads from the test agent, one per line.</summary>
@@ -93,10 +82,7 @@ Public Class EvtelinServerProcess
     Private ReadOnly Lines As New List(Of String)
 
     Public Sub New(dir As String, ParamArray jobs As String())
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Port = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
+        Port = FreeTcpPort()
         Dim jobsFile As String = Path.Combine(dir, "jobs-" & Port & ".txt")
         File.WriteAllLines(jobsFile, jobs)
         Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "EvtelinServer.exe")

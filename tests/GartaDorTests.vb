@@ -39,8 +39,8 @@ Public Class GartaDorTests
         End Using
     End Function
 
-    Private Shared Sub SendSyslog(port As Integer, text As String)
-        Using u As New UdpClient()
+    Private Shared Sub SendSyslog(port As Integer, text As String, Optional source As String = "127.0.0.1")
+        Using u As New UdpClient(New IPEndPoint(IPAddress.Parse(source), 0))
             Dim data As Byte() = Encoding.UTF8.GetBytes(text)
             u.Send(data, data.Length, New IPEndPoint(IPAddress.Loopback, port))
         End Using
@@ -175,7 +175,8 @@ Public Class GartaDorTests
 
     ''' <summary>
     ''' Datagrams to a running receiver: sender address, facility and severity from &lt;PRI&gt;, the
-    ''' time stamp of an RFC 3164 and of an RFC 5424 header, and the defaults without either.
+    ''' time stamp of an RFC 3164 and of an RFC 5424 header, and the defaults without either; then
+    ''' AllowedIP as the agent fills it from networkagent.conf: a listed sender, another one, 0.0.0.0 (any).
     ''' </summary>
     <Fact>
     Public Sub ReceivedDatagramsAreParsedIntoSyslogPackets()
@@ -219,38 +220,17 @@ Public Class GartaDorTests
             SendSyslog(port, "<14>again")
             Assert.True(received.TryTake(p1, 5000))
             Assert.Equal("again", p1.ToString)
-        Finally
-            server.StopSyslogServer()
-        End Try
-    End Sub
 
-    ''' <summary>AllowedIP as the agent fills it from networkagent.conf: a listed sender, another one, then 0.0.0.0 (any).</summary>
-    <Fact>
-    Public Sub OnlySendersThatAllowedIPHoldsAreHandedOn()
-        Dim port As Integer = FreeUdpPort()
-        Dim received As New Concurrent.BlockingCollection(Of SyslogPacket)
-        Dim server As New AsyncServer("0.0.0.0", port)
-        AddHandler server.SyslogReceived, Sub(s) received.Add(s)
-        Dim sendFrom = Sub(source As String, text As String)
-                           Using u As New UdpClient(New IPEndPoint(IPAddress.Parse(source), 0))
-                               Dim data As Byte() = Encoding.UTF8.GetBytes(text)
-                               u.Send(data, data.Length, New IPEndPoint(IPAddress.Loopback, port))
-                           End Using
-                       End Sub
-        Dim p As SyslogPacket = Nothing
-        Startup.AllowedIP = New List(Of IPAddress) From {IPAddress.Parse("127.0.0.62")}
-        Assert.True(server.Start())
-        Try
-            sendFrom("127.0.0.63", "not allowed")
-            sendFrom("127.0.0.62", "allowed")
-            Assert.True(received.TryTake(p, 5000))
-            Assert.Equal("127.0.0.62 allowed", p.IPAddress & " " & p.ToString)
-            Assert.False(received.TryTake(p, 500))
-
+            Startup.AllowedIP = New List(Of IPAddress) From {IPAddress.Parse("127.0.0.62")}
+            SendSyslog(port, "not allowed", "127.0.0.63")
+            SendSyslog(port, "allowed", "127.0.0.62")
+            Assert.True(received.TryTake(p1, 5000))
+            Assert.Equal("127.0.0.62 allowed", p1.IPAddress & " " & p1.ToString)
+            Assert.False(received.TryTake(p1, 500))
             Startup.AllowedIP.Add(IPAddress.Any)
-            sendFrom("127.0.0.63", "any")
-            Assert.True(received.TryTake(p, 5000))
-            Assert.Equal("127.0.0.63 any", p.IPAddress & " " & p.ToString)
+            SendSyslog(port, "any", "127.0.0.63")
+            Assert.True(received.TryTake(p1, 5000))
+            Assert.Equal("127.0.0.63 any", p1.IPAddress & " " & p1.ToString)
         Finally
             server.StopSyslogServer()
         End Try

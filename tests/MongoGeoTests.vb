@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Net.Sockets
 Imports Xunit
 
 ''' <summary>
@@ -16,15 +15,7 @@ Public Class MongoGeoFixture
         Dim psi As New ProcessStartInfo("mono", """" & Path.Combine(bin, "MongoGeo.exe") & """ --data """ & Path.Combine(bin, "geodb.json") & """") With {.UseShellExecute = False, .RedirectStandardOutput = True}
         Server = Process.Start(psi)
         Server.BeginOutputReadLine()
-        For i As Integer = 1 To 100
-            Try
-                Using c As New TcpClient("127.0.0.1", 27017)
-                End Using
-                Exit For
-            Catch ex As SocketException
-                Threading.Thread.Sleep(100)
-            End Try
-        Next
+        WaitForTcpPort(27017)
         dalteVia.My.MySettings.Default.Item("GeoDBServer") = "127.0.0.1"
     End Sub
 

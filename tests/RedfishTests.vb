@@ -1,6 +1,5 @@
 Imports System.IO
 Imports System.Net
-Imports System.Net.Sockets
 Imports RedFishApiStandard
 Imports RedfishApiStandardClasses
 Imports Xunit
@@ -22,12 +21,12 @@ Public Class RedfishBmcFixture
         Directory.CreateDirectory(Dir)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Dir, "xdg"))
         Run("openssl", "req -x509 -newkey rsa:2048 -nodes -keyout ca.key -out ca.crt -days 1 -subj /CN=RedfishTestCA -addext basicConstraints=critical,CA:TRUE -addext keyUsage=critical,keyCertSign")
-        Run("openssl", "req -newkey rsa:2048 -nodes -keyout server.key -out server.csr -subj /CN=127.0.0.1")
+        MakeKey("server")
+        Run("openssl", "req -new -key server.key -out server.csr -subj /CN=127.0.0.1")
         File.WriteAllText(Path.Combine(Dir, "ext.cnf"), "subjectAltName=IP:127.0.0.1" & vbLf)
         Run("openssl", "x509 -req -in server.csr -CA ca.crt -CAkey ca.key -CAcreateserial -days 1 -extfile ext.cnf -outform DER -out server.cer")
-        Run("openssl", "rsa -in server.key -outform PVK -pvk-none -out server.pvk")
-        Run("openssl", "req -x509 -newkey rsa:2048 -nodes -keyout self.key -outform DER -out self.cer -days 1 -subj /CN=127.0.0.1 -addext subjectAltName=IP:127.0.0.1")
-        Run("openssl", "rsa -in self.key -outform PVK -pvk-none -out self.pvk")
+        MakeKey("self")
+        Run("openssl", "req -x509 -key self.key -outform DER -out self.cer -days 1 -subj /CN=127.0.0.1 -addext subjectAltName=IP:127.0.0.1")
         Run("cert-sync", "--user ca.crt")
 
         ' The stand-in's mockup, plus the test's own resources
@@ -35,7 +34,7 @@ Public Class RedfishBmcFixture
         CopyTree(Path.Combine(bin, "mockup"), Path.Combine(Dir, "mockup"))
         CopyTree(Path.Combine(bin, "data", "redfish"), Path.Combine(Dir, "mockup"))
 
-        Dim p1 = FreePort(), p2 = FreePort(), p3 = FreePort()
+        Dim p1 = FreeTcpPort(), p2 = FreeTcpPort(), p3 = FreeTcpPort()
         StartBmc("--http " & p1 & " --https " & p2 & " --cert server.cer --key server.pvk", p1, p2)
         StartBmc("--https " & p3 & " --cert self.cer --key self.pvk", p3)
         HttpHost = "127.0.0.1:" & p1
@@ -43,14 +42,28 @@ Public Class RedfishBmcFixture
         UntrustedHost = "127.0.0.1:" & p3
     End Sub
 
-    Private Sub Run(exe As String, args As String)
+    Private Function Run(exe As String, args As String) As String
         Dim psi As New ProcessStartInfo(exe, args) With {.WorkingDirectory = Dir, .UseShellExecute = False, .RedirectStandardError = True, .RedirectStandardOutput = True}
         Using p As Process = Process.Start(psi)
-            p.StandardOutput.ReadToEnd()
+            Run = p.StandardOutput.ReadToEnd()
             Dim err As String = p.StandardError.ReadToEnd()
             p.WaitForExit()
             If p.ExitCode <> 0 Then Throw New Exception(exe & " " & args & ": " & err)
         End Using
+    End Function
+
+    ''' <summary>
+    ''' NAME.key and NAME.pvk of an RSA key whose d, dP, dQ and qInv start with no zero byte: Mono's HttpListener
+    ''' resets the TLS connections of some other keys (one in twenty).
+    ''' </summary>
+    Private Sub MakeKey(name As String)
+        Dim digits As Dictionary(Of String, Integer)
+        Do
+            Run("openssl", "genrsa -out " & name & ".key 2048")
+            digits = Text.RegularExpressions.Regex.Matches(Run("openssl", "rsa -in " & name & ".key -noout -text"), "(\w+):\s*\n((?:\s+[0-9a-f:]+\n)+)").Cast(Of Text.RegularExpressions.Match)().ToDictionary(
+                Function(m) m.Groups(1).Value, Function(m) Text.RegularExpressions.Regex.Replace(m.Groups(2).Value, "[\s:]", "").TrimStart("0"c).Length)
+        Loop Until digits("privateExponent") > 510 AndAlso {"exponent1", "exponent2", "coefficient"}.All(Function(n) digits(n) > 254)
+        Run("openssl", "rsa -in " & name & ".key -outform PVK -pvk-none -out " & name & ".pvk")
     End Sub
 
     Private Shared Sub CopyTree(src As String, dst As String)
@@ -61,13 +74,6 @@ Public Class RedfishBmcFixture
         Next
     End Sub
 
-    Private Shared Function FreePort() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-    End Function
-
     Private Sub StartBmc(args As String, ParamArray ports As Integer())
         Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "RedfishBmc.exe")
         Dim psi As New ProcessStartInfo("mono", """" & exe & """ --root mockup --user admin --password redfish " & args) With {.WorkingDirectory = Dir, .UseShellExecute = False, .RedirectStandardOutput = True}
@@ -75,15 +81,7 @@ Public Class RedfishBmcFixture
         Bmcs.Add(p)
         p.BeginOutputReadLine()
         For Each port As Integer In ports
-            For i As Integer = 1 To 100
-                Try
-                    Using c As New TcpClient("127.0.0.1", port)
-                    End Using
-                    Exit For
-                Catch ex As SocketException
-                    Threading.Thread.Sleep(100)
-                End Try
-            Next
+            WaitForTcpPort(port)
         Next
     End Sub
 

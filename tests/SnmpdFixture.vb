@@ -50,6 +50,29 @@ Public Class SnmpdFixture
     End Sub
 End Class
 
+''' <summary>TCP ports of 127.0.0.1 for the servers the fixtures start.</summary>
+Public Module TcpPorts
+    Public Function FreeTcpPort() As Integer
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        FreeTcpPort = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+        l.Stop()
+    End Function
+
+    ''' <summary>Waits up to ten seconds for a server to listen on the port.</summary>
+    Public Sub WaitForTcpPort(port As Integer)
+        For i As Integer = 1 To 100
+            Try
+                Using c As New Net.Sockets.TcpClient("127.0.0.1", port)
+                End Using
+                Exit Sub
+            Catch ex As Net.Sockets.SocketException
+                Thread.Sleep(100)
+            End Try
+        Next
+    End Sub
+End Module
+
 <CollectionDefinition("snmpd")>
 Public Class SnmpdCollection
     Implements ICollectionFixture(Of SnmpdFixture)

@@ -154,7 +154,7 @@ Module RedfishBmc
         If data.Length > 0 Then ctx.Response.ContentType = "application/json"
         ctx.Response.Headers("OData-Version") = "4.0"
         ' Each connection is closed after its response: Mono's HttpListener slows down with many kept-open TLS ones.
-        ctx.Response.Headers("Connection") = "close"
+        ctx.Response.KeepAlive = False
         ctx.Response.ContentLength64 = data.Length
         ctx.Response.OutputStream.Write(data, 0, data.Length)
         ctx.Response.Close()

@@ -195,7 +195,9 @@ Public Class Form1
         Dim ToolTip As New StringBuilder
 
         Try
-            ScannedDeviceList.Add(Device)
+            SyncLock ScannedDeviceList
+                ScannedDeviceList.Add(Device)
+            End SyncLock
             ' Needed so the per-cell colours set below show. Otherwise every cell takes the row
             ' style.
             itm.UseItemStyleForSubItems = False
@@ -352,8 +354,10 @@ Public Class Form1
             ' The row is added on the UI thread before the counter is raised, so the status text
             ' never counts a row that is not yet visible.
             Invoke(d, itm)
-            FoundDevices += 1
-            TotalScanned += 1
+            SyncLock ScannedDeviceList
+                FoundDevices += 1
+                TotalScanned += 1
+            End SyncLock
             Invoke(found, FoundDevices)
         Catch ex As Exception
             MsgBox(ex.Message.ToString, MsgBoxStyle.Critical, "Error in PutFoundDeviceToListview")
@@ -367,7 +371,9 @@ Public Class Form1
     Public Sub PutNotFoundDeviceToListView(Device As DiscoveredDevice)
 
         Try
-            ScannedDeviceList.Add(Device)
+            SyncLock ScannedDeviceList
+                ScannedDeviceList.Add(Device)
+            End SyncLock
             Dim itm As New ListViewItem
             itm.UseItemStyleForSubItems = False
             If Not String.IsNullOrEmpty(Device.DNSName) Then
@@ -423,8 +429,10 @@ Public Class Form1
             itm.Group = ListView1.Groups("NOTFOUND")
 
             Invoke(d, itm)
-            NotFoundDevices += 1
-            TotalScanned += 1
+            SyncLock ScannedDeviceList
+                NotFoundDevices += 1
+                TotalScanned += 1
+            End SyncLock
             Invoke(notfound, NotFoundDevices)
         Catch ex As Exception
 

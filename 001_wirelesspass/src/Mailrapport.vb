@@ -395,11 +395,13 @@ Module Mailrapport
     ''' Filename on success, or "" on any exception.
     ''' </summary>
     Function CreatePDFUserTables(ByVal Userdata As ArrayList, ByVal Filename As String) As String
+        Dim PdfStream As System.IO.FileStream = Nothing
         Try
             Dim Doc As New Document()
             ' OpenOrCreate reuses an existing file without clearing it. This is only sound because
             ' CreateWirelessBrugerTabeller deletes any file at this path beforehand.
-            PdfWriter.GetInstance(Doc, New System.IO.FileStream(Filename, FileMode.OpenOrCreate))
+            PdfStream = New System.IO.FileStream(Filename, FileMode.OpenOrCreate)
+            PdfWriter.GetInstance(Doc, PdfStream)
             Doc.Open()
             Doc.Add(New Paragraph(""))
 
@@ -485,6 +487,9 @@ Module Mailrapport
 
         Catch ex As Exception
             Console.WriteLine("Error in CreatePDFUserTables " & ex.Message)
+            If PdfStream IsNot Nothing Then
+                PdfStream.Close()
+            End If
             Return ""
         End Try
     End Function

@@ -207,6 +207,15 @@ Public Class WirelesspassTests
         Assert.Equal("Lobby2026", Column(3, "lobby"))
     End Sub
 
+    ''' <summary>On WLAN 2 the users that the first run created count as existing on the second.</summary>
+    <Fact>
+    Public Sub UsersOfTheConfiguredWlanAreNotCreatedAgain()
+        Dim conf = Settings("wpw", 1)
+        conf.WLanID = 2
+        Assert.Contains("Adding user to Wireless controller : wpw", Run(conf))
+        Assert.DoesNotContain("Adding user", Run(conf))
+    End Sub
+
     ''' <summary>With a read-only community nothing can be created or set, so the error mail goes out.</summary>
     <Fact>
     Public Sub NoUserHandledSendsTheErrorMail()

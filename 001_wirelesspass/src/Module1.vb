@@ -54,19 +54,19 @@ Module Module1
                                 If i < 10 Then
                                     If CheckWirelessUserExist(Conf.UsernameTag & "0" & CStr(i)) = False Then
                                         Console.WriteLine("Adding user to Wireless controller : " & Conf.UsernameTag & "0" & CStr(i))
-                                        AddWirelessUser(Conf.UsernameTag & "0" & CStr(i), 80000, "test1234", Conf.WLanID, Conf.WirelessUserDescription)
+                                        AddWirelessUser(Conf.UsernameTag & "0" & CStr(i), 80000, RandomPassword.Generate(8, 8), Conf.WLanID, Conf.WirelessUserDescription)
                                     End If
                                 Else
                                     If CheckWirelessUserExist(Conf.UsernameTag & CStr(i)) = False Then
                                         Console.WriteLine("Adding user to Wireless controller : " & Conf.UsernameTag & CStr(i))
-                                        AddWirelessUser(Conf.UsernameTag & CStr(i), 80000, "test1234", Conf.WLanID, Conf.WirelessUserDescription)
+                                        AddWirelessUser(Conf.UsernameTag & CStr(i), 80000, RandomPassword.Generate(8, 8), Conf.WLanID, Conf.WirelessUserDescription)
                                     End If
                                 End If
                             Next
                         Else
                             If CheckWirelessUserExist(Conf.UsernameTag) = False Then
                                 Console.WriteLine("Adding user to Wireless controller : " & Conf.UsernameTag)
-                                AddWirelessUser(Conf.UsernameTag, 80000, "test1234", Conf.WLanID, Conf.WirelessUserDescription)
+                                AddWirelessUser(Conf.UsernameTag, 80000, RandomPassword.Generate(8, 8), Conf.WLanID, Conf.WirelessUserDescription)
                             End If
                         End If
                         Console.WriteLine("Create New Users Finish")
@@ -78,7 +78,7 @@ Module Module1
                                 ' name goes into Users whether or not AddWirelessUser succeeds.
                                 Dim Username = RandomPassword.GenerateUserName()
                                 Console.WriteLine("Username " & Username)
-                                AddWirelessUser(Username, 80000, "test1234", Conf.WLanID, Conf.WirelessUserDescription)
+                                AddWirelessUser(Username, 80000, RandomPassword.Generate(8, 8), Conf.WLanID, Conf.WirelessUserDescription)
                                 Dim wirelessuser As New WirelessUser
                                 wirelessuser.UserName = Username
                                 wirelessuser.SessionTime = Conf.SessionTimeout
@@ -132,8 +132,8 @@ Module Module1
                 Console.WriteLine("")
                 Console.WriteLine("Configuration file not found, creating new configuiration file.")
                 Console.WriteLine("")
-                ' A single space has length 1, so these placeholders pass the Length checks in
-                ' CheckConfiguration on the next run. This run only writes the file and contacts
+                ' CheckConfiguration trims values, so these single-space placeholders are reported
+                ' as missing on the next run. This run only writes the file and contacts
                 ' no controller.
                 Conf.Mailserver = " "
                 Conf.senderEmail = " "
@@ -179,31 +179,31 @@ Module Module1
             ' Any exception, such as a field left Nothing by deserialization, skips the assignment
             ' below, so the function returns False.
             If IsNothing(Conf) = False Then
-                If Conf.Mailserver.Length <= 0 Then
+                If Conf.Mailserver.Trim.Length <= 0 Then
                     Console.WriteLine("Kan ikke finde konfiguration fil. Opretter ny fil.")
                     allok = False
                 End If
-                If Conf.receptionsEmail.Length <= 0 Then
+                If Conf.receptionsEmail.Trim.Length <= 0 Then
                     Console.WriteLine("Der mangler en email adresse i konfigurations filen.")
                     allok = False
                 End If
-                If Conf.UsernameTag.Length <= 0 Then
+                If Conf.UsernameTag.Trim.Length <= 0 Then
                     Console.WriteLine("Der mangler et UsernameTag i konfigurations filen.")
                     allok = False
                 End If
-                If Conf.WirelesscontrollerIP.Length <= 0 Then
+                If Conf.WirelesscontrollerIP.Trim.Length <= 0 Then
                     Console.WriteLine("Der mangler at angives en WirlessControler IP Adresse i konfigurations filen.")
                     allok = False
                 End If
-                If Conf.WRCommunity.Length <= 0 Then
+                If Conf.WRCommunity.Trim.Length <= 0 Then
                     Console.WriteLine("Der mangler at angives en WRcommunity konfigurations filen.")
                     allok = False
                 End If
-                If Conf.usertablefilename.Length <= 0 Then
+                If Conf.usertablefilename.Trim.Length <= 0 Then
                     Console.WriteLine("Der mangler at blive angivet et filnavn for usertablefilename i  konfigurations filen.")
                     allok = False
                 End If
-                If Conf.senderEmail.Length <= 0 Then
+                If Conf.senderEmail.Trim.Length <= 0 Then
                     Console.WriteLine("Der mangler at blive angivet en Email adresse for afsendelse af mail i  konfigurations filen.")
                     allok = False
                 End If
@@ -448,9 +448,9 @@ Module Module1
             Dim str As String = StrToDecStr(UserName)
             Dim userlength As Integer = UserName.Length
 
-            ' A user counts as existing only when its WLAN ID column reads exactly "1". Any other
-            ' value, or an error, counts as absent, and the caller then tries to add the user.
-            If snmpinfo.SNMPGet(Conf.WirelesscontrollerIP, Conf.WRCommunity, 2, "1.3.6.1.4.1.14179.2.5.10.1.2." & (userlength) & "." & str, 5000) = "1" Then
+            ' A user counts as existing only when its WLAN ID column reads the configured WLanID.
+            ' Any other value, or an error, counts as absent, and the caller then tries to add the user.
+            If snmpinfo.SNMPGet(Conf.WirelesscontrollerIP, Conf.WRCommunity, 2, "1.3.6.1.4.1.14179.2.5.10.1.2." & (userlength) & "." & str, 5000) = CStr(Conf.WLanID) Then
                 Return True
             Else
                 Return False
@@ -558,6 +558,7 @@ Module Module1
             End If
 
         Catch ex As Exception
+            Console.WriteLine("Error in ShowLocalNetUsers " & ex.Message)
         End Try
     End Sub
 
@@ -591,14 +592,21 @@ Module Module1
             Dim serializer As System.Xml.Serialization.XmlSerializer = New System.Xml.Serialization.XmlSerializer(GetType(Wirelessconf))
             ' FileMode.Create overwrites any existing settings file.
             Dim stream As FileStream = New FileStream(AgentPath & "/settings.xml", FileMode.Create)
-            Dim writersettings As XmlWriterSettings = New XmlWriterSettings()
-            ' The default labels contain Danish letters. Code page 1252 must match the encoding
-            ' that LoadSettings reads with.
-            writersettings.Encoding = System.Text.Encoding.GetEncoding(1252)
-            writersettings.Indent = True
-            Dim writer As XmlWriter = XmlWriter.Create(stream, writersettings)
-            serializer.Serialize(writer, Conf)
-            stream.Close()
+            Dim writer As XmlWriter = Nothing
+            Try
+                Dim writersettings As XmlWriterSettings = New XmlWriterSettings()
+                ' The default labels contain Danish letters. Code page 1252 must match the encoding
+                ' that LoadSettings reads with.
+                writersettings.Encoding = System.Text.Encoding.GetEncoding(1252)
+                writersettings.Indent = True
+                writer = XmlWriter.Create(stream, writersettings)
+                serializer.Serialize(writer, Conf)
+            Finally
+                If Not IsNothing(writer) Then
+                    writer.Close()
+                End If
+                stream.Close()
+            End Try
             serializer = Nothing
             Return True
         Catch ex As Exception

@@ -527,6 +527,7 @@ Public Class Form1
             d = New PutInfoToListView(AddressOf PutToListView)
             notfound = New UpdateNotFoundDevices(AddressOf UpdateNotFoundDeviceToListView)
             found = New UpdateFoundDevices(AddressOf UpdateFoundDeviceToListView)
+            ScannedDeviceList.Clear()
 
             OpenFileDialog1.Filter = "(*.xml)|*.xml"
             Dim results As DialogResult = OpenFileDialog1.ShowDialog()
@@ -548,7 +549,7 @@ Public Class Form1
                 ListView1.EndUpdate()
             End If
         Catch ex As Exception
-
+            MsgBox("Error in Load Devicelist " + ex.Message)
         End Try
     End Sub
 

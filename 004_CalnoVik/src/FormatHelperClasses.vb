@@ -97,9 +97,36 @@ Public Class ListViewLongItemSorter
             End If
 
         Catch ex As Exception
-            Return -1
+            Dim t1 As String = CType(x, ListViewItem).SubItems(ColumnToSort).Text
+            Dim t2 As String = CType(y, ListViewItem).SubItems(ColumnToSort).Text
+            Dim v1, v2 As Long
+            Dim n1 As Boolean = TryToLong(t1, v1)
+            Dim n2 As Boolean = TryToLong(t2, v2)
+            Dim fallback As Integer
+            If n1 And n2 Then
+                fallback = v1.CompareTo(v2)
+            ElseIf n1 Then
+                fallback = 1
+            ElseIf n2 Then
+                fallback = -1
+            Else
+                fallback = String.CompareOrdinal(t1, t2)
+            End If
+            If (ColumnOrder = SortOrder.Descending) Then
+                fallback *= -1
+            End If
+            Return fallback
         End Try
 
+    End Function
+
+    Private Function TryToLong(ByVal s As String, ByRef v As Long) As Boolean
+        Try
+            v = CLng(s)
+            Return True
+        Catch ex As Exception
+            Return False
+        End Try
     End Function
 
 End Class

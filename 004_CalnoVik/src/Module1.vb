@@ -65,7 +65,7 @@ Module Module1
     Public Function PingDevice(ByVal device As String, ByVal timeout As Integer) As PingReplyStatus
         Dim thisStatus As New PingReplyStatus
         Try
-            Dim pingTarget As Ping = New Ping
+            Using pingTarget As Ping = New Ping
             Dim pingResults As PingReply
 
             ' Send throws for an unresolvable host, and the Catch turns that into a failed status.
@@ -83,6 +83,7 @@ Module Module1
                 thisStatus.Status = False
                 Return thisStatus
             End If
+            End Using
 
 
         Catch ex As Exception
@@ -104,9 +105,11 @@ Module Module1
 
             serializer = New XmlSerializer(GetType(List(Of DiscoveredDevice)))
             strmWriter = New FileStream(Apppath, FileMode.Create, FileAccess.ReadWrite, FileShare.ReadWrite)
-            serializer.Serialize(strmWriter, DeviceCollection)
-
-            strmWriter.Close()
+            Try
+                serializer.Serialize(strmWriter, DeviceCollection)
+            Finally
+                strmWriter.Close()
+            End Try
             strmWriter = Nothing
             serializer = Nothing
 
@@ -143,9 +146,11 @@ Module Module1
 
             serializer = New XmlSerializer(GetType(WMICredentialsCollection))
             strmWriter = New FileStream(Apppath, FileMode.Create, FileAccess.ReadWrite, FileShare.ReadWrite)
-            serializer.Serialize(strmWriter, WMICred)
-
-            strmWriter.Close()
+            Try
+                serializer.Serialize(strmWriter, WMICred)
+            Finally
+                strmWriter.Close()
+            End Try
             strmWriter = Nothing
             serializer = Nothing
         Catch ex As Exception
@@ -162,9 +167,11 @@ Module Module1
 
             serializer = New XmlSerializer(GetType(SNMPCommunityCollection))
             strmWriter = New FileStream(Apppath, FileMode.Create, FileAccess.ReadWrite, FileShare.ReadWrite)
-            serializer.Serialize(strmWriter, SNMPCred)
-
-            strmWriter.Close()
+            Try
+                serializer.Serialize(strmWriter, SNMPCred)
+            Finally
+                strmWriter.Close()
+            End Try
             strmWriter = Nothing
             serializer = Nothing
         Catch ex As Exception
@@ -184,9 +191,11 @@ Module Module1
 
             serializer = New XmlSerializer(GetType(List(Of DeviceCredential)))
             strmWriter = New FileStream(Apppath, FileMode.Create, FileAccess.ReadWrite, FileShare.ReadWrite)
-            serializer.Serialize(strmWriter, Credentials)
-
-            strmWriter.Close()
+            Try
+                serializer.Serialize(strmWriter, Credentials)
+            Finally
+                strmWriter.Close()
+            End Try
             strmWriter = Nothing
             serializer = Nothing
         Catch ex As Exception
@@ -205,9 +214,12 @@ Module Module1
                 If Credentials IsNot Nothing Then
                     Credentials.Clear()
                 End If
-                ' LoadDeviceCredentials returns Nothing on a parse error, which leaves Credentials
-                ' as Nothing rather than an empty list.
+                ' LoadDeviceCredentials returns Nothing on a parse error, in which case Credentials
+                ' is reset to an empty list.
                 Credentials = LoadDeviceCredentials(Apppath & "\credentials.xml")
+                If Credentials Is Nothing Then
+                    Credentials = New List(Of DeviceCredential)
+                End If
             Else
             End If
 
@@ -242,8 +254,12 @@ Module Module1
                 serializer = New XmlSerializer(GetType(List(Of DeviceCredential))) 'Tell it what to expect
                 strmReader = New FileStream(mypath, FileMode.Open)
 
-                Dim thisCollection As List(Of DeviceCredential) = serializer.Deserialize(strmReader)
-                strmReader.Close()
+                Dim thisCollection As List(Of DeviceCredential)
+                Try
+                    thisCollection = serializer.Deserialize(strmReader)
+                Finally
+                    strmReader.Close()
+                End Try
                 strmReader = Nothing
                 serializer = Nothing
 
@@ -270,8 +286,12 @@ Module Module1
                 serializer = New XmlSerializer(GetType(WMICredentialsCollection)) 'Tell it what to expect
                 strmReader = New FileStream(mypath, FileMode.Open)
 
-                Dim thisCollection As WMICredentialsCollection = serializer.Deserialize(strmReader)
-                strmReader.Close()
+                Dim thisCollection As WMICredentialsCollection
+                Try
+                    thisCollection = serializer.Deserialize(strmReader)
+                Finally
+                    strmReader.Close()
+                End Try
                 strmReader = Nothing
                 serializer = Nothing
 
@@ -297,8 +317,12 @@ Module Module1
                 serializer = New XmlSerializer(GetType(SNMPCommunityCollection)) 'Tell it what to expect
                 strmReader = New FileStream(mypath, FileMode.Open)
 
-                Dim thisCollection As SNMPCommunityCollection = serializer.Deserialize(strmReader)
-                strmReader.Close()
+                Dim thisCollection As SNMPCommunityCollection
+                Try
+                    thisCollection = serializer.Deserialize(strmReader)
+                Finally
+                    strmReader.Close()
+                End Try
                 strmReader = Nothing
                 serializer = Nothing
 
@@ -325,7 +349,7 @@ Module Module1
                 File.Delete(Apppath)
             End If
 
-            Dim write As StreamWriter = New StreamWriter(Apppath)
+            Using write As StreamWriter = New StreamWriter(Apppath)
 
             For Each device As DiscoveredDevice In myCollection
                 ' Writes one semicolon-separated line per device, with no header row.
@@ -333,6 +357,7 @@ Module Module1
                                 & device.SNMP_SystemDescription & ";" & device.WMIOperatingSystem)
             Next
             write.Close()
+            End Using
 
         Catch ex As Exception
 

@@ -103,7 +103,7 @@ Public Class SNMPCommunityCollection
             Dim i As Long = 0
 
 
-            For i = 0 To SNMPArray.Count
+            For i = 0 To SNMPArray.Count - 1
                 Found = CType(SNMPArray(CInt(i)), SNMPCommunity)
                 If Found.CommunityName = Community Then
                     Return CInt(i)

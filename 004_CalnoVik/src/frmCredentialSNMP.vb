@@ -96,7 +96,7 @@ Public Class frmCredentialSNMP
                 End If
                 Dim ais As ActionResult
                 ais = UpdateDeviceCredential(Me.SelectedCredential)
-                If ais.Status = True Then
+                If ais.Status = False Then
                     MsgBox("Failed to Update SNMP Credential", MsgBoxStyle.Critical, "Update SNMP Credential")
                     Exit Sub
                 Else

@@ -55,9 +55,9 @@ Public Class frmCredentialWMI
                 SelectedCredential.Domain = txtDomain.Text
 
                 ' If EditCredential was never called, SelectedCredential is Nothing, and the
-                ' exception is caught silently without saving.
+                ' exception is caught and reported without saving.
                 Dim UpdateResult = UpdateDeviceCredential(SelectedCredential)
-                If UpdateResult.Status Then
+                If Not UpdateResult.Status Then
                     MsgBox("Failed to Update WMI Credential", MsgBoxStyle.Critical, "Update WMI Credential")
                 Else
                     RaiseEvent CredentialAddedSucessfully()
@@ -66,6 +66,7 @@ Public Class frmCredentialWMI
             End If
 
         Catch ex As System.Exception
+            MsgBox("Failed to apply WMI Credential: " & ex.Message, MsgBoxStyle.Critical, "WMI Credential")
         Finally
         End Try
     End Sub

@@ -56,7 +56,7 @@ Public Class frmCredentialWeb
                 SelectedCredential.Username = txtUsername.Text
                 SelectedCredential.Password = txtPassword.Text
                 Dim ar As ActionResult = UpdateDeviceCredential(SelectedCredential)
-                If ar.Status = True Then
+                If ar.Status = False Then
                     MsgBox("Failed to Update Web Credential", MsgBoxStyle.Critical, "Update Web Credential")
                 Else
                     RaiseEvent CredentialAddedSucessfully()
@@ -66,6 +66,7 @@ Public Class frmCredentialWeb
             End If
 
         Catch ex As Exception
+            MsgBox("Failed to apply Web Credential settings: " & ex.Message, MsgBoxStyle.Critical, Title:="Web Credential")
         Finally
         End Try
 

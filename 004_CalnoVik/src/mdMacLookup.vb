@@ -11,7 +11,7 @@ Module mdMacLookup
     ''' returns Nothing.
     ''' </summary>
     Public Function LoadMacLookupList(ByVal Path As String) As List(Of MacAddressLookup)
-        Dim mWriter As XmlTextReader
+        Dim mWriter As XmlTextReader = Nothing
         Dim mlstMacAddresses As New List(Of MacAddressLookup)
 
         Try
@@ -52,6 +52,10 @@ Module mdMacLookup
         Catch ex As Exception
             MsgBox("Error in Loading Mac Lookup table", vbCritical, "Mac Lookup Table")
             LoadMacLookupList = Nothing
+        Finally
+            If (mWriter IsNot Nothing) Then
+                mWriter.Close()
+            End If
         End Try
 
     End Function
@@ -65,9 +69,9 @@ Module mdMacLookup
 
         Try
             If (System.IO.File.Exists(Path)) Then
-                ' ReadWrite access needs write permission on the file; FileShare.ReadWrite lets it
+                ' Read access needs only read permission on the file; FileShare.ReadWrite lets it
                 ' open while another process has it open.
-                Using mFileReader As New FileStream(Path, FileMode.Open, FileAccess.ReadWrite, FileShare.ReadWrite)
+                Using mFileReader As New FileStream(Path, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
                     Return X.Deserialize(mFileReader)
                 End Using
             Else

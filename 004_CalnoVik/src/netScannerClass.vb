@@ -71,9 +71,16 @@ Public Class netScannerClass
 
                     ' Parallel.ForEach blocks until every address is done, so ScanEnd is raised
                     ' only after all DeviceFound and DeviceNotFound events.
+                    Dim foundHandler As DeviceFoundEventHandler = Sub(found As DiscoveredDevice)
+                                                                      SyncLock devicelist
+                                                                          devicelist.Add(found)
+                                                                      End SyncLock
+                                                                  End Sub
+                    AddHandler DeviceFound, foundHandler
                     Parallel.ForEach(idxList, parallelOptions, Sub(dev)
                                                                    ScanDevice(dev, Credentials, PingTimeout, SNMPTimeout, UseArp, UseWMI, UseSNMP, UseRedFish)
                                                                End Sub)
+                    RemoveHandler DeviceFound, foundHandler
 
                 End If
             Else

@@ -291,8 +291,8 @@ Public Class EvtelinTests
 
     ''' <summary>
     ''' v3 credentials: an AuthProtocol name outside the list ("SHA" for SHA1) picks no provider, and PrivProtocol
-    ''' "DEFAULT" means no authentication and no privacy whatever AuthProtocol says: a user that needs both gets no
-    ''' answer either way (the names that work: GartaDorSnmpTests).
+    ''' "DEFAULT" means no privacy: a user that needs both gets no answer either way (the names that work:
+    ''' GartaDorSnmpTests).
     ''' </summary>
     <Theory>
     <InlineData("SHA", "AES")>

@@ -300,9 +300,10 @@ Public Class GartaDorSnmpTests
         Assert.Equal(location, Agent.NetworkAgentSNMPget(Host, "1.3.6.1.2.1.1.6.0", c, 2000).Value)
     End Sub
 
-    ''' <summary>noAuthNoPriv (DEFAULT/DEFAULT) and authPriv with each hash and cipher both sides know.</summary>
+    ''' <summary>noAuthNoPriv (DEFAULT/DEFAULT), authNoPriv (SHA1/DEFAULT) and authPriv with each hash and cipher both sides know.</summary>
     <Theory>
     <InlineData("gdnoauth", "DEFAULT", "DEFAULT")>
+    <InlineData("gdsha1auth", "SHA1", "DEFAULT")>
     <InlineData("gdmd5des", "MD5", "DES")>
     <InlineData("gdsha256aes192", "SHA256", "AES192")>
     <InlineData("gdsha384des", "SHA384", "DES")>

@@ -61,7 +61,7 @@ Public Class CallBackEvtelinNetworkAgent
     Public Function NetworkAgentSNMPgetnextArray(IPAddress As String, SNMPValues As List(Of SNMP_Data_Value), Cred As DeviceCredential, Timeout As Integer) As List(Of SNMP_Walk_Data) Implements IXRAVIO.Evtelin.Agent.Contracts.ICallBackEvtelinNetworkAgent.NetworkAgentSNMPgetnextArray
         Dim ResultValues As New List(Of SNMP_Walk_Data)
         Try
-            ResultValues = SNMPGetNextArray(IPAddress, SNMPValues, Cred, Cred.Timeout)
+            ResultValues = SNMPGetNextArray(IPAddress, SNMPValues, Cred, Timeout)
             Return ResultValues
         Catch ex As Exception
             Return Nothing
@@ -85,11 +85,11 @@ Public Class CallBackEvtelinNetworkAgent
             For Each SNMPVal As SNMP_Data_Value In SNMPValues
                 If Cred.ProtocolVersion = 1 Or Cred.ProtocolVersion = 2 Then
                     Console.WriteLine(DateTime.Now & " SNMPGetNextArray v1/v2" & IPAddress & " - " & SNMPVal.OID)
-                    Dim tmplist As List(Of SNMP_Walk_Data) = SNMP_walkV2(IPAddress, SNMPVal.OID, Cred, Cred.Timeout, SNMPWalkMethod.WalkWithinSubtree)
+                    Dim tmplist As List(Of SNMP_Walk_Data) = SNMP_walkV2(IPAddress, SNMPVal.OID, Cred, Timeout, SNMPWalkMethod.WalkWithinSubtree)
                     If Not tmplist Is Nothing Then ResultValues.AddRange(tmplist)
                 ElseIf Cred.ProtocolVersion = 3 Then
                     Console.WriteLine(DateTime.Now & " SNMPGetNextArray v3" & IPAddress & " - " & SNMPVal.OID)
-                    Dim tmplist As List(Of SNMP_Walk_Data) = SNMP_walkV3(IPAddress, SNMPVal.OID, Cred, Cred.Timeout, SNMPWalkMethod.WalkWithinSubtree)
+                    Dim tmplist As List(Of SNMP_Walk_Data) = SNMP_walkV3(IPAddress, SNMPVal.OID, Cred, Timeout, SNMPWalkMethod.WalkWithinSubtree)
                     If Not tmplist Is Nothing Then ResultValues.AddRange(tmplist)
                 End If
             Next
@@ -177,13 +177,12 @@ Public Class CallBackEvtelinNetworkAgent
                     End Select
 
                     ' The privacy providers take the authentication provider because the privacy
-                    ' key is derived through the same hash. DEFAULT uses DefaultPair, which is no
-                    ' authentication and no privacy, so the AuthenticationProvider picked above
-                    ' plays no part in that case.
+                    ' key is derived through the same hash. DEFAULT keeps the AuthenticationProvider
+                    ' picked above without privacy, and uses DefaultPair when none was picked.
                     Select Case Cred.PrivProtocol
                         Case "DEFAULT"
                             'Implies no encryption
-                            PrivacyProvider = Lextm.SharpSnmpLib.Security.DefaultPrivacyProvider.DefaultPair
+                            PrivacyProvider = If(AuthenticationProvider Is Nothing, Lextm.SharpSnmpLib.Security.DefaultPrivacyProvider.DefaultPair, New Lextm.SharpSnmpLib.Security.DefaultPrivacyProvider(AuthenticationProvider))
                         Case "DES"
                             PrivacyProvider = New Lextm.SharpSnmpLib.Security.DESPrivacyProvider(New Lextm.SharpSnmpLib.OctetString(Cred.PrivPassword), AuthenticationProvider)
                         Case "3DES"
@@ -256,6 +255,7 @@ Public Class CallBackEvtelinNetworkAgent
                     Console.WriteLine("NetworkAgent_SNMPGETv3_Windows " & IPAddress & " OID " & RetVal.OID & " Value " & RetVal.Value.ToString)
                     Return RetVal
                 Else
+                    RetVal = New SNMP_Data
                     RetVal.OID = SNMPValues.OID
                     RetVal.Status = False
                     RetVal.StatusText = "SNMPGetV3 Failed"
@@ -545,7 +545,7 @@ Public Class CallBackEvtelinNetworkAgent
                     Select Case Cred.PrivProtocol
                         Case "DEFAULT"
                             'Implies no encryption
-                            PrivacyProvider = Lextm.SharpSnmpLib.Security.DefaultPrivacyProvider.DefaultPair
+                            PrivacyProvider = If(AuthenticationProvider Is Nothing, Lextm.SharpSnmpLib.Security.DefaultPrivacyProvider.DefaultPair, New Lextm.SharpSnmpLib.Security.DefaultPrivacyProvider(AuthenticationProvider))
                         Case "DES"
                             PrivacyProvider = New Lextm.SharpSnmpLib.Security.DESPrivacyProvider(New Lextm.SharpSnmpLib.OctetString(Cred.PrivPassword), AuthenticationProvider)
                         Case "3DES"
@@ -661,7 +661,7 @@ Public Class CallBackEvtelinNetworkAgent
             For Each SNMPValue In SNMPValues
                 VarToGet.Add(New Lextm.SharpSnmpLib.Variable(New Lextm.SharpSnmpLib.ObjectIdentifier(SNMPValue.OID)))
             Next
-            TempResult = Lextm.SharpSnmpLib.Messaging.Messenger.Get(myVersion, New Net.IPEndPoint(Net.IPAddress.Parse(IPAddress), Port), New Lextm.SharpSnmpLib.OctetString(Cred.CommunityRead), VarToGet, Cred.Timeout)
+            TempResult = Lextm.SharpSnmpLib.Messaging.Messenger.Get(myVersion, New Net.IPEndPoint(Net.IPAddress.Parse(IPAddress), Port), New Lextm.SharpSnmpLib.OctetString(Cred.CommunityRead), VarToGet, Timeout)
 
             If Not IsNothing(TempResult) Then
                 If TempResult.Count > 0 Then
@@ -729,7 +729,7 @@ Public Class CallBackEvtelinNetworkAgent
                     Select Case Cred.PrivProtocol
                         Case "DEFAULT"
                             'Implies no encryption
-                            PrivacyProvider = Lextm.SharpSnmpLib.Security.DefaultPrivacyProvider.DefaultPair
+                            PrivacyProvider = If(AuthenticationProvider Is Nothing, Lextm.SharpSnmpLib.Security.DefaultPrivacyProvider.DefaultPair, New Lextm.SharpSnmpLib.Security.DefaultPrivacyProvider(AuthenticationProvider))
                         Case "DES"
                             PrivacyProvider = New Lextm.SharpSnmpLib.Security.DESPrivacyProvider(New Lextm.SharpSnmpLib.OctetString(Cred.PrivPassword), AuthenticationProvider)
                         Case "3DES"
@@ -992,7 +992,7 @@ Public Class CallBackEvtelinNetworkAgent
             Endpoint = New Net.IPEndPoint(Net.IPAddress.Parse(IPAddress), Port)
             ' Sets use CommunityWrite, not CommunityRead. Messenger.Set throws on an error status
             ' or a timeout, so reaching the next line means the agent accepted the value.
-            Lextm.SharpSnmpLib.Messaging.Messenger.[Set](MyVersion, Endpoint, New Lextm.SharpSnmpLib.OctetString(Cred.CommunityWrite), VarToGet, Cred.Timeout)
+            Lextm.SharpSnmpLib.Messaging.Messenger.[Set](MyVersion, Endpoint, New Lextm.SharpSnmpLib.OctetString(Cred.CommunityWrite), VarToGet, Timeout)
             Return_Value.Status = True
             Return_Value.StatusText = "SNMPSet OK"
             Return Return_Value
@@ -1076,7 +1076,7 @@ Public Class CallBackEvtelinNetworkAgent
                     Select Case Cred.PrivProtocol
                         Case "DEFAULT"
                             'Implies no encryption
-                            PrivacyProvider = Lextm.SharpSnmpLib.Security.DefaultPrivacyProvider.DefaultPair
+                            PrivacyProvider = If(AuthenticationProvider Is Nothing, Lextm.SharpSnmpLib.Security.DefaultPrivacyProvider.DefaultPair, New Lextm.SharpSnmpLib.Security.DefaultPrivacyProvider(AuthenticationProvider))
                         Case "DES"
                             PrivacyProvider = New Lextm.SharpSnmpLib.Security.DESPrivacyProvider(New Lextm.SharpSnmpLib.OctetString(Cred.PrivPassword), AuthenticationProvider)
                         Case "3DES"
@@ -1147,6 +1147,7 @@ Public Class CallBackEvtelinNetworkAgent
                     Console.WriteLine("NetworkAgent_SNMPSETv3_Windows " & IPAddress & " OID " & RetVal.OID & " Value " & RetVal.Value.ToString)
                     Return RetVal
                 Else
+                    RetVal = New SNMP_Data
                     RetVal.OID = SNMPValues.Item(0).OID
                     RetVal.Status = False
                     RetVal.StatusText = "SNMPSetV3 Failed"
@@ -1475,10 +1476,10 @@ Public Class CallBackEvtelinNetworkAgent
     End Function
 
     ''' <summary>
-    ''' Strips the first two bytes of a BER encoding, the tag and a one-byte length, and keeps only
+    ''' Strips the tag and length bytes of a BER encoding and keeps only
     ''' the content. Example: an OctetString "abc" encodes as 04 03 61 62 63 and comes back as 61 62
-    ''' 63. The two-byte skip fits encodings whose length takes one byte, which means content
-    ''' shorter than 128 bytes.
+    ''' 63. Content of 128 bytes or more uses a multi-byte length, and those length bytes are
+    ''' skipped as well.
     ''' </summary>
     Public Function SNMPDataToRaw(SNMPRawData As Byte()) As Byte()
         Dim tmpData As New List(Of Byte)
@@ -1488,7 +1489,9 @@ Public Class CallBackEvtelinNetworkAgent
                 ' An encoding of two bytes or fewer has no content. An empty OctetString (04 00)
                 ' or a null input therefore returns Nothing, not an empty array.
                 If SNMPRawData.Length > 2 Then
-                    For t = 2 To SNMPRawData.Length - 1
+                    Dim HeaderLength As Integer = 2
+                    If (SNMPRawData(1) And &H80) <> 0 Then HeaderLength = 2 + (SNMPRawData(1) And &H7F)
+                    For t = HeaderLength To SNMPRawData.Length - 1
                         tmpData.Add(SNMPRawData(t))
                     Next
                     Return tmpData.ToArray
@@ -1531,13 +1534,19 @@ Public Class CallBackEvtelinNetworkAgent
             ' False without starting anything.
             Dim BindingExists = (From b As SyslogBinding In mddefaults.AgentConfiguration.SyslogServerBinding Where b.IPBinding = Binding.IPBinding And b.PortBinding = Binding.PortBinding Select b).FirstOrDefault
             If IsNothing(BindingExists) Then
-                ' The binding enters the configuration before its listener starts. The Finally
+                ' The binding enters the configuration before its listener starts and leaves it
+                ' again if the start fails. The Finally
                 ' saves the configuration on every path, including a duplicate and a failed start.
                 mddefaults.AgentConfiguration.SyslogServerBinding.Add(Binding)
 
                 If Startup.AddAsyncServerToSyslogList(Binding) Then
-                    Return True
+                    SyncLock Startup.SysLogList
+                        Dim Listener As AsyncServer = Startup.SysLogList.Last
+                        If Listener.SyslogStatus = SyslogServerStatus.Running Then Return True
+                        Startup.SysLogList.Remove(Listener)
+                    End SyncLock
                 End If
+                mddefaults.AgentConfiguration.SyslogServerBinding.Remove(Binding)
             Else
                 Return False
             End If

@@ -133,6 +133,10 @@ Namespace Lextm.SharpSnmpLib.Security
             MyBase.New(PrivAlgorithm.None, Nothing, DefaultAuthenticationProvider.Instance)
         End Sub
 
+        Public Sub New(authentication As IAuthenticationProvider)
+            MyBase.New(PrivAlgorithm.None, Nothing, authentication)
+        End Sub
+
         Public Shared ReadOnly Property DefaultPair As IPrivacyProvider
             Get
                 Return _pair

@@ -173,7 +173,7 @@ Public Class GartaDor
 
                                 Else
                                     Console.WriteLine("Could not Uninstall " & ci.ElementAtOrDefault(1) & ", service not installed")
-                                    EventLog.WriteEntry(ci.ElementAtOrDefault(1), "Could not Uninstall " & ci.ElementAtOrDefault(1) & ", service not installed", Diagnostics.EventLogEntryType.Error, 203)
+                                    EventLog.WriteEntry("GartaDor", "Could not Uninstall " & ci.ElementAtOrDefault(1) & ", service not installed", Diagnostics.EventLogEntryType.Error, 203)
                                 End If
 
                             Else
@@ -417,13 +417,13 @@ Public Class GartaDor
     ''' <remarks></remarks>
     Public Shared Function GetInstaller() As AssemblyInstaller
         Try
-            ' If this constructor throws, the function returns Nothing. A caller's later Install
-            ' or Uninstall call then throws and lands in that caller's handler.
+            ' If this constructor throws, the exception is passed on to the caller and lands in
+            ' that caller's handler.
             Dim AssemblyInstaller As New AssemblyInstaller(GetType(GartaDor).Assembly, Nothing)
             AssemblyInstaller.UseNewContext = True
             Return AssemblyInstaller
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Function

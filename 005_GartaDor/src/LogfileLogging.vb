@@ -301,7 +301,7 @@ Public Class LogfileLogging
                             Else
                                 Exit For
                             End If
-                            If FirstRun Then
+                            If Not IsNothing(Logdata) Then
                                 Using sw = New IO.FileStream(Logdata.LogFilePath & "\" & Logdata.LogfileName, System.IO.FileMode.Append, System.IO.FileAccess.Write, System.IO.FileShare.ReadWrite)
                                     If debuglogFileQueueDataThread Then
                                     End If
@@ -381,6 +381,7 @@ Public Class LogfileLogging
                 ' The ThreadStart delegate doubles as this loop's monitor object. It is
                 ' released before the sleep below.
                 System.Threading.Monitor.Enter(logFileThreadStart)
+                Try
                 SyncLock LogQueue.SyncRoot
                     i = LogQueue.Count
                     If i > 0 Then
@@ -517,6 +518,12 @@ Public Class LogfileLogging
                     newtime = DateTime.Now.ToString("dd-MM-yyyy HH:mm:ss.fff")
                 End If
 
+                Catch ex As Exception
+                    Try
+                        RaiseEvent LogError("newWriteLogThread", mLogString & " " & ex.Message)
+                    Catch
+                    End Try
+                End Try
                 System.Threading.Monitor.Exit(logFileThreadStart)
                 Thread.Sleep(mLogFileTimerInterval)
                 endtimer = DateTime.Now.ToString("dd-MM-yyyy HH:mm:ss.fff")
@@ -737,6 +744,7 @@ Public Class LogfileLogging
                         If Not IsNothing(Logdata.Device) Then
                             If Logdata.Device.Length > 0 Then
                                 If LogFileCollection.Contains(Logdata.Device) Then
+                                    sw.Flush()
                                     LogFileCollection.Item(Logdata.Device).filesize = fs2.Length
                                     LogFileCollection.Item(Logdata.Device).lastwrite = DateTime.Now
                                 End If
@@ -779,7 +787,7 @@ Public Class LogfileLogging
 
                 If Not IO.File.Exists(ZipPath & ".zip") Then
                     RaiseEvent LogError("ZipIt", "Putting " & FilePath & " To Zip Archive : " & ZipPath & ".zip")
-                    Dim ZipStream As ICSharpCode.SharpZipLib.Zip.ZipOutputStream = New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(ZipPath & ".zip"))
+                    Using ZipStream As ICSharpCode.SharpZipLib.Zip.ZipOutputStream = New ICSharpCode.SharpZipLib.Zip.ZipOutputStream(File.Create(ZipPath & ".zip"))
                     ' SharpZipLib levels run from 0 (store) to 9 (smallest). 5 trades some
                     ' size for speed.
                     ZipStream.SetLevel(5)
@@ -824,6 +832,7 @@ Public Class LogfileLogging
                         ' cannot be read.
                         ZipStream.Finish()
                         ZipStream.Close()
+                    End Using
                     End Using
                 End If
             Else

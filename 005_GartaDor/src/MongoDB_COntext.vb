@@ -68,8 +68,9 @@ Public Class MongoDB_COntext
                     _FirepowerCollection.InsertOne(ParseFirepowerEent(Syslog, Syslog.ToString))
                 End If
             End If
+            Return Not IsNothing(_syslogCollection)
         Catch ex As Exception
-
+            Return False
         End Try
     End Function
     ''' <summary>

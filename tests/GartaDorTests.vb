@@ -101,11 +101,14 @@ Public Class GartaDorTests
         Assert.Equal(514, c.SyslogServerBinding.Single().PortBinding)
     End Sub
 
-    <Fact>
-    Public Sub G4_SyslogDatagramsThatPassTheFilterLandInTheSourcesLogFile()
+    ''' <summary>The agent creates a log folder that does not exist yet.</summary>
+    <Theory>
+    <InlineData(True)>
+    <InlineData(False)>
+    Public Sub G4_SyslogDatagramsThatPassTheFilterLandInTheSourcesLogFile(logFolderExists As Boolean)
         Dim port As Integer = FreeUdpPort()
         Dim logs As String = Path.Combine(Dir, "logs")
-        Directory.CreateDirectory(logs)
+        If logFolderExists Then Directory.CreateDirectory(logs)
         Dim c As New NetworkAgentConfigurationClass With {.ReconnectTime = 300, .ConnectionTimeout = 300, .ManagementServer = "127.0.0.1", .Port = FreeUdpPort(), .EnableSyslogServer = True, .LogPath = logs}
         c.SyslogServerBinding.Add(New SyslogBinding With {.IPBinding = "127.0.0.1", .PortBinding = port})
         Dim lc As New SyslogLogConfiguration With {.IPAddress = "127.0.0.1", .LogToFile = True}

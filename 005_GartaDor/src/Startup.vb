@@ -58,6 +58,12 @@ Module Startup
                                 End If
                                 LogPath = AgentConfiguration.LogPath
                                 ' start the Log filewriter
+                                If Directory.Exists(LogPath) = False Then
+                                    Try
+                                        Directory.CreateDirectory(LogPath)
+                                    Catch ex As Exception
+                                    End Try
+                                End If
                                 If Directory.Exists(LogPath) = True Then
                                     Logger = New LogfileLogging(LogFileType.SYSLOG, "Syslog", 5000)
                                 End If
@@ -96,7 +102,10 @@ Module Startup
             End If ' if Agentpath <> ""
 
         Catch ex As Exception
-
+            Try
+                mddefaults.DebugEventlog.WriteEntry("Error in StartGartaDorWorkerThread " & ex.Message.ToString, EventLogEntryType.Error)
+            Catch
+            End Try
         End Try
 
     End Sub
@@ -261,9 +270,11 @@ Module Startup
                 End If
                 Dim xs As New XmlSerializer(GetType(NetworkAgentConfigurationClass))
                 Dim writer As New FileStream(AgentPath & "/networkagent.conf", FileMode.Create)
-
-                xs.Serialize(writer, AgentConfiguration)
-                writer.Close()
+                Try
+                    xs.Serialize(writer, AgentConfiguration)
+                Finally
+                    writer.Close()
+                End Try
                 writer = Nothing
                 xs = Nothing
             Else
@@ -284,9 +295,11 @@ Module Startup
             If Not IsNothing(SNMPWalkData) Then
                 Dim xs As New XmlSerializer(GetType(List(Of SNMP_Walk_Data)))
                 Dim writer As New FileStream(Path, FileMode.Create)
-
-                xs.Serialize(writer, SNMPWalkData)
-                writer.Close()
+                Try
+                    xs.Serialize(writer, SNMPWalkData)
+                Finally
+                    writer.Close()
+                End Try
                 writer = Nothing
                 xs = Nothing
             Else

@@ -129,7 +129,7 @@ Module wcfNetworkAgentClient
             Dim compname As String = Environment.MachineName
             Return MID & "-" & compname
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Function
@@ -156,14 +156,22 @@ Module wcfNetworkAgentClient
     Public Sub CloseAgentConnection()
         Try
             If IsNothing(factory) = False Then
-                factory.Close()
+                If factory.State = CommunicationState.Faulted Then
+                    factory.Abort()
+                Else
+                    factory.Close()
+                End If
                 epAddress = Nothing
                 factory = Nothing
                 nsClient = Nothing
                 conText = Nothing
             End If
         Catch ex As Exception
-
+            If IsNothing(factory) = False Then factory.Abort()
+            epAddress = Nothing
+            factory = Nothing
+            nsClient = Nothing
+            conText = Nothing
         End Try
     End Sub
 

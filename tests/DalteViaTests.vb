@@ -280,7 +280,7 @@ Public Class DalteViaTests
         ds.Tables.Add(t)
         Dim data = dalteVia.AvailabilityModule.DataSetToAvailabilityData("127.0.0.11", ds)
         Assert.Equal({DeviceStatus.StatusUp, DeviceStatus.StatusUp, DeviceStatus.StatusDown, DeviceStatus.StatusUp}, data.Select(Function(d) d.Availability).ToArray)
-        Assert.Null(dalteVia.AvailabilityModule.DataSetToAvailabilityData("127.0.0.11", Nothing))
+        Assert.Empty(dalteVia.AvailabilityModule.DataSetToAvailabilityData("127.0.0.11", Nothing))
     End Sub
 
     <Fact>

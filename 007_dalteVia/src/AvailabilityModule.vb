@@ -45,8 +45,7 @@ Module AvailabilityModule
                         For Each condition In Rule.Conditions
                             ' The 5-minute buckets feed the per-device counts and the slot
                             ' grouping below. If a query fails, DataSetToAvailabilityData
-                            ' returns Nothing, AddRange throws, and the outer Catch ends the
-                            ' whole run.
+                            ' returns an empty list, so that device adds no rows.
                             DeviceDataList.AddRange(DataSetToAvailabilityData(condition.Name, getDeviceAvailabilityByMinuteIntervalSLA(condition.Name, startTime, stopTime, 5, m.SLAPeriod)))
                         Next
 
@@ -139,9 +138,9 @@ Module AvailabilityModule
             Dim dbquery As String
 
             ' Same query as getDeviceAvailabilityByMinuteInterval plus the SLAPeriodToSQL
-            ' fragment. That fragment is joined straight onto the device number with no space
-            ' between them.
-            dbquery = "select dateadd([minute], datediff([minute],0,DATEADD([second], timecollected, '1/1/1970')) / " + MinuteInterval.ToString + " * " + MinuteInterval.ToString + ", 0) as 'Time of day', avg(availability) as 'Availability', Maintenance as 'Maintenance' from Availability where timecollected between " + _datetimefrom.ToString + " And " + _datetimeto.ToString + " And device = " + INET_ATON(device).ToString + SLAPeriodToSQL(SLAPeriod) + " group by dateadd([minute], datediff([minute],0,DATEADD([second], timecollected, '1/1/1970')) / " + MinuteInterval.ToString + " * " + MinuteInterval.ToString + ", 0), Maintenance order by 'Time of day' asc"
+            ' fragment and a sample count per row. That fragment is joined straight onto the
+            ' device number with no space between them.
+            dbquery = "select dateadd([minute], datediff([minute],0,DATEADD([second], timecollected, '1/1/1970')) / " + MinuteInterval.ToString + " * " + MinuteInterval.ToString + ", 0) as 'Time of day', avg(availability) as 'Availability', Maintenance as 'Maintenance', count(*) as 'Samples' from Availability where timecollected between " + _datetimefrom.ToString + " And " + _datetimeto.ToString + " And device = " + INET_ATON(device).ToString + SLAPeriodToSQL(SLAPeriod) + " group by dateadd([minute], datediff([minute],0,DATEADD([second], timecollected, '1/1/1970')) / " + MinuteInterval.ToString + " * " + MinuteInterval.ToString + ", 0), Maintenance order by 'Time of day' asc"
 
             Return mgr.GetDataset(dbquery, 0, 0, "", "", "").Data
         Catch ex As Exception
@@ -340,11 +339,11 @@ Module AvailabilityModule
                     result.Add(item)
                 Next
             End If
-            ' On any exception, including a Nothing DataSet, the function falls through and
-            ' returns Nothing, not an empty list.
+            ' On any exception, including a Nothing DataSet, the function returns an empty
+            ' list.
             Return result
         Catch ex As Exception
-
+            Return New List(Of AvailabilityData)
         End Try
     End Function
 
@@ -376,7 +375,7 @@ Module AvailabilityModule
             End If
             Return result
         Catch ex As Exception
-
+            Return New List(Of AvailabilityData)
         End Try
     End Function
 
@@ -430,14 +429,21 @@ Module AvailabilityModule
     Public Function getDataFromAvailabilityArray(availdate As Date, data As DataSet) As Integer
         Try
             If Not IsNothing(data.Tables(0)) AndAlso data.Tables(0).Rows.Count > 0 Then
+                Dim total As Double = 0
+                Dim samples As Double = 0
                 For Each row As DataRow In data.Tables(0).Rows
-                    ' Returns the first row for that day. A day split into maintenance and
-                    ' non-maintenance rows has two rows, and only one of them is used. A day
-                    ' with no row returns 0, the same as a fully down day.
+                    ' Combines all rows for that day. A day split into maintenance and
+                    ' non-maintenance rows is weighted by each row's sample count when the
+                    ' data carries one. A day with no row returns 0, the same as a fully down day.
                     If CDate(row(0)) = availdate Then
-                        Return CInt(row(1).ToString)
+                        Dim weight As Double = If(data.Tables(0).Columns.Count > 3, CDbl(row(3)), 1)
+                        total += CDbl(row(1)) * weight
+                        samples += weight
                     End If
                 Next
+                If samples > 0 Then
+                    Return CInt(total / samples)
+                End If
             End If
             Return CInt("0")
         Catch ex As Exception

@@ -220,6 +220,10 @@ Public Class DalteViaDeviceTests
     Public Sub Job9_10_11_CopyThroughTheAgentEndsSuccessful(Choice As String)
         Dim output As String = D.Run("1|" & Choice & "|")
         Assert.Contains("Return Val 3" & vbLf & "Successfull", output)
+        ' The backup file name the copy row holds is a valid path on the server
+        Dim names = New LanroZo.SNMP_Info().WalkSubTree2("127.0.0.11", "public", 2, "1.3.6.1.4.1.9.9.96.1.1.1.1.6", 3000, 16161)
+        Assert.NotEmpty(names)
+        Assert.All(names, Sub(n) Assert.DoesNotMatch("[/: ]", n.Value.ToString))
     End Sub
 
     <Fact>

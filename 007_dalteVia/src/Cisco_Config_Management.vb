@@ -42,8 +42,13 @@ Module Cisco_Config_Management
             ' for the same row.
             While True
 
-                If NetworkAgentCopyConfig_GetCopyState(DeviceIP, Cred, 102) = "Failed" Then
+                Dim CopyState As String = NetworkAgentCopyConfig_GetCopyState(DeviceIP, Cred, 102)
+                If CopyState = "Failed" Then
                     NetworkAgentCopyConfig_GetFailCause(DeviceIP, Cred, 102)
+                    Exit While
+                End If
+                If CopyState = "Successful" Then
+                    Exit While
                 End If
 
                 System.Threading.Thread.Sleep(5000)
@@ -235,6 +240,7 @@ Module Cisco_Config_Management
 
             objSNMP = New FGGeneral.SNMP_Data
             objSNMP = mgr.NetworkAgent_SNMPSet(NetworkAgentID, DeviceIP, objSNMPData, Cred, 10000)
+            Return objSNMP
 
 
 
@@ -318,6 +324,7 @@ Module Cisco_Config_Management
             objSNMPdata.Add(dvOID)
 
             objSNMP = mgr.NetworkAgent_SNMPSet(NetworkAgentID, DeviceIP, objSNMPdata, SNMPCred, 10000)
+            Return objSNMP
 
         Catch ex As Exception
         End Try
@@ -343,7 +350,7 @@ Module Cisco_Config_Management
         Dim SNMPCredentials As FGGeneral.DeviceCredential
 
         ' Each call picks a random row index, so separate runs against one device seldom share a
-        ' row. The destroy at the head of the SET clears any leftover row with this index.
+        ' row. The destroy sent before the SET clears any leftover row with this index.
         Dim SessionID As Integer = FGGeneral.mdSyslogFunctions.getRandomInt(1, 254)
 
         'creating backup file name
@@ -379,12 +386,14 @@ Module Cisco_Config_Management
             Dim SNMPVariable12 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.7." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_String, SNMPCredentials.Username)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.8.1999 : FTP password
             Dim SNMPVariable13 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.8." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_String, SNMPCredentials.Password)
-            '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 1 = Active (starts the copy)
-            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(1))
+            '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 4 = CreateAndGo (creates the row and starts the copy)
+            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(4))
 
-            ' The varbinds go in this order: destroy first, then protocol, source, destination,
-            ' server, file name and login, with active (1) last.
-            SNMPCommandTable.Add(SNMPVariable6)
+            ' The destroy is sent in its own SET first. The varbinds then go in this order: protocol,
+            ' source, destination, server, file name and login, with createAndGo (4) last.
+            Dim SNMPDestroyTable As List(Of FGGeneral.SNMP_Data_Value) = New List(Of FGGeneral.SNMP_Data_Value)
+            SNMPDestroyTable.Add(SNMPVariable6)
+            Snmp.SNMPSetArrayList(IPAddress, SNMPDestroyTable, Cred, Timeout)
             SNMPCommandTable.Add(SNMPVariable7)
             SNMPCommandTable.Add(SNMPVariable8)
             SNMPCommandTable.Add(SNMPVariable9)
@@ -596,13 +605,12 @@ Module Cisco_Config_Management
         Dim SNMPCredentials As FGGeneral.DeviceCredential
 
         Try
-            ' SessionID picks the copy row. The file name below uses DateTime.ToString() with no
-            ' format, so its shape follows the machine's culture and can contain spaces, slashes
-            ' and colons.
+            ' SessionID picks the copy row. The file name below uses a fixed yyyyMMdd_HHmmss UTC
+            ' stamp, so it holds no spaces, slashes or colons.
             Dim SessionID As Integer = FGGeneral.mdSyslogFunctions.getRandomInt(1, 254)
 
             'creating backup file name
-            Dim filename As String = device & "_" & System.DateTime.UtcNow.ToString() & ".conf"
+            Dim filename As String = device & "_" & System.DateTime.UtcNow.ToString("yyyyMMdd_HHmmss", System.Globalization.CultureInfo.InvariantCulture) & ".conf"
 
             If Not IsNothing(BackupLocation.BackupCredentials) Then
                 SNMPCredentials = BackupLocation.BackupCredentials
@@ -628,12 +636,12 @@ Module Cisco_Config_Management
             Dim SNMPVariable12 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.7." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_String, SNMPCredentials.Username)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.8.1999 : Server password
             Dim SNMPVariable13 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.8." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_String, SNMPCredentials.Password)
-            '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 1 = Active (starts the copy)
-            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(1))
+            '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 4 = CreateAndGo (creates the row and starts the copy)
+            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(4))
 
-            ' Same order as the direct FTP copy: destroy first, the column values, then active
-            ' last.
-            SNMPCommandTable.Add(SNMPVariable6)
+            ' Same order as the direct FTP copy: destroy in its own SET first, the column values,
+            ' then createAndGo last.
+            mgr.NetworkAgent_SNMPSet(NetworkagentID, device, New List(Of FGGeneral.SNMP_Data_Value) From {SNMPVariable6}, Cred, 10000)
             SNMPCommandTable.Add(SNMPVariable7)
             SNMPCommandTable.Add(SNMPVariable8)
             SNMPCommandTable.Add(SNMPVariable9)
@@ -649,8 +657,9 @@ Module Cisco_Config_Management
             If Not IsNothing(SNMPResult) Then
                 If SNMPResult.Status Then
 
-                    ' This poll has no read limit. It ends only when the device reports Failed or
-                    ' Successfull, reading once a second.
+                    ' This poll ends when the device reports Failed or Successfull, or after 10
+                    ' failed status reads, reading once a second.
+                    Dim cnt As Integer = 0
                     While 1 = 1
                         Dim BackupStatus As FGGeneral.ActionResult = CiscoGetCopyStatusBySNMP_NetworkAgent(NetworkagentID, device, Cred, SessionID, Timeout)
                         If Not IsNothing(BackupStatus) Then
@@ -659,22 +668,30 @@ Module Cisco_Config_Management
                                 Select Case BackupStatus.StatusText
                                     Case "Failed"
                                         'Failed writing, config may be to large
+                                        Result.Status = False
+                                        Result.StatusText = "Failed to copy running-config to SFTP Server"
                                         Exit While
                                     Case "Running", "Waiting"
 
                                     Case "Successfull"
+                                        Result.Status = True
+                                        Result.StatusText = "Sucessfully copied running-config to SFTP Server"
                                         Exit While
                                 End Select
                             Else
                                 Console.WriteLine(BackupStatus.StatusText)
+                                cnt = cnt + 1
                             End If
 
+                        End If
+                        If cnt = 10 Then
+                            Result.Status = False
+                            Result.StatusText = "Failed to get backupstatus from device"
+                            Exit While
                         End If
 
                         System.Threading.Thread.Sleep(1000)
                     End While
-                    Result.Status = True
-                    Result.StatusText = "Sucessfully copied running-config to SFTP Server"
                 Else
                     Result.DataString.Add(SNMPResult.StatusText)
                     Result.Status = False
@@ -701,12 +718,12 @@ Module Cisco_Config_Management
         Dim SNMPCommandTable As List(Of FGGeneral.SNMP_Data_Value) = New List(Of FGGeneral.SNMP_Data_Value)
         Dim Result As FGGeneral.ActionResult = New FGGeneral.ActionResult
         Try
-            ' SessionID picks the copy row. The file name below uses UtcNow.ToString() with no
-            ' format, so its shape follows the machine's culture.
+            ' SessionID picks the copy row. The file name below uses a fixed yyyyMMdd_HHmmss UTC
+            ' stamp, independent of the machine's culture.
             Dim SessionID As Integer = FGGeneral.mdSyslogFunctions.getRandomInt(1, 254)
 
             'creating backup file name
-            Dim filename As String = device & "_" & System.DateTime.UtcNow.ToString() & ".conf"
+            Dim filename As String = device & "_" & System.DateTime.UtcNow.ToString("yyyyMMdd_HHmmss", System.Globalization.CultureInfo.InvariantCulture) & ".conf"
 
             '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 6 = Destroy
             Dim SNMPVariable6 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(6))
@@ -720,11 +737,11 @@ Module Cisco_Config_Management
             Dim SNMPVariable10 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.5." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_IP, BackupLocation.IP)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.6.1999 : Filename 
             Dim SNMPVariable11 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.6." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_String, filename)
-            '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 1 = Active (starts the copy)
-            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(1))
+            '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 4 = CreateAndGo (creates the row and starts the copy)
+            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(4))
 
-            ' Destroy first and active last. This variant has no username or password columns.
-            SNMPCommandTable.Add(SNMPVariable6)
+            ' Destroy in its own SET first, createAndGo last. This variant has no username or password columns.
+            mgr.NetworkAgent_SNMPSet(NetworkagentID, device, New List(Of FGGeneral.SNMP_Data_Value) From {SNMPVariable6}, Cred, 10000)
             SNMPCommandTable.Add(SNMPVariable7)
             SNMPCommandTable.Add(SNMPVariable8)
             SNMPCommandTable.Add(SNMPVariable9)
@@ -738,8 +755,9 @@ Module Cisco_Config_Management
             If Not IsNothing(SNMPResult) Then
                 If SNMPResult.Status Then
 
-                    ' This poll has no read limit. It ends only on Failed or Successfull, reading
-                    ' once a second.
+                    ' This poll ends on Failed or Successfull, or after 10 failed status reads,
+                    ' reading once a second.
+                    Dim cnt As Integer = 0
                     While 1 = 1
                         Dim BackupStatus As FGGeneral.ActionResult = CiscoGetCopyStatusBySNMP_NetworkAgent(NetworkagentID, device, Cred, SessionID, Timeout)
                         If Not IsNothing(BackupStatus) Then
@@ -760,8 +778,14 @@ Module Cisco_Config_Management
                                 End Select
                             Else
                                 Console.WriteLine(BackupStatus.StatusText)
+                                cnt = cnt + 1
                             End If
 
+                        End If
+                        If cnt = 10 Then
+                            Result.Status = False
+                            Result.StatusText = "Failed to get backupstatus from device"
+                            Exit While
                         End If
 
                         System.Threading.Thread.Sleep(1000)
@@ -794,12 +818,12 @@ Module Cisco_Config_Management
         Dim SNMPCredentials As FGGeneral.DeviceCredential
 
         Try
-            ' The file name below is device_<short date><hour><minute>.conf. Hour and minute are
+            ' The file name below is device_<yyyyMMdd><hour><minute>.conf. Hour and minute are
             ' appended without padding, so 11:05 gives "115".
             Dim SessionID As Integer = FGGeneral.mdSyslogFunctions.getRandomInt(1, 254)
 
             'creating backup file name
-            Dim filename As String = device & "_" & System.DateTime.Now.ToShortDateString() & System.DateTime.Now.Hour & System.DateTime.Now.Minute & ".conf"
+            Dim filename As String = device & "_" & System.DateTime.Now.ToString("yyyyMMdd", System.Globalization.CultureInfo.InvariantCulture) & System.DateTime.Now.Hour & System.DateTime.Now.Minute & ".conf"
 
             If Not IsNothing(BackupLocation.BackupCredentials) Then
                 SNMPCredentials = BackupLocation.BackupCredentials
@@ -825,11 +849,11 @@ Module Cisco_Config_Management
             Dim SNMPVariable12 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.7." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_String, SNMPCredentials.Username)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.8.1999 : FTP password
             Dim SNMPVariable13 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.8." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_String, SNMPCredentials.Password)
-            '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 1 = Active (starts the copy)
-            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(1))
+            '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 4 = CreateAndGo (creates the row and starts the copy)
+            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(4))
 
-            ' Destroy first, the column values including login, then active last.
-            SNMPCommandTable.Add(SNMPVariable6)
+            ' Destroy in its own SET first, the column values including login, then createAndGo last.
+            mgr.NetworkAgent_SNMPSet(NetworkagentID, device, New List(Of FGGeneral.SNMP_Data_Value) From {SNMPVariable6}, Cred, 10000)
             SNMPCommandTable.Add(SNMPVariable7)
             SNMPCommandTable.Add(SNMPVariable8)
             SNMPCommandTable.Add(SNMPVariable9)
@@ -845,8 +869,9 @@ Module Cisco_Config_Management
             If Not IsNothing(SNMPResult) Then
                 If SNMPResult.Status Then
 
-                    ' This poll has no read limit. It ends only on Failed or Successfull, reading
-                    ' once a second.
+                    ' This poll ends on Failed or Successfull, or after 10 failed status reads,
+                    ' reading once a second.
+                    Dim cnt As Integer = 0
                     While 1 = 1
                         Dim BackupStatus As FGGeneral.ActionResult = CiscoGetCopyStatusBySNMP_NetworkAgent(NetworkagentID, device, Cred, SessionID, Timeout)
                         If Not IsNothing(BackupStatus) Then
@@ -867,8 +892,14 @@ Module Cisco_Config_Management
                                 End Select
                             Else
                                 Console.WriteLine(BackupStatus.StatusText)
+                                cnt = cnt + 1
                             End If
 
+                        End If
+                        If cnt = 10 Then
+                            Result.Status = False
+                            Result.StatusText = "Failed to get backupstatus from device"
+                            Exit While
                         End If
 
                         System.Threading.Thread.Sleep(1000)

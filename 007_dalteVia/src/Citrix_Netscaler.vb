@@ -23,10 +23,10 @@ Module Citrix_Netscaler
             End If
             ' With an empty agent id no walk is made, WalkData stays unset, and the Nothing branch
             ' below is taken.
-            If String.IsNullOrEmpty(NetworkAgentID) = False Then
+            If String.IsNullOrEmpty(NetwordAgentID) = False Then
                 ' The parser expects rows whose OIDs start with 1.3.6.1.4.1.5951.4.1.2.2.1.N., so
                 ' this root has to stay the parent of those columns.
-                WalkData = mgr.NetworkAgent_SNMPWalk(NetworkAgentID, IPAddress, "1.3.6.1.4.1.5951.4.1.2.2", Cred, Cred.Timeout, SNMPWalkMethod.WalkEachOID)
+                WalkData = mgr.NetworkAgent_SNMPWalk(NetwordAgentID, IPAddress, "1.3.6.1.4.1.5951.4.1.2.2", Cred, Cred.Timeout, SNMPWalkMethod.WalkEachOID)
             End If
             If IsNothing(WalkData) = False Then
                 ' If the parser fails on any row, this is Nothing rather than a partial list.
@@ -56,10 +56,10 @@ Module Citrix_Netscaler
             If Cred.Timeout = 0 Then
                 Cred.Timeout = 10000
             End If
-            If String.IsNullOrEmpty(NetworkAgentID) = False Then
+            If String.IsNullOrEmpty(NetwordAgentID) = False Then
                 ' WalkTo_Citrix_ServiceList matches columns under 1.3.6.1.4.1.5951.4.1.2.1.1., so
                 ' this root must contain them.
-                WalkData = mgr.NetworkAgent_SNMPWalk(NetworkAgentID, IPAddress, "1.3.6.1.4.1.5951.4.1.2.1", Cred, Cred.Timeout, SNMPWalkMethod.WalkEachOID)
+                WalkData = mgr.NetworkAgent_SNMPWalk(NetwordAgentID, IPAddress, "1.3.6.1.4.1.5951.4.1.2.1", Cred, Cred.Timeout, SNMPWalkMethod.WalkEachOID)
             End If
             If IsNothing(WalkData) = False Then
                 ReturnValue = WalkTo_Citrix_ServiceList(WalkData)
@@ -80,10 +80,10 @@ Module Citrix_Netscaler
             If Cred.Timeout = 0 Then
                 Cred.Timeout = 10000
             End If
-            If String.IsNullOrEmpty(NetworkAgentID) = False Then
+            If String.IsNullOrEmpty(NetwordAgentID) = False Then
                 ' WalkTo_Citrix_ServiceGroupList matches columns under
                 ' 1.3.6.1.4.1.5951.4.1.2.7.1., so this root must contain them.
-                WalkData = mgr.NetworkAgent_SNMPWalk(NetworkAgentID, IPAddress, "1.3.6.1.4.1.5951.4.1.2.7", Cred, Cred.Timeout, SNMPWalkMethod.WalkEachOID)
+                WalkData = mgr.NetworkAgent_SNMPWalk(NetwordAgentID, IPAddress, "1.3.6.1.4.1.5951.4.1.2.7", Cred, Cred.Timeout, SNMPWalkMethod.WalkEachOID)
             End If
             If IsNothing(WalkData) = False Then
                 ReturnValue = WalkTo_Citrix_ServiceGroupList(WalkData)
@@ -106,8 +106,8 @@ Module Citrix_Netscaler
             If Cred.Timeout = 0 Then
                 Cred.Timeout = 10000
             End If
-            If String.IsNullOrEmpty(NetworkAgentID) = False Then
-                WalkData = mgr.NetworkAgent_SNMPWalk(NetworkAgentID, IPAddress, "1.3.6.1.4.1.5951.4.1.3.1", Cred, Cred.Timeout, SNMPWalkMethod.WalkEachOID)
+            If String.IsNullOrEmpty(NetwordAgentID) = False Then
+                WalkData = mgr.NetworkAgent_SNMPWalk(NetwordAgentID, IPAddress, "1.3.6.1.4.1.5951.4.1.3.1", Cred, Cred.Timeout, SNMPWalkMethod.WalkEachOID)
             End If
             If IsNothing(WalkData) = False Then
                 ReturnValue = WalkTo_Citrix_ServiceGroupList(WalkData)
@@ -129,10 +129,10 @@ Module Citrix_Netscaler
             If Cred.Timeout = 0 Then
                 Cred.Timeout = 10000
             End If
-            If String.IsNullOrEmpty(NetworkAgentID) = False Then
+            If String.IsNullOrEmpty(NetwordAgentID) = False Then
                 ' WalkTo_Citrix_vServerServiceList matches columns under
                 ' 1.3.6.1.4.1.5951.4.1.3.2.1., so this root must contain them.
-                WalkData = mgr.NetworkAgent_SNMPWalk(NetworkAgentID, IPAddress, "1.3.6.1.4.1.5951.4.1.3.2", Cred, Cred.Timeout, SNMPWalkMethod.WalkEachOID)
+                WalkData = mgr.NetworkAgent_SNMPWalk(NetwordAgentID, IPAddress, "1.3.6.1.4.1.5951.4.1.3.2", Cred, Cred.Timeout, SNMPWalkMethod.WalkEachOID)
             End If
             If IsNothing(WalkData) = False Then
                 ReturnValue = WalkTo_Citrix_vServerServiceList(WalkData)
@@ -155,8 +155,8 @@ Module Citrix_Netscaler
             If Cred.Timeout = 0 Then
                 Cred.Timeout = 10000
             End If
-            If String.IsNullOrEmpty(NetworkAgentID) = False Then
-                WalkData = mgr.NetworkAgent_SNMPWalk(NetworkAgentID, IPAddress, "1.3.6.1.4.1.5951.4.1.3.1", Cred, Cred.Timeout, SNMPWalkMethod.WalkEachOID)
+            If String.IsNullOrEmpty(NetwordAgentID) = False Then
+                WalkData = mgr.NetworkAgent_SNMPWalk(NetwordAgentID, IPAddress, "1.3.6.1.4.1.5951.4.1.3.1", Cred, Cred.Timeout, SNMPWalkMethod.WalkEachOID)
             End If
             If IsNothing(WalkData) = False Then
                 ReturnValue = WalkTo_Citrix_vServerList(WalkData)
@@ -358,7 +358,7 @@ Module Citrix_Netscaler
                     If item.OID.StartsWith(".") Then item.OID = Right(item.OID, item.OID.Length - 1)
                     Dim Oids As String() = Split(item.OID, ".")
                     Select Case True
-                        Case Is = item.OID.StartsWith("1.3.6.1.4.1.5951.4.1.2.2.1.1") 'citrix server
+                        Case Is = item.OID.StartsWith("1.3.6.1.4.1.5951.4.1.2.2.1.1.") 'citrix server
                             Dim c As New Citrix_Server
                             ' For example, "1.3.6.1.4.1.5951.4.1.2.2.1.1.3" gives the index "3".
                             c.Index = item.OID.Remove(0, 29)

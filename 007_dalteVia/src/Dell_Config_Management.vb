@@ -21,22 +21,28 @@ Module Dell_Config_Management
             cred.CommunityWrite = "public"
 
             ' The TFTP upload needs no backup credential.
-            NetworkAgentDellAgentTransferUploadToServer("10.1.101.9", cred, "DellFTPTest.txt", backup)
+            Dim SetResult As FGGeneral.SNMP_Data = NetworkAgentDellAgentTransferUploadToServer("10.1.101.9", cred, "DellFTPTest.txt", backup)
+            If IsNothing(SetResult) OrElse SetResult.Status = False Then Return SetResult
             ' The SCP upload passes the SSH credential, which supplies the destination user and
             ' password.
-            NetworkAgentDellAgentTransferUploadToServer("10.1.101.9", cred, "DellFTPTest.txt", scpbackup, ftpusername)
+            SetResult = NetworkAgentDellAgentTransferUploadToServer("10.1.101.9", cred, "DellFTPTest.txt", scpbackup, ftpusername)
+            If IsNothing(SetResult) OrElse SetResult.Status = False Then Return SetResult
 
 
             NetworkAgentGetCopyConfigInformation("10.1.101.9", cred)
-            ' The loop polls the copy state every 5000 ms; only an exception ends it.
+            ' The loop polls the copy state every 5000 ms until the copy fails or succeeds.
             Do
-                If NetworkAgentCopyConfig_GetCopyState("10.1.101.9", cred, 101) = "Failed" Then
+                Dim CopyState As String = NetworkAgentCopyConfig_GetCopyState("10.1.101.9", cred, 101)
+                If CopyState = "Failed" Then
                     NetworkAgentCopyConfig_GetFailCause("10.1.101.9", cred, 101)
+                    Exit Do
                 End If
+                If CopyState = "Successful" Then Exit Do
                 Threading.Thread.Sleep(5000)
 
             Loop
         Catch ex As Exception
+            Throw
 
         End Try
     End Function
@@ -91,8 +97,9 @@ Module Dell_Config_Management
             SNMPList.Add(value9)
 
             ' All values go in a single set call, with 10000 passed as the timeout argument.
-            mgr.NetworkAgent_SNMPSet(NetworkAgentID, DeviceIP, SNMPList, SNMPCred, 10000)
+            Return mgr.NetworkAgent_SNMPSet(NetworkAgentID, DeviceIP, SNMPList, SNMPCred, 10000)
         Catch ex As Exception
+            Throw
 
         End Try
     End Function

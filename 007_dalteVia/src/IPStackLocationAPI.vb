@@ -44,6 +44,7 @@ Module IPStackLocationAPI
         Dim stopwatch As New Stopwatch()
         Dim webStream As Stream
         Dim webDataResponse As String
+        Dim webResponse As HttpWebResponse = Nothing
         Try
             Dim webRequestURI As Uri
             ' Any other Protocol value leaves webRequestURI unset, so Create fails and the Catch
@@ -82,7 +83,7 @@ Module IPStackLocationAPI
             stopwatch.Start()
             ' HttpWebRequest throws WebException for error statuses, so those reach the first
             ' Catch rather than the StatusCode check below.
-            Dim webResponse As HttpWebResponse = CType(webRequest.GetResponse(), HttpWebResponse)
+            webResponse = CType(webRequest.GetResponse(), HttpWebResponse)
             webStream = webResponse.GetResponseStream()
             Dim responseReader As StreamReader = New StreamReader(webStream)
             webDataResponse = responseReader.ReadToEnd()
@@ -111,6 +112,7 @@ Module IPStackLocationAPI
         Catch ex As Exception
             Return Nothing
         Finally
+            If webResponse IsNot Nothing Then webResponse.Close()
             webStream = Nothing
             webDataResponse = Nothing
             webRequest = Nothing

@@ -314,6 +314,7 @@ Partial Module Module1
 
             Dim IF_List As List(Of SNMP_Interface)
             IF_List = mgr.SNMPGetAllInterfacesByDeviceAsList(D.IPAddress)
+            If IsNothing(IF_List) Then IF_List = New List(Of SNMP_Interface)
 
             Dim LLDP As List(Of SNMP_lldpRemTable)
             ' The LLDP queries use the module-wide NetworkAgentID rather than D.NetworkAgentID,
@@ -326,6 +327,7 @@ Partial Module Module1
 
             Dim LLDP_Local As List(Of SNMP_lldpLocPortTable)
             LLDP_Local = NetworkAgent_getLLDPLocal(NetworkAgentID, D.IPAddress, Cred, 3000)
+            If IsNothing(LLDP_Local) Then LLDP_Local = New List(Of SNMP_lldpLocPortTable)
 
             Dim LLDP_Remote_MAnAddress As List(Of SNMP_lldpRemManAddr)
             LLDP_Remote_MAnAddress = NetworkAgent_getLLDPRemoteManAddr(NetworkAgentID, D.IPAddress, Cred, 3000)
@@ -474,12 +476,11 @@ Partial Module Module1
                             Ent.DeviceID = dev.DeviceID
                             Dim RR As ActionResult
                             ' The entity is added only when the check succeeds and reports
-                            ' "FALSE". An exception anywhere ends the loop, and because the Catch
-                            ' has no Return, the function then gives Nothing instead of the
-                            ' partial list.
+                            ' "FALSE". An exception anywhere ends the loop, and the function
+                            ' then returns the entities collected so far.
                             RR = mgr.CheckIfExist_Asset_HW_EntityPhysical(Ent.DeviceID, Ent.Index)
 
-                            If RR.Status = True Then
+                            If IsNothing(RR) = False AndAlso RR.Status = True Then
                                 If RR.StatusText = "FALSE" Then
                                     mgr.Add_Asset_HW_EntityPhysical(Ent)
                                 End If
@@ -504,7 +505,7 @@ Partial Module Module1
 
             Return RetValue
         Catch ex As Exception
-
+            Return RetValue
         End Try
     End Function
 

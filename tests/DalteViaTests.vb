@@ -111,9 +111,12 @@ Public Class DalteViaTests
         Assert.Contains("NetScanner_getNetworkScannerlistInfo", ServerLog)
     End Sub
 
-    <Fact>
-    Public Sub Job2_DecodesDashboardsAndDeletesUnusedCacheEntries()
-        Dim output As String = Run("1|2|user1,user2|y|")
+    ''' <summary>The profiles as the prompt shows them, also with a space after the comma.</summary>
+    <Theory>
+    <InlineData("user1,user2")>
+    <InlineData("user1, user2")>
+    Public Sub Job2_DecodesDashboardsAndDeletesUnusedCacheEntries(profiles As String)
+        Dim output As String = Run("1|2|" & profiles & "|y|")
         Assert.Contains("Found dashboard objects 4", output)
         Assert.Contains("Not Used ID in Chartcache 1", output)
         Assert.Contains("Storage 127.0.0.14 Old storage Response Time 990", output)

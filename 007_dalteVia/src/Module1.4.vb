@@ -51,11 +51,12 @@ Partial Module Module1
                 End If
             Next
 
-            ' An exception on any device ends the whole scan, and the function returns Nothing
-            ' instead of the partial list.
+            ' An exception on any device ends the whole scan, and the function returns the
+            ' partial list collected so far.
             Return _CollectionResult
         Catch ex As Exception
-
+            Console.WriteLine(ex.Message)
+            Return _CollectionResult
         End Try
     End Function
 
@@ -103,13 +104,13 @@ Partial Module Module1
             Console.WriteLine("User Profile Chartcache Check")
             Console.WriteLine("")
             Console.Write("Please enter userprofiles To check user1, user2, user3......")
-            ' Entries are not trimmed, so "user1, user2" looks up " user2" with a leading space.
+            ' Entries are trimmed, so "user1, user2" looks up "user2" without the leading space.
             ' Empty input yields one empty name.
             Dim _userprofiles As String() = Split(Console.ReadLine(), ",")
             If Not IsNothing(_userprofiles) Then
                 If _userprofiles.Length > 0 Then
                     For i = 0 To _userprofiles.Length - 1
-                        Dim _prf As UserProfile = mgr.loadRemoteUserProfile(_userprofiles(i))
+                        Dim _prf As UserProfile = mgr.loadRemoteUserProfile(_userprofiles(i).Trim)
                         If Not IsNothing(_prf) Then
                             'Load dashboards
                             For Each _DashboardPanelObject As DashBoardPanelObject In _prf.DynamicDashBoardCollection
@@ -129,9 +130,9 @@ Partial Module Module1
                                     doc.LoadXml(_Xml)
 
                                     ' Contents entries are taken only from the children of the
-                                    ' third top-level node of the document.
+                                    ' root element of the document.
                                     If doc.ChildNodes.Count > 1 Then
-                                        Dim listNodes As XmlNodeList = doc.ChildNodes(2).ChildNodes
+                                        Dim listNodes As XmlNodeList = doc.DocumentElement.ChildNodes
 
                                         For Each _itm As XmlNode In listNodes
                                             If _itm.Name = "Contents" Then
@@ -306,14 +307,19 @@ Partial Module Module1
                     _schedule.ScheduleDatetimeType = ScheduleDateTimeType.Recurrent_scheduled_One_time
                     _schedule.ScheduleData.Add(discoverySettings)
                     mgr.AddSchedule(_schedule)
+                    Console.WriteLine("Press any key to stop monitoring")
                     While True
                         Dim List As List(Of ScannerDeviceCollectionInfo) = mgr.NetScanner_getNetworkScannerlistInfo()
                         If Not IsNothing(List) Then
                             For Each item In List
 
                             Next
-                            Threading.Thread.Sleep(10000)
                         End If
+                        If Console.KeyAvailable Then
+                            Console.ReadKey(True)
+                            Exit Sub
+                        End If
+                        Threading.Thread.Sleep(10000)
                     End While
                 Case "n"
 

@@ -62,7 +62,7 @@ Partial Module Module1
             cred.CredentialType = DeviceCredentialType.SNMP
             cred.CommunityRead = community
             cred.ProtocolVersion = version
-            mgr.NetworkAgent_SNMPgetnextArray(NetworkAgentID, ip, oids, cred, 2000)
+            Return New ArrayList(mgr.NetworkAgent_SNMPgetnextArray(NetworkAgentID, ip, oids, cred, 2000))
         Catch ex As System.Exception
             Return Nothing
         End Try

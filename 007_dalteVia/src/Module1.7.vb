@@ -294,9 +294,9 @@ Partial Module Module1
 
         Try
 
-            ' Only ProtocolVersion 2 goes on to a query. Any other value returns a failed result
+            ' Only ProtocolVersion 2 or 3 goes on to a query. Any other value returns a failed result
             ' without contacting the device.
-            If Cred.ProtocolVersion <> 2 Then
+            If Cred.ProtocolVersion <> 2 AndAlso Cred.ProtocolVersion <> 3 Then
                 result.OID = StorageIndexStr
                 result.StatusText = "QNAP Storage : SNMP Version 2 or 3 Should be used instead of SNMP Version 1"
                 result.Status = False
@@ -375,10 +375,10 @@ Partial Module Module1
 
         Try
 
-            ' The point becomes a comma before CDec, which parses with the current culture, so the
-            ' result depends on that culture's decimal separator. With a comma separator, "1.5 GB"
+            ' The point becomes the current culture's decimal separator before CDec, which parses
+            ' with the current culture. For example, "1.5 GB"
             ' gives 1.5 * 1024^3 = 1610612736.
-            StorageVal = StorageVal.Replace(".", ",")
+            StorageVal = StorageVal.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
             ' The input must be "number unit" with a single space. Without a space, stor(1) is out
             ' of range and 0 is returned.
             stor = Split(StorageVal, " ")

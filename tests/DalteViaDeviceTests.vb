@@ -302,7 +302,7 @@ Public Class DalteViaDeviceTests
         End Using
         Assert.Contains("Ike Index 1 Status Up Peer : 192.0.2.10 [Germany] Connection Time : 1d 0h 0m 0s", output)
         Assert.Contains("     Hash :  SHA Encryption : AES256 Auth : PreSharedKey", output)
-        Assert.Contains("Index 2 InEncryption : 3DES Auth : PreSharedKey InOctets 52428800 OutOctets 10485760", output)
+        Assert.Contains("Index 2 InEncryption : 3DES Auth : HMAC-MD5 InOctets 52428800 OutOctets 10485760", output)
         Assert.Contains("Peer : 198.51.100.20 [United Kingdom]", output)
     End Sub
 

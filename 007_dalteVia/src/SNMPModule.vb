@@ -130,32 +130,16 @@ Module SNMPModule
                         End Select
 
                         Dim Auth As String
-                        ' Codes 0 to 11 get names. Any other number is printed as it is.
+                        ' Codes 0 to 3 get names. Any other number is printed as it is.
                         Select Case Tunnel.InSaEspAuthAlgorithm
                             Case 0
                                 Auth = "Unknown"
                             Case 1
-                                Auth = "Other"
+                                Auth = "None"
                             Case 2
-                                Auth = "PreSharedKey"
+                                Auth = "HMAC-MD5"
                             Case 3
-                                Auth = "RSA Signature"
-                            Case 4
-                                Auth = "RSA Encryption"
-                            Case 5
-                                Auth = "Rev RSA Encryption"
-                            Case 6
-                                Auth = "DSS Signature"
-                            Case 7
-                                Auth = "ElGamal Encryption"
-                            Case 8
-                                Auth = "Rev ElGamalEncryption"
-                            Case 9
-                                Auth = "ECSDA Signature"
-                            Case 10
-                                Auth = "GSS APIv1"
-                            Case 11
-                                Auth = "GSS APIv2"
+                                Auth = "HMAC-SHA"
 
                             Case Else
                                 Auth = Tunnel.InSaEspAuthAlgorithm
@@ -338,8 +322,6 @@ Module SNMPModule
         Try
             getSNMP_CiscoActiveVLANS(NetworkAgentID, IPAddress, Cred, 3000)
 
-            ' This issues an SNMP set, changing the device, before any of the reads that follow.
-            Dim WriteXXX As FGGeneral.SNMP_Data = setCiscoAccessVlan(NetworkAgentID, IPAddress, Cred, 3000, 10007, 10)
             Dim InterfaceAccess As New List(Of FGGeneral.SNMP_InterfaceAccess)
             InterfaceAccess = getCiscoVlanAccessByIfIndex(NetworkAgentID, IPAddress, Cred, 3000)
 
@@ -745,17 +727,17 @@ Module SNMPModule
 
                             Select Case tmp.Value
                                 Case 1
-                                    tmpData.VLANType = FGGeneral.vtpVlanType.cisco3kScsi
-                                Case 2
                                     tmpData.VLANType = FGGeneral.vtpVlanType.ethernet
-                                Case 3
+                                Case 2
                                     tmpData.VLANType = FGGeneral.vtpVlanType.fddi
-                                Case 4
+                                Case 3
                                     tmpData.VLANType = FGGeneral.vtpVlanType.tokenRing
-                                Case 5
+                                Case 4
                                     tmpData.VLANType = FGGeneral.vtpVlanType.fddiNet
-                                Case 6
+                                Case 5
                                     tmpData.VLANType = FGGeneral.vtpVlanType.trNet
+                                Case 6
+                                    tmpData.VLANType = FGGeneral.vtpVlanType.cisco3kScsi
                             End Select
 
                         Case tmp.OID.StartsWith("1.3.6.1.4.1.9.9.46.1.3.1.1.4")
@@ -1319,11 +1301,11 @@ Module SNMPModule
                         Case tmp.OID.StartsWith("1.3.6.1.2.1.17.2.1.")
                             Select Case CInt(tmp.Value)
                                 Case 1
-                                    ReturnDdata.ProtocolSpecification = FGGeneral.StpProtocolSpecification.decLb100_unknown
-                                Case 2
-                                    ReturnDdata.ProtocolSpecification = FGGeneral.StpProtocolSpecification.iee8021d_dot1d
-                                Case 3
                                     ReturnDdata.ProtocolSpecification = FGGeneral.StpProtocolSpecification.ibm_unknown
+                                Case 2
+                                    ReturnDdata.ProtocolSpecification = FGGeneral.StpProtocolSpecification.decLb100_unknown
+                                Case 3
+                                    ReturnDdata.ProtocolSpecification = FGGeneral.StpProtocolSpecification.iee8021d_dot1d
                             End Select
 
                         Case tmp.OID.StartsWith("1.3.6.1.2.1.17.2.2.")

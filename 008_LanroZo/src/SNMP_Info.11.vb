@@ -96,10 +96,11 @@ Partial Public Class SNMP_Info
     Public Function SNMPGetNextArray(ipaddress As String, writecommunity As String, version As Integer, snmpValues As ArrayList) As ArrayList
 
         Dim sd As New FGGeneral.SNMP_Data
+        Dim snmpSession As Snmp = Nothing
 
         Try
 
-            Dim snmpSession As New Snmp(False)
+            snmpSession = New Snmp(False)
             Dim resultList As New ArrayList
             Dim address As New UdpAddress(ipaddress)
             Dim ver As SnmpVersion
@@ -168,6 +169,10 @@ Partial Public Class SNMP_Info
 
         Catch ex As Exception
             Return Nothing
+        Finally
+            If Not IsNothing(snmpSession) Then
+                snmpSession.Dispose()
+            End If
         End Try
 
     End Function
@@ -218,9 +223,9 @@ Partial Public Class SNMP_Info
             ' finished when it is checked.
             System.Threading.Thread.Sleep(3000)
             Dim sd As FGGeneral.SNMP_Data = getSNMP_Data(device, readCommunity, writeCommunity, "1.3.6.1.4.1.9.9.96.1.1.1.1.10.27", Version)
-            ' True means only that the read succeeded. The value read is printed but not checked.
-            ' An exception falls through and returns False.
-            If sd.Status Then
+            ' True means the read succeeded and the copy state is successful (3). The value read
+            ' is printed. An exception falls through and returns False.
+            If sd.Status AndAlso sd.Value.ToString = "3" Then
                 Console.WriteLine("Return Val " & sd.Value.ToString)
                 Return True
             Else

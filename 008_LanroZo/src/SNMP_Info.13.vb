@@ -7,7 +7,7 @@ Partial Public Class SNMP_Info
 
     ''' <summary>
     ''' Walks OIDSubTree with repeated GETNEXT requests. It stops at the first returned OID outside
-    ''' the subtree, at a syntax code of &amp;H82, or when the varbind text repeats the last OID. It
+    ''' the subtree, at a syntax code of &amp;H82, or when the returned OID repeats the last OID. It
     ''' returns Nothing only if a failure leaves no entries.
     ''' </summary>
     Public Function WalkSubTree(ByVal ip As String, ByVal community As String, ByVal version As Integer, ByVal OIDSubTree As String) As FGGeneral.SNMPWalkCollection
@@ -181,7 +181,7 @@ Partial Public Class SNMP_Info
                         If IsNothing(PreviousOID) = False Then
                             ' PreviousOID is Nothing on the first pass, so this check only applies
                             ' from the second response on.
-                            If vb.ToString = PreviousOID.ToString Then
+                            If Vb1.Oid.ToString = PreviousOID.ToString Then
                                 Exit Do
                             End If
                         End If
@@ -384,7 +384,7 @@ Partial Public Class SNMP_Info
                     FoundData = CStr(FoundData)
 
                     If IsNothing(PreviousOID) = False Then
-                        If vb.ToString = PreviousOID.ToString Then
+                        If Vb1.Oid.ToString = PreviousOID.ToString Then
                             Exit Do
                         End If
                     End If

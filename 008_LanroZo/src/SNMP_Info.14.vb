@@ -181,7 +181,7 @@ Partial Public Class SNMP_Info
                         ' This check runs before the entry is added, so when it ends the walk the
                         ' current varbind is not stored.
                         If Not IsNothing(Oldoid) Then
-                            If nextvb.ToString = Oldoid.ToString Then
+                            If walkVb.Oid.ToString = Oldoid.ToString Then
                                 Exit Do
                             End If
                         End If
@@ -208,6 +208,7 @@ Partial Public Class SNMP_Info
                 Loop While True
                 Return MySNMPWalkCollection
             Catch walkEx As Exception
+                Console.WriteLine(walkEx)
                 Dim noval As Boolean = IsNothing(walkEx.InnerException)
                 ' Any failure during the walk, such as a timeout, returns what was collected so
                 ' far. A non-Nothing result can therefore still be incomplete, and Nothing means
@@ -274,7 +275,11 @@ Partial Public Class SNMP_Info
                             Dim DataValue As Object = Nothing
                             Select Case Value.SmiSyntax
                                 Case SmiSyntax.SMI_NULL
-                                    Dim nullOs As OctetStr = CType(Value, OctetStr)
+                                    Try
+                                        Dim nullOs As OctetStr = CType(Value, OctetStr)
+                                    Catch ex As Exception
+
+                                    End Try
 
                                 Case SmiSyntax.SMI_COUNTER32
                                     Try
@@ -388,7 +393,8 @@ Partial Public Class SNMP_Info
 
                             If Not IsNothing(Oldoid) Then
                                 'check on loop
-                                If nextvb.ToString = Oldoid.ToString Then
+                                If walkVb.Oid.ToString = Oldoid.ToString Then
+                                    Exit Do
                                 End If
                             End If
                             Dim SNMPWalkData As FGGeneral.SNMP_Walk_Data = New FGGeneral.SNMP_Walk_Data

@@ -78,10 +78,21 @@ Public Class LanroZoTests
 
     <Fact>
     Public Sub AgentErrorsGiveNoValue()
-        ' no such object (v1 noSuchName), and a set on the read-only community
+        ' no such object (v1 noSuchName, v2c noSuchObject), and a set on the read-only community
         Assert.False(Info.getSNMP_Data(Agent, "public", "", "1.3.6.1.2.1.1.99.0").Status)
+        Assert.False(Info.getSNMP_Data(Agent, "public", "", "1.3.6.1.2.1.1.99.0", 2).Status)
         Assert.Equal("", Info.SNMPGet(Agent, "public", 1, "1.3.6.1.4.1.9.9.42.1.2.10.1.2.99"))
         Assert.False(Info.SNMPSet(Agent, "public", 2, "1.3.6.1.2.1.1.6.0", "x", SNMP_DataType.String).Status)
+    End Sub
+
+    ''' <summary>An OID value, a Counter64 over v2c, and the OID that answered a GetNext.</summary>
+    <Fact>
+    Public Sub GetDataReadsOidValuesAndHonoursVersion2()
+        Assert.Equal("1.3.6.1.4.1.8072.3.2.10", Info.getSNMP_Data(Agent, "public", "", "1.3.6.1.2.1.1.2.0").Value)
+        Dim hcIn As SNMP_Data = Info.getSNMP_Data(Agent, "public", "", "1.3.6.1.2.1.31.1.1.1.6.1", 2)
+        Assert.True(hcIn.Status, hcIn.StatusText)
+        Assert.Equal("Counter64", hcIn.DataType)
+        Assert.Equal("1.3.6.1.2.1.1.1.0", Info.getNextSNMP_Data(Agent, "public", "", "1.3.6.1.2.1.1.1", 2).OID)
     End Sub
 
     ' ---- interfaces, counters, CPU and memory, Cisco tables, discovery, writes, v3, OID names ----

@@ -115,7 +115,7 @@ Partial Public Class SNMP_Info
         End Try
     End Function
     ''' <summary>
-    ''' Reads one value by Get over SNMP v1 and converts it by its syntax. Counters, gauges and time
+    ''' Reads one value by Get over SNMP v1, or v2c when version is 2, and converts it by its syntax. Counters, gauges and time
     ''' ticks come back as Long, Int32 as Integer, and IP addresses and octet strings as String.
     ''' </summary>
     Function getSNMP_Data(ByVal ipaddress As String, ByVal readcommunity As String, ByVal writeCommunity As String, ByVal OID As String, Optional ByVal version As Integer = 1) As FGGeneral.SNMP_Data
@@ -127,7 +127,7 @@ Partial Public Class SNMP_Info
             Try
                 snmp = New Snmp_pp.Snmp(False)
                 Dim target As Snmp_pp.Address = New Snmp_pp.UdpAddress(ipaddress)
-                Dim c As Snmp_pp.SnmpVersion = SnmpVersion.ver1
+                Dim c As Snmp_pp.SnmpVersion = If(version = 2, SnmpVersion.ver2, SnmpVersion.ver1)
                 Dim s_target As Snmp_pp.CTarget = New Snmp_pp.CTarget(target, c, readcommunity, writeCommunity)
                 Dim snmpOid As New Snmp_pp.Oid(OID)
                 Dim tvb As New Vb(snmpOid)
@@ -175,11 +175,17 @@ Partial Public Class SNMP_Info
                         Dim c64 As TimeTicks = CType(aAmount, Org.Snmp.Snmp_pp.TimeTicks)
                         val = CLng(val)
                         val = c64.ValueAsInt64
-                    ' Syntaxes 68 and 69, like any syntax not listed above, leave Value as Nothing
-                    ' and DataType unset. The result below still reports Status True and "OK".
+                    ' Syntaxes 68 and 69, like any syntax not listed above, are returned as text
+                    ' with their syntax as DataType.
                     Case 68
                     Case 69
+                    Case SmiSyntax.SNMP_SYNTAX_NOSUCHOBJECT, SmiSyntax.SNMP_SYNTAX_NOSUCHINSTANCE, SmiSyntax.SMI_ENDOFMIBVIEW
+                        Throw New Exception(aAmount.SmiSyntax.ToString)
                 End Select
+                If String.IsNullOrEmpty(res.DataType) Then
+                    res.DataType = aAmount.SmiSyntax.ToString
+                    val = aAmount.ToString
+                End If
                 snmpOid = Nothing
                 pdu = Nothing
                 aAmount = Nothing
@@ -223,7 +229,7 @@ Partial Public Class SNMP_Info
             Try
                 snmp = New Snmp_pp.Snmp(False)
                 Dim target As Snmp_pp.Address = New Snmp_pp.UdpAddress(ipaddress)
-                Dim c As Snmp_pp.SnmpVersion = SnmpVersion.ver1
+                Dim c As Snmp_pp.SnmpVersion = If(version = 2, SnmpVersion.ver2, SnmpVersion.ver1)
                 Dim s_target As Snmp_pp.CTarget = New Snmp_pp.CTarget(target, c, readcommunity, writeCommunity)
                 Dim snmpOid As New Snmp_pp.Oid(OID)
                 Dim tvb As New Vb(snmpOid)
@@ -267,19 +273,24 @@ Partial Public Class SNMP_Info
                         Dim c64 As TimeTicks = CType(aAmount, Org.Snmp.Snmp_pp.TimeTicks)
                         val = CLng(val)
                         val = c64.ValueAsInt64
-                    ' As in getSNMP_Data, an unlisted syntax yields Value Nothing and no DataType
-                    ' while Status stays True.
+                    ' As in getSNMP_Data, an unlisted syntax is returned as text with its syntax
+                    ' as DataType.
                     Case 68
                     Case 69
+                    Case SmiSyntax.SNMP_SYNTAX_NOSUCHOBJECT, SmiSyntax.SNMP_SYNTAX_NOSUCHINSTANCE, SmiSyntax.SMI_ENDOFMIBVIEW
+                        Throw New Exception(aAmount.SmiSyntax.ToString)
                 End Select
+                If String.IsNullOrEmpty(res.DataType) Then
+                    res.DataType = aAmount.SmiSyntax.ToString
+                    val = aAmount.ToString
+                End If
                 snmpOid = Nothing
                 pdu = Nothing
                 aAmount = Nothing
                 res.Value = val
-                ' For GetNext the value belongs to the OID that follows the one asked for, but OID
-                ' still holds the requested OID. The caller cannot tell from this result which OID
-                ' answered.
-                res.OID = OID
+                ' For GetNext the value belongs to the OID that follows the one asked for, so OID
+                ' holds the OID that answered.
+                res.OID = ret.Oid.ToString
                 res.Status = True
                 res.StatusText = "OK"
                 Return res

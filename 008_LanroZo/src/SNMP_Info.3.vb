@@ -69,11 +69,11 @@ Partial Public Class SNMP_Info
                 Dim pduNumOfIf As Snmp_pp.Pdu = New Snmp_pp.Pdu(Snmp_pp.PduType.get, oidSysGroup1)
                 Dim result6 As Snmp_pp.Pdu = Nothing
                 Try
-                    ' A failed count query is swallowed here and leaves result6 as Nothing; the
-                    ' next line then throws, and the catch below raises ReturnError and returns
-                    ' Nothing.
+                    ' A failed count query is rethrown here, so the catch below raises
+                    ' ReturnError with the real message and returns Nothing.
                     result6 = snmpNode.Invoke(pduNumOfIf, target)
                 Catch ex As Exception
+                    Throw
                 End Try
 
                 ' ifNumber.0 only decides whether to read at all; the loop walks idxList, so the

@@ -80,9 +80,10 @@ Partial Public Class SNMP_Info
                 Try
                     tmpIfNumber = snmp.Invoke(Request, target)
                 Catch ex As Exception
+                    Throw
                 End Try
-                ' If the ifNumber request failed, tmpIfNumber is still Nothing and this line
-                ' throws. The outer catch then raises ReturnError and the function returns
+                ' If the ifNumber request failed, its exception goes to the outer catch, which
+                ' raises ReturnError, and the function returns
                 ' Nothing. A value that is not SnmpInt32 ends the same way.
                 Dim LenIFNumber As Integer = CType(tmpIfNumber.Vbs(0).Value, SnmpInt32).Value
 

@@ -137,6 +137,9 @@ Partial Public Class SNMP_Info
                     Catch ex As Exception
                         RaiseEvent ReturnError("Error in getSNMP_IfInterfaceCounter -" & ipaddress, ex.Message)
                         RaiseEvent ReturnError("Error in getSNMP_IfInterfaceCounter -" & ipaddress, "OID = " & RetOid)
+                        ErrorText = ex.Message
+                        ErrorHasOccurred = True
+                        T_ReturnValue = Nothing
                     End Try
                     ' Columns that are not requested (1 to 6, 15, 21) and the HC fields are never
                     ' assigned here, so the event passes whatever those fields already hold.

@@ -52,7 +52,7 @@ Partial Public Class SNMP_Info
                 Snmptable.Add("1.3.6.1.2.1.31.1.1.1.12") 'Interface Highperformance Out INUcastPkts CounterTable
                 Snmptable.Add("1.3.6.1.2.1.2.2.1.19") 'Interface OUT Discards Counter
                 Snmptable.Add("1.3.6.1.2.1.2.2.1.20") 'Interface OUT Errors Counter
-                Snmptable.Add("1.3.6.1.2.1.2.2.1.22") 'Interface OUT QLEN Counter
+                Snmptable.Add("1.3.6.1.2.1.2.2.1.21") 'Interface OUT QLEN Counter
 
                 ' One session per call, released in Finally whether or not the reads succeed.
                 s = New Snmp(False)
@@ -211,6 +211,9 @@ Partial Public Class SNMP_Info
 
                         RaiseEvent ReturnError("Error in getSNMP_IfInterfaceHighPerfCounter -" & ipaddress, ex.Message)
                         RaiseEvent ReturnError("Error in getSNMP_IfInterfaceHighPerfCounter -" & ipaddress, "OID = " & oid)
+                        errormessage = ex.Message
+                        InErrors = True
+                        T1 = Nothing
                     End Try
 
                     ' Mapping is by exact OID string. A queried OID with no matching Case is read

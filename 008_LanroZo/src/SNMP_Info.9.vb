@@ -609,10 +609,11 @@ Partial Public Class SNMP_Info
     ''' </summary>
     Public Function WriteSNMPLocation(ByVal IPAddress As String, ByVal readCommunity As String, ByVal WriteCommunity As String, ByVal Value As String) As SNMP_Data
 
+        Dim s As Snmp_pp.Snmp = Nothing
 
         Try
 
-            Dim s As New Snmp_pp.Snmp(False)
+            s = New Snmp_pp.Snmp(False)
 
             Dim addr As New Snmp_pp.UdpAddress(IPAddress)
             Dim v As SnmpVersion = SnmpVersion.VERSION1
@@ -638,6 +639,10 @@ Partial Public Class SNMP_Info
             retData.StatusText = "SNMP Failed to set value on device " & ex.Message
             retData.Status = False
             Return retData
+        Finally
+            If IsNothing(s) = False Then
+                s.Dispose()
+            End If
         End Try
 
     End Function
@@ -645,10 +650,11 @@ Partial Public Class SNMP_Info
     Public Function WriteSNMPContact(ByVal IPAddress As String, ByVal readCommunity As String, ByVal WriteCommunity As String, ByVal Value As String) As SNMP_Data
 
         Dim retData As SNMP_Data
+        Dim s As Snmp_pp.Snmp = Nothing
 
         Try
 
-            Dim s As New Snmp_pp.Snmp(False)
+            s = New Snmp_pp.Snmp(False)
 
             Dim addr As New Snmp_pp.UdpAddress(IPAddress)
             Dim v As SnmpVersion = SnmpVersion.VERSION1
@@ -672,15 +678,21 @@ Partial Public Class SNMP_Info
             retData.StatusText = "SNMP Failed to set value on device " & ex.Message
             retData.Status = False
             Return retData
+        Finally
+            If IsNothing(s) = False Then
+                s.Dispose()
+            End If
         End Try
 
     End Function
 
     Public Function WriteSNMPSysName(ByVal IPAddress As String, ByVal readCommunity As String, ByVal WriteCommunity As String, ByVal Value As String) As SNMP_Data
 
+        Dim s As Snmp_pp.Snmp = Nothing
+
         Try
 
-            Dim s As New Snmp_pp.Snmp(False)
+            s = New Snmp_pp.Snmp(False)
 
             Dim addr As New Snmp_pp.UdpAddress(IPAddress)
             Dim v As SnmpVersion = SnmpVersion.VERSION1
@@ -704,6 +716,10 @@ Partial Public Class SNMP_Info
             retData.StatusText = "SNMP Failed to set value on device " & ex.Message
             retData.Status = False
             Return retData
+        Finally
+            If IsNothing(s) = False Then
+                s.Dispose()
+            End If
         End Try
 
     End Function

@@ -72,13 +72,11 @@ Partial Public Class SNMP_Info
                 Try
                     nodeInfoPdu2 = snmpsession.Invoke(pdu2, ctarget)
                 Catch ex As Exception
-                'Do nothing 
-
+                    Throw
                 End Try
 
-                ' If the ifNumber query at 76 failed, nodeInfoPdu2 is still Nothing and this line
-                ' throws. The outer catch then raises ReturnError and the function returns
-                ' Nothing. If the device reports zero interfaces, return_ArrayList stays Nothing,
+                ' A failed ifNumber query is rethrown, so the outer catch raises ReturnError with
+                ' the real message and the function returns Nothing. If the device reports zero interfaces, return_ArrayList stays Nothing,
                 ' so Nothing is returned with no error event.
                 If CType(nodeInfoPdu2.Vbs(0).Value, Snmp_pp.SnmpInt32).Value > 0 Then
                     return_ArrayList = New ArrayList

@@ -9,8 +9,9 @@ Partial Public Class SNMP_Info
     Public Function SNMPSet(ipaddress As String, writecommunity As String, version As Integer, OID As String, Value As Object, snmpValue As FGGeneral.SNMP_DataType) As SNMP_Data
         Dim output As New SNMP_Data
 
+        Dim snmp As Org.Snmp.Snmp_pp.Snmp = Nothing
         Try
-            Dim snmp As New Org.Snmp.Snmp_pp.Snmp(False)
+            snmp = New Org.Snmp.Snmp_pp.Snmp(False)
             Dim uAddr As New Org.Snmp.Snmp_pp.UdpAddress(ipaddress)
             Dim snmpVersion As Org.Snmp.Snmp_pp.SnmpVersion
 
@@ -69,7 +70,6 @@ Partial Public Class SNMP_Info
 
             End If
 
-            snmp = Nothing
 
             output.Status = True
             output.StatusText = "SNMP Set Succesfull"
@@ -83,6 +83,10 @@ Partial Public Class SNMP_Info
             output.StatusText = ex.Message
 
             Return output
+        Finally
+            If IsNothing(snmp) = False Then
+                snmp.Dispose()
+            End If
         End Try
 
 
@@ -97,8 +101,9 @@ Partial Public Class SNMP_Info
 
         Dim output As New SNMP_Data
 
+        Dim snmp As Org.Snmp.Snmp_pp.Snmp = Nothing
         Try
-            Dim snmp As New Org.Snmp.Snmp_pp.Snmp(False)
+            snmp = New Org.Snmp.Snmp_pp.Snmp(False)
             Dim uAddr As New Org.Snmp.Snmp_pp.UdpAddress(ipaddress)
             Dim snmpVersion As Org.Snmp.Snmp_pp.SnmpVersion
 
@@ -163,7 +168,6 @@ Partial Public Class SNMP_Info
 
             End If
 
-            snmp = Nothing
 
             output.Status = True
             output.StatusText = "SNMP SetArray succesfull"
@@ -175,6 +179,10 @@ Partial Public Class SNMP_Info
             output.Status = False
             output.StatusText = ex.Message
             Return output
+        Finally
+            If IsNothing(snmp) = False Then
+                snmp.Dispose()
+            End If
         End Try
     End Function
 
@@ -191,8 +199,9 @@ Partial Public Class SNMP_Info
         Org.Snmp.Snmp_pp.SnmpTarget.DefaultTimeout = timeout
         Org.Snmp.Snmp_pp.SnmpTarget.DefaultRetries = retry
 
+        Dim snmp As Org.Snmp.Snmp_pp.Snmp = Nothing
         Try
-            Dim snmp As New Org.Snmp.Snmp_pp.Snmp(False)
+            snmp = New Org.Snmp.Snmp_pp.Snmp(False)
             Dim uAddr As New Org.Snmp.Snmp_pp.UdpAddress(ipaddress)
             Dim snmpVersion As Org.Snmp.Snmp_pp.SnmpVersion
 
@@ -282,7 +291,6 @@ Partial Public Class SNMP_Info
 
                 End If
 
-                snmp = Nothing
 
 
 
@@ -302,6 +310,10 @@ Partial Public Class SNMP_Info
             output.Status = False
             output.StatusText = ex.Message
             Return output
+        Finally
+            If IsNothing(snmp) = False Then
+                snmp.Dispose()
+            End If
         End Try
     End Function
 

@@ -507,9 +507,9 @@ Partial Module Module1
                                 For Each s As FGGeneral.ScannerDeviceCollectionInfo In sc
                                     Console.WriteLine("Scanner " & s.Description)
                                 Next
-                                Threading.Thread.Sleep(10000)
 
                             End If
+                            Threading.Thread.Sleep(10000)
 
                         Loop
 

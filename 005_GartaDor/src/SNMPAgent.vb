@@ -84,7 +84,7 @@ Public Class SNMPAgent
                 Request.Add(New Variable(New ObjectIdentifier(SNMP_Variable.OID)))
             Next
 
-            ReturnSNMPVariables = Messenger.Get(Version, New IPEndPoint(Net.IPAddress.Parse(IPAddress), iPort), New OctetString(Cred.CommunityRead), Request, Cred.Timeout)
+            ReturnSNMPVariables = Messenger.Get(Version, New IPEndPoint(Net.IPAddress.Parse(IPAddress), iPort), New OctetString(Cred.CommunityRead), Request, Timeout)
             If IsNothing(ReturnSNMPVariables) Then
             Else
                 If ReturnSNMPVariables.Count > 0 Then
@@ -466,7 +466,9 @@ Public Class SNMPAgent
 
             If IsNothing(SNMPRawData) = False Then
                 If SNMPRawData.Length > 2 Then
-                    For i = 2 To SNMPRawData.Length - 1
+                    Dim HeaderLength As Integer = 2
+                    If (SNMPRawData(1) And &H80) <> 0 Then HeaderLength = 2 + (SNMPRawData(1) And &H7F)
+                    For i = HeaderLength To SNMPRawData.Length - 1
                         tByteArray.Add(SNMPRawData(i))
                     Next
                     Return tByteArray.ToArray()

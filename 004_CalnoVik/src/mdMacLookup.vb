@@ -11,29 +11,29 @@ Module mdMacLookup
     ''' returns Nothing.
     ''' </summary>
     Public Function LoadMacLookupList(ByVal Path As String) As List(Of MacAddressLookup)
-        Dim mWriter As XmlTextReader = Nothing
+        Dim mReader As XmlTextReader = Nothing
         Dim mlstMacAddresses As New List(Of MacAddressLookup)
 
         Try
             If (System.IO.File.Exists(Path)) Then
-                mWriter = New XmlTextReader(Path)
+                mReader = New XmlTextReader(Path)
                 ' No resolver, so external DTDs or entities named in the file are not fetched.
-                mWriter.XmlResolver = Nothing
-                Do While (mWriter.Read)
+                mReader.XmlResolver = Nothing
+                Do While (mReader.Read)
 
-                    Select Case (mWriter.NodeType)
+                    Select Case (mReader.NodeType)
                         Case XmlNodeType.Element
-                            If (mWriter.Name = "VendorMapping") Then
-                                If (mWriter.HasAttributes) Then
+                            If (mReader.Name = "VendorMapping") Then
+                                If (mReader.HasAttributes) Then
                                     ' A missing attribute leaves that field at its initial value;
                                     ' other attributes are ignored.
                                     Dim tmpMacMap As New MacAddressLookup
-                                    Do While (mWriter.MoveToNextAttribute)
-                                        Select Case (mWriter.Name)
+                                    Do While (mReader.MoveToNextAttribute)
+                                        Select Case (mReader.Name)
                                             Case "mac_prefix"
-                                                tmpMacMap.MacPrefix = mWriter.Value.ToString
+                                                tmpMacMap.MacPrefix = mReader.Value.ToString
                                             Case "vendor_name"
-                                                tmpMacMap.Vendor = mWriter.Value.ToString
+                                                tmpMacMap.Vendor = mReader.Value.ToString
                                         End Select
                                     Loop
                                     mlstMacAddresses.Add(tmpMacMap)
@@ -53,8 +53,8 @@ Module mdMacLookup
             MsgBox("Error in Loading Mac Lookup table", vbCritical, "Mac Lookup Table")
             LoadMacLookupList = Nothing
         Finally
-            If (mWriter IsNot Nothing) Then
-                mWriter.Close()
+            If (mReader IsNot Nothing) Then
+                mReader.Close()
             End If
         End Try
 

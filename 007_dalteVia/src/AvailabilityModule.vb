@@ -53,23 +53,20 @@ Module AvailabilityModule
                         For Each condition In Rule.Conditions
 
 
-                            ' deviceDowns counts this device's StatusUp rows and deviceUps
-                            ' counts its StatusDown rows. The CSV labels below follow the
-                            ' counts, not the names, so "Down" prints deviceUps.
-                            Dim deviceDowns As Integer = (From d In DeviceDataList Where d.Availability = DeviceStatus.StatusUp And d.Device = condition.Name).Count
-                            Dim deviceUps As Integer = (From d In DeviceDataList Where d.Availability = DeviceStatus.StatusDown And d.Device = condition.Name).Count
+                            Dim deviceUps As Integer = (From d In DeviceDataList Where d.Availability = DeviceStatus.StatusUp And d.Device = condition.Name).Count
+                            Dim deviceDowns As Integer = (From d In DeviceDataList Where d.Availability = DeviceStatus.StatusDown And d.Device = condition.Name).Count
 
                             ' Share of this device's buckets that are up: 95 up and 5 down
                             ' give 95 / 100 * 100 = 95.0. The / operator yields a Double, so a
                             ' device with no rows gives 0/0 = NaN instead of an exception.
-                            Dim DeviceAvail As Double = CDbl(deviceDowns / (deviceUps + deviceDowns)) * 100
+                            Dim DeviceAvail As Double = CDbl(deviceUps / (deviceDowns + deviceUps)) * 100
                             ' 1440 minutes gives one bucket per day for the daily columns at
                             ' the end of the CSV row.
                             Dim data = getDeviceAvailabilityByMinuteIntervalSLA(condition.Name, startTime, stopTime, 1440, m.SLAPeriod)
                             ' Row layout is device; Count; total rows; Down; down rows; Up; up
                             ' rows; Availability; percent to one decimal; then one value per
                             ' day of the window.
-                            SW.WriteLine(condition.Name + ";Count; " + CountAvailabilityData(condition.Name, DeviceDataList).ToString + "; Down ;" + deviceUps.ToString + "; Up; " + deviceDowns.ToString + "; Availability; " + Format(DeviceAvail, "N1") + "% ; " + String.Join(";", DataSetToAvailabilityArray(condition.Name, data, startTime, stopTime)))
+                            SW.WriteLine(condition.Name + ";Count; " + CountAvailabilityData(condition.Name, DeviceDataList).ToString + "; Down ;" + deviceDowns.ToString + "; Up; " + deviceUps.ToString + "; Availability; " + Format(DeviceAvail, "N1") + "% ; " + String.Join(";", DataSetToAvailabilityArray(condition.Name, data, startTime, stopTime)))
                         Next
                         Dim maintup As Integer = 0
                         ' Counts maintenance rows across all devices of the group, not per

@@ -480,10 +480,10 @@ Module SNMPModule
 
             ' With no agent ID the device is walked directly with only the read community and
             ' protocol version. Otherwise the walk goes through the agent with the full
-            ' credential. The local mgr shadows the imported one only inside this branch.
+            ' credential.
             If String.IsNullOrEmpty(NetworkAgentID) Then
-                Dim mgr As New LanroZo.SNMP_Info
-                Walkdata = mgr.WalkSubTree2(IPddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.0.8802", Timeout)
+                Dim snmpInfo As New LanroZo.SNMP_Info
+                Walkdata = snmpInfo.WalkSubTree2(IPddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.0.8802", Timeout)
             Else
                 ' The root covers the whole LLDP subtree. Only entries under the remote systems
                 ' table are turned into rows.
@@ -517,8 +517,8 @@ Module SNMPModule
             Dim Walkdata As List(Of FGGeneral.SNMP_Walk_Data)
 
             If String.IsNullOrEmpty(NetworkAgentID) Then
-                Dim mgr As New LanroZo.SNMP_Info
-                Walkdata = mgr.WalkSubTree2(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, OID, Timeout)
+                Dim snmpInfo As New LanroZo.SNMP_Info
+                Walkdata = snmpInfo.WalkSubTree2(IPAddress, Cred.CommunityRead, Cred.ProtocolVersion, OID, Timeout)
             Else
                 Walkdata = mgr.NetworkAgent_SNMPWalk(NetworkAgentID, IPAddress, OID, Cred, Timeout)
             End If
@@ -655,8 +655,8 @@ Module SNMPModule
             NewCred.CredentialType = Cred.CredentialType
 
             If String.IsNullOrEmpty(NetworkAgentID) Then
-                Dim mgr As New LanroZo.SNMP_Info
-                Walkdata = mgr.WalkSubTree2(IPAddress, NewCred.CommunityRead, NewCred.ProtocolVersion, "1.3.6.1.2.1.17.1.4", Timeout)
+                Dim snmpInfo As New LanroZo.SNMP_Info
+                Walkdata = snmpInfo.WalkSubTree2(IPAddress, NewCred.CommunityRead, NewCred.ProtocolVersion, "1.3.6.1.2.1.17.1.4", Timeout)
             Else
                 Dim OID As String = "1.3.6.1.2.1.17.1.4"
                 Walkdata = mgr.NetworkAgent_SNMPWalk(NetworkAgentID, IPAddress, OID, NewCred, Timeout)
@@ -786,8 +786,8 @@ Module SNMPModule
             NewCred.ProtocolVersion = Cred.ProtocolVersion
             NewCred.CredentialType = Cred.CredentialType
             If String.IsNullOrEmpty(NetworkAgentID) Then
-                Dim mgr As New LanroZo.SNMP_Info
-                Walkdata = mgr.WalkSubTree2(ipaddress, NewCred.CommunityRead, NewCred.ProtocolVersion, "1.3.6.1.2.1.17.4.3.1", timeout)
+                Dim snmpInfo As New LanroZo.SNMP_Info
+                Walkdata = snmpInfo.WalkSubTree2(ipaddress, NewCred.CommunityRead, NewCred.ProtocolVersion, "1.3.6.1.2.1.17.4.3.1", timeout)
             Else
                 Walkdata = mgr.NetworkAgent_SNMPWalk(NetworkAgentID, ipaddress, "1.3.6.1.2.1.17.4.3.1", NewCred, timeout)
 
@@ -846,8 +846,8 @@ Module SNMPModule
             ReturnData = New List(Of FGGeneral.SNMP_ipnetToMediaTable)
 
             If String.IsNullOrEmpty(NetworkAgentID) Then
-                Dim mgr As New LanroZo.SNMP_Info
-                Walkdata = mgr.WalkSubTree2(ipaddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.2.1.4.22", timeout)
+                Dim snmpInfo As New LanroZo.SNMP_Info
+                Walkdata = snmpInfo.WalkSubTree2(ipaddress, Cred.CommunityRead, Cred.ProtocolVersion, "1.3.6.1.2.1.4.22", timeout)
             Else
                 Walkdata = mgr.NetworkAgent_SNMPWalk(NetworkAgentID, ipaddress, "1.3.6.1.2.1.4.22", Cred, timeout)
 

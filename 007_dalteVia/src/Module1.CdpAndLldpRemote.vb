@@ -189,7 +189,7 @@ Partial Module Module1
             If Not IsNothing(walkedOID) Then
                 For Each entry As SNMP_Walk_Data In walkedOID
                     Dim indexes() As String
-                    Dim remTimeMark, remLocalPortNum, remLldpRemIndex, lldpRemChassisIdSubtype, lldpRemPortIdSubtype As Long
+                    Dim remLocalPortNum, remLldpRemIndex, lldpRemChassisIdSubtype, lldpRemPortIdSubtype As Long
                     If entry.OID.StartsWith(".") Then
                         entry.OID = Right(entry.OID, entry.OID.Length - 1)
                     End If
@@ -205,12 +205,12 @@ Partial Module Module1
                             re1.lldpRemIndex = indexes(indexes.Length - 1)
                             result.Add(re1)
                         Case entry.OID.StartsWith("1.0.8802.1.1.2.1.4.1.1.5.")
-                            remTimeMark = indexes(indexes.Length - 1)
+                            remLldpRemIndex = indexes(indexes.Length - 1)
                             remLocalPortNum = indexes(indexes.Length - 2)
                             ' Later columns look up rows by comparing the last OID component with
                             ' lldpRemIndex and the second-to-last with lldpRemLocalPortNum. If
                             ' no row matches, the column value is dropped silently.
-                            Dim re5 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remTimeMark AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
+                            Dim re5 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remLldpRemIndex AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
                             If Not IsNothing(re5) Then
                                 ' An empty or missing Value gives an empty chassis ID, whatever
                                 ' the subtype.
@@ -240,16 +240,16 @@ Partial Module Module1
                                 End If
                             End If
                         Case entry.OID.StartsWith("1.0.8802.1.1.2.1.4.1.1.6.")
-                            remTimeMark = indexes(indexes.Length - 1)
+                            remLldpRemIndex = indexes(indexes.Length - 1)
                             remLocalPortNum = indexes(indexes.Length - 2)
-                            Dim re6 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remTimeMark AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
+                            Dim re6 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remLldpRemIndex AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
                             If Not IsNothing(re6) Then
                                 re6.lldpRemPortIdSubtype = CType(entry.Value, LldpPortIdSubtype)
                             End If
                         Case entry.OID.StartsWith("1.0.8802.1.1.2.1.4.1.1.7.")
-                            remTimeMark = indexes(indexes.Length - 1)
+                            remLldpRemIndex = indexes(indexes.Length - 1)
                             remLocalPortNum = indexes(indexes.Length - 2)
-                            Dim re7 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remTimeMark AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
+                            Dim re7 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remLldpRemIndex AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
                             If Not IsNothing(re7) Then
                                 Select Case re7.lldpRemPortIdSubtype
                                     ' Port subtype 3 is formatted through ByteToMacAddress from
@@ -270,9 +270,9 @@ Partial Module Module1
                                 End Select
                             End If
                         Case entry.OID.StartsWith("1.0.8802.1.1.2.1.4.1.1.8.")
-                            remTimeMark = indexes(indexes.Length - 1)
+                            remLldpRemIndex = indexes(indexes.Length - 1)
                             remLocalPortNum = indexes(indexes.Length - 2)
-                            Dim re8 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remTimeMark AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
+                            Dim re8 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remLldpRemIndex AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
                             If Not IsNothing(re8) Then
                                 If Not String.IsNullOrEmpty(entry.Value) Then
                                     ' Port description, system name and system description are
@@ -283,9 +283,9 @@ Partial Module Module1
                                 End If
                             End If
                         Case entry.OID.StartsWith("1.0.8802.1.1.2.1.4.1.1.9.")
-                            remTimeMark = indexes(indexes.Length - 1)
+                            remLldpRemIndex = indexes(indexes.Length - 1)
                             remLocalPortNum = indexes(indexes.Length - 2)
-                            Dim re9 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remTimeMark AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
+                            Dim re9 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remLldpRemIndex AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
                             If Not IsNothing(re9) Then
                                 If Not String.IsNullOrEmpty(entry.Value) Then
                                     re9.lldpRemSysName = Trim(entry.Value)
@@ -294,9 +294,9 @@ Partial Module Module1
                                 End If
                             End If
                         Case entry.OID.StartsWith("1.0.8802.1.1.2.1.4.1.1.10.")
-                            remTimeMark = indexes(indexes.Length - 1)
+                            remLldpRemIndex = indexes(indexes.Length - 1)
                             remLocalPortNum = indexes(indexes.Length - 2)
-                            Dim re10 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remTimeMark AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
+                            Dim re10 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remLldpRemIndex AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
                             If Not IsNothing(re10) Then
                                 If Not String.IsNullOrEmpty(entry.Value) Then
                                     re10.lldpRemSysdesc = Trim(entry.Value)
@@ -305,17 +305,17 @@ Partial Module Module1
                                 End If
                             End If
                         Case entry.OID.StartsWith("1.0.8802.1.1.2.1.4.1.1.11.")
-                            remTimeMark = indexes(indexes.Length - 1)
+                            remLldpRemIndex = indexes(indexes.Length - 1)
                             remLocalPortNum = indexes(indexes.Length - 2)
-                            Dim re11 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remTimeMark AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
+                            Dim re11 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remLldpRemIndex AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
                             If Not IsNothing(re11) Then
                                 If Not String.IsNullOrEmpty(entry.Value) Then
                                 End If
                             End If
                         Case entry.OID.StartsWith("1.0.8802.1.1.2.1.4.1.1.12.")
-                            remTimeMark = indexes(indexes.Length - 1)
+                            remLldpRemIndex = indexes(indexes.Length - 1)
                             remLocalPortNum = indexes(indexes.Length - 2)
-                            Dim re12 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remTimeMark AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
+                            Dim re12 As SNMP_lldpRemTable = result.Find(Function(g) g.lldpRemIndex = remLldpRemIndex AndAlso g.lldpRemLocalPortNum = remLocalPortNum)
                             If Not IsNothing(re12) Then
 
                                 If Not String.IsNullOrEmpty(entry.Value) Then

@@ -145,9 +145,9 @@ Module HW_Asset_Dell
                     Select Case True
                         ' For disks the index is column 1, not column 2 as in the other tables.
                         Case ThisWalkData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.1.")
-                            Dim Mem As New Asset_HW_PhysicalDisk
-                            Mem.Index = CInt(ThisWalkData.Value)
-                            ReturnValue.Add(Mem)
+                            Dim disk As New Asset_HW_PhysicalDisk
+                            disk.Index = CInt(ThisWalkData.Value)
+                            ReturnValue.Add(disk)
                         Case ThisWalkData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.5.1.20.130.4.1.2.")
                             Dim index As Long = OIDArray(OIDArray.Length - 1)
                             ReturnValue.Find(Function(p) p.Index = index).Name = ThisWalkData.Value.ToString
@@ -221,9 +221,9 @@ Module HW_Asset_Dell
                         ' Power supply entries are created from column 2, so later columns must
                         ' find an index added here.
                         Case ThisWalkData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.600.12.1.2.1.")
-                            Dim Mem As New Asset_HW_PowerSupply
-                            Mem.Index = CInt(ThisWalkData.Value)
-                            ReturnValue.Add(Mem)
+                            Dim psu As New Asset_HW_PowerSupply
+                            psu.Index = CInt(ThisWalkData.Value)
+                            ReturnValue.Add(psu)
                         Case ThisWalkData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.600.12.1.15.1.")
                             Dim index As Long = OIDArray(OIDArray.Length - 1)
                             ReturnValue.Find(Function(p) p.Index = index).Name = ThisWalkData.Value.ToString
@@ -283,9 +283,9 @@ Module HW_Asset_Dell
                         ' Fan entries are created from column 2. Rows for reading and status join
                         ' on the last OID arc.
                         Case ThisWalkData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.700.12.1.2.1.")
-                            Dim Mem As New Asset_HW_FAN
-                            Mem.Index = CInt(ThisWalkData.Value)
-                            ReturnValue.Add(Mem)
+                            Dim fan As New Asset_HW_FAN
+                            fan.Index = CInt(ThisWalkData.Value)
+                            ReturnValue.Add(fan)
                         Case ThisWalkData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.700.12.1.19.1.")
                             Dim index As Long = OIDArray(OIDArray.Length - 1)
                             ReturnValue.Find(Function(p) p.Index = index).Name = ThisWalkData.Value.ToString
@@ -342,9 +342,9 @@ Module HW_Asset_Dell
                         ' Temperature entries are created from column 2. Settings, value and
                         ' status rows attach by the last OID arc.
                         Case ThisWalkData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.700.20.1.2.1.")
-                            Dim Mem As New Asset_HW_Temp
-                            Mem.Index = CInt(ThisWalkData.Value)
-                            ReturnValue.Add(Mem)
+                            Dim temp As New Asset_HW_Temp
+                            temp.Index = CInt(ThisWalkData.Value)
+                            ReturnValue.Add(temp)
                         Case ThisWalkData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.700.20.1.8.1.")
                             Dim index As Long = OIDArray(OIDArray.Length - 1)
                             ReturnValue.Find(Function(p) p.Index = index).Name = ThisWalkData.Value.ToString
@@ -406,9 +406,9 @@ Module HW_Asset_Dell
 
                     Select Case True
                         Case ThisWalkData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.600.20.1.2.1")
-                            Dim Mem As New Asset_HW_Voltage
-                            Mem.Index = CInt(ThisWalkData.Value)
-                            ReturnValue.Add(Mem)
+                            Dim voltage As New Asset_HW_Voltage
+                            voltage.Index = CInt(ThisWalkData.Value)
+                            ReturnValue.Add(voltage)
                         Case ThisWalkData.OID.StartsWith("1.3.6.1.4.1.674.10892.5.4.600.20.1.8.1.")
                             Dim index As Long = OIDArray(OIDArray.Length - 1)
                             ReturnValue.Find(Function(p) p.Index = index).Name = ThisWalkData.Value.ToString

@@ -539,7 +539,7 @@ Module Module1
             snmpdata = snmpinfo.WalkSubTree2(Conf.WirelesscontrollerIP, Conf.WRCommunity, 2, "1.3.6.1.4.1.14179.2.5.10", 5000)
             If IsNothing(snmpdata) = False Then
                 Dim sluser As List(Of LocalNetUser) = WalkToLocalNetUser(snmpdata)
-                Dim longestusernamelen As Integer = getLongestHostnameLength(sluser)
+                Dim longestusernamelen As Integer = getLongestUsernameLength(sluser)
 
                 Console.WriteLine("Evtelin Wireless WLC Password Manager 1.2")
                 Console.WriteLine("")
@@ -562,17 +562,17 @@ Module Module1
         End Try
     End Sub
 
-    Private Function getUsername(ByVal Username As String, ByVal HostnameLength As Integer)
+    Private Function getUsername(ByVal Username As String, ByVal UsernameLength As Integer)
         Try
             ' Pads the name with spaces up to the longest name. A negative pad length throws, and
             ' the name is then returned unpadded.
-            Return Username.Insert(Username.Length, New String(" "c, HostnameLength - Username.Length))
+            Return Username.Insert(Username.Length, New String(" "c, UsernameLength - Username.Length))
         Catch ex As Exception
             Return Username
         End Try
     End Function
 
-    Private Function getLongestHostnameLength(ByVal LocalUsers As List(Of LocalNetUser)) As Integer
+    Private Function getLongestUsernameLength(ByVal LocalUsers As List(Of LocalNetUser)) As Integer
         Dim longestLen As Integer = 0
         Try
             For Each d As LocalNetUser In LocalUsers

@@ -94,9 +94,9 @@ Public Class frmCredentialSNMP
                 Else
                     Me.SelectedCredential.Timeout = CInt(Me.NumericUpDownTimeout.Value)
                 End If
-                Dim ais As ActionResult
-                ais = UpdateDeviceCredential(Me.SelectedCredential)
-                If ais.Status = False Then
+                Dim updateResult As ActionResult
+                updateResult = UpdateDeviceCredential(Me.SelectedCredential)
+                If updateResult.Status = False Then
                     MsgBox("Failed to Update SNMP Credential", MsgBoxStyle.Critical, "Update SNMP Credential")
                     Exit Sub
                 Else

@@ -442,9 +442,9 @@ Module AvailabilityModule
                     Return CInt(total / samples)
                 End If
             End If
-            Return CInt("0")
+            Return 0
         Catch ex As Exception
-            Return CInt("0")
+            Return 0
         End Try
     End Function
 
@@ -459,9 +459,9 @@ Module AvailabilityModule
                     End If
                 Next
             End If
-            Return CInt("0")
+            Return 0
         Catch ex As Exception
-            Return CInt("0")
+            Return 0
         End Try
     End Function
 

@@ -371,13 +371,13 @@ Module Cisco_Config_Management
 
 
             '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 6 = Destroy
-            Dim SNMPVariable6 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(6))
+            Dim SNMPVariable6 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 6)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.2.1999 : 2 = FTP, 1 = TFTP
-            Dim SNMPVariable7 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.2." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(2))
+            Dim SNMPVariable7 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.2." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 2)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.3.1999 : 4 = Running-Config
-            Dim SNMPVariable8 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.3." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(4))
+            Dim SNMPVariable8 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.3." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 4)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.4.1999 : Destination file type
-            Dim SNMPVariable9 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.4." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(1))
+            Dim SNMPVariable9 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.4." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 1)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.5.1999 : IPAddress of backupserver
             Dim SNMPVariable10 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.5." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_IP, BackupLocation.IP)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.6.1999 : Filename 
@@ -387,7 +387,7 @@ Module Cisco_Config_Management
             '1.3.6.1.4.1.9.9.96.1.1.1.1.8.1999 : FTP password
             Dim SNMPVariable13 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.8." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_String, SNMPCredentials.Password)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 4 = CreateAndGo (creates the row and starts the copy)
-            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(4))
+            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 4)
 
             ' The destroy is sent in its own SET first. The varbinds then go in this order: protocol,
             ' source, destination, server, file name and login, with createAndGo (4) last.
@@ -621,13 +621,13 @@ Module Cisco_Config_Management
             End If
 
             '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 6 = Destroy
-            Dim SNMPVariable6 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(6))
+            Dim SNMPVariable6 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 6)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.2.1999 : 5 = SFTP
-            Dim SNMPVariable7 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.2." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(5))
+            Dim SNMPVariable7 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.2." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 5)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.3.1999 : 4 = Running-Config
-            Dim SNMPVariable8 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.3." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(4))
+            Dim SNMPVariable8 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.3." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 4)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.4.1999 : Destination file type
-            Dim SNMPVariable9 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.4." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(1))
+            Dim SNMPVariable9 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.4." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 1)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.5.1999 : IPAddress of backupserver
             Dim SNMPVariable10 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.5." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_IP, BackupLocation.IP)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.6.1999 : Filename 
@@ -637,7 +637,7 @@ Module Cisco_Config_Management
             '1.3.6.1.4.1.9.9.96.1.1.1.1.8.1999 : Server password
             Dim SNMPVariable13 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.8." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_String, SNMPCredentials.Password)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 4 = CreateAndGo (creates the row and starts the copy)
-            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(4))
+            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 4)
 
             ' Same order as the direct FTP copy: destroy in its own SET first, the column values,
             ' then createAndGo last.
@@ -726,19 +726,19 @@ Module Cisco_Config_Management
             Dim filename As String = device & "_" & System.DateTime.UtcNow.ToString("yyyyMMdd_HHmmss", System.Globalization.CultureInfo.InvariantCulture) & ".conf"
 
             '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 6 = Destroy
-            Dim SNMPVariable6 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(6))
+            Dim SNMPVariable6 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 6)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.2.1999 : 1 = TFTP
-            Dim SNMPVariable7 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.2." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(1))
+            Dim SNMPVariable7 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.2." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 1)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.3.1999 : 4 = Running-Config
-            Dim SNMPVariable8 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.3." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(4))
+            Dim SNMPVariable8 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.3." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 4)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.4.1999 : Destination file type
-            Dim SNMPVariable9 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.4." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(1))
+            Dim SNMPVariable9 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.4." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 1)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.5.1999 : IPAddress of backupserver
             Dim SNMPVariable10 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.5." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_IP, BackupLocation.IP)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.6.1999 : Filename 
             Dim SNMPVariable11 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.6." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_String, filename)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 4 = CreateAndGo (creates the row and starts the copy)
-            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(4))
+            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 4)
 
             ' Destroy in its own SET first, createAndGo last. This variant has no username or password columns.
             mgr.NetworkAgent_SNMPSet(NetworkagentID, device, New List(Of FGGeneral.SNMP_Data_Value) From {SNMPVariable6}, Cred, 10000)
@@ -834,13 +834,13 @@ Module Cisco_Config_Management
             End If
 
             '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 6 = Destroy
-            Dim SNMPVariable6 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(6))
+            Dim SNMPVariable6 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 6)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.2.1999 : 2 = FTP, 1 = TFTP
-            Dim SNMPVariable7 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.2." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(2))
+            Dim SNMPVariable7 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.2." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 2)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.3.1999 : 4 = Running-Config
-            Dim SNMPVariable8 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.3." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(4))
+            Dim SNMPVariable8 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.3." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 4)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.4.1999 : Destination file type
-            Dim SNMPVariable9 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.4." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(1))
+            Dim SNMPVariable9 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.4." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 1)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.5.1999 : IPAddress of backupserver
             Dim SNMPVariable10 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.5." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_IP, BackupLocation.IP)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.6.1999 : Filename 
@@ -850,7 +850,7 @@ Module Cisco_Config_Management
             '1.3.6.1.4.1.9.9.96.1.1.1.1.8.1999 : FTP password
             Dim SNMPVariable13 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.8." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_String, SNMPCredentials.Password)
             '1.3.6.1.4.1.9.9.96.1.1.1.1.14.1999 : 4 = CreateAndGo (creates the row and starts the copy)
-            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, CInt(4))
+            Dim SNMPVariable14 As FGGeneral.SNMP_Data_Value = New FGGeneral.SNMP_Data_Value("1.3.6.1.4.1.9.9.96.1.1.1.1.14." & SessionID.ToString(), FGGeneral.SNMP_DataType.SNMP_Integer, 4)
 
             ' Destroy in its own SET first, the column values including login, then createAndGo last.
             mgr.NetworkAgent_SNMPSet(NetworkagentID, device, New List(Of FGGeneral.SNMP_Data_Value) From {SNMPVariable6}, Cred, 10000)

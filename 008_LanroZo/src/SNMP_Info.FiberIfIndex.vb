@@ -62,7 +62,7 @@ Partial Public Class SNMP_Info
                 Dim proxyVers As Snmp_pp.SnmpVersion = Snmp_pp.SnmpVersion.ver1
                 ' SNMP v1 only uses the community strings for authentication; the write community
                 ' is passed along but only Get requests are sent.
-                Dim ctarget As New Snmp_pp.CTarget(peer, proxyVers, readcommunity, CStr(writeCommunity))
+                Dim ctarget As New Snmp_pp.CTarget(peer, proxyVers, readcommunity, writeCommunity)
 
                 Dim oid As New Oid("1.3.6.1.2.1.2.1.0")
                 Dim result1 As New Vb(oid)
@@ -149,7 +149,7 @@ Partial Public Class SNMP_Info
                                             ' then turns the address into Nothing.
                                             returnValue1 = Left(CType(returnValue1, String), Len(returnValue1) - 1)
                                         Else
-                                            returnValue1 = CType(val.ToString, String)
+                                            returnValue1 = val.ToString
                                         End If
 
                                     Case SmiSyntax.TIMETICKS

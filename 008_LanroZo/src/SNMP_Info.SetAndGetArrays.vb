@@ -65,7 +65,7 @@ Partial Public Class SNMP_Info
 
                 ' The response PDU is not read. Status True only means Invoke returned without
                 ' throwing.
-                Dim result As Org.Snmp.Snmp_pp.Pdu = snmp.Invoke(CType(pdu, Org.Snmp.Snmp_pp.Pdu), CType(cTarget, Org.Snmp.Snmp_pp.CTarget))
+                Dim result As Org.Snmp.Snmp_pp.Pdu = snmp.Invoke(pdu, cTarget)
 
 
             End If
@@ -163,7 +163,7 @@ Partial Public Class SNMP_Info
             If Not IsNothing(vb) Then
                 Dim pdu As Org.Snmp.Snmp_pp.Pdu = New Org.Snmp.Snmp_pp.Pdu(Org.Snmp.Snmp_pp.PduType.Set, vb)
 
-                Dim result As Org.Snmp.Snmp_pp.Pdu = snmp.Invoke(CType(pdu, Org.Snmp.Snmp_pp.Pdu), CType(cTarget, Org.Snmp.Snmp_pp.CTarget))
+                Dim result As Org.Snmp.Snmp_pp.Pdu = snmp.Invoke(pdu, cTarget)
 
 
             End If
@@ -274,7 +274,7 @@ Partial Public Class SNMP_Info
             If Not IsNothing(vb) Then
                 Dim pdu As Org.Snmp.Snmp_pp.Pdu = New Org.Snmp.Snmp_pp.Pdu(Org.Snmp.Snmp_pp.PduType.Get, vb)
 
-                Dim result As Org.Snmp.Snmp_pp.Pdu = snmp.Invoke(CType(pdu, Org.Snmp.Snmp_pp.Pdu), CType(cTarget, Org.Snmp.Snmp_pp.CTarget))
+                Dim result As Org.Snmp.Snmp_pp.Pdu = snmp.Invoke(pdu, cTarget)
 
                 Dim vb1 As Org.Snmp.Snmp_pp.Vb() = Nothing
                 ' An empty response leaves vb1 Nothing, and Status is still True with Value

@@ -188,7 +188,7 @@ Partial Public Class SNMP_Info
 
                         Dim OneItem As SNMP_Walk_Data = New SNMP_Walk_Data
                         OneItem.OID = Vb1.Oid.ToString
-                        OneItem.DataType = CStr(smis.SmiSyntax.ToString)
+                        OneItem.DataType = smis.SmiSyntax.ToString
                         OneItem.Value = FoundData
                         ' An entry with this syntax code ends the walk before it is added.
                         If CInt(smis.SmiSyntax) = &H82 Then
@@ -391,7 +391,7 @@ Partial Public Class SNMP_Info
 
                     Dim OneItem As SNMP_Walk_Data = New SNMP_Walk_Data
                     OneItem.OID = Vb1.Oid.ToString
-                    OneItem.DataType = CStr(smis.SmiSyntax.ToString)
+                    OneItem.DataType = smis.SmiSyntax.ToString
                     OneItem.Value = FoundData
                     OneItem.Raw = bytes
                     ' An entry with this syntax code ends the walk before it is added.

@@ -186,8 +186,7 @@ Module AvailabilityModule
     Public Function getDeviceAvailability(Device As String, TimeRange As PredefinedReportTime, SLAPeriod As String, MaintenanceMode As Boolean) As AvailabilityByDevice
         Try
             Dim _Query As String
-            Dim _ReportTime As New ReportTime
-            _ReportTime = SetPredefinedReportTime(TimeRange, Date.MinValue)
+            Dim _ReportTime As ReportTime = SetPredefinedReportTime(TimeRange, Date.MinValue)
             Dim MaintWhere As String
             ' When MaintenanceMode is True, MaintWhere stays Nothing, which concatenates as an
             ' empty string, so maintenance rows are included.

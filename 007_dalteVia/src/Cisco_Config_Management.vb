@@ -931,8 +931,7 @@ Module Cisco_Config_Management
     ''' FTP server.
     ''' </summary>
     Public Sub CiscoBackupToFTPByWebProtocol()
-        Dim devices As List(Of DeviceSettings) = New List(Of DeviceSettings)
-        devices = mgr.getDeviceSettingsByDeviceOID("1.3.6.1.4.1.9")
+        Dim devices As List(Of DeviceSettings) = mgr.getDeviceSettingsByDeviceOID("1.3.6.1.4.1.9")
 
         Dim TestBackup As NetworkBackupLocation
         TestBackup = New NetworkBackupLocation
@@ -981,8 +980,7 @@ Module Cisco_Config_Management
     ''' The CLI username, password and port also come from that SNMP credential record.
     ''' </summary>
     Public Sub CiscoBackupToFTPByFTP()
-        Dim devices As List(Of DeviceSettings) = New List(Of DeviceSettings)
-        devices = mgr.getDeviceSettingsByDeviceOID("1.3.6.1.4.1.9")
+        Dim devices As List(Of DeviceSettings) = mgr.getDeviceSettingsByDeviceOID("1.3.6.1.4.1.9")
 
         'Backup Credentials
         Dim BackupCred As New FGGeneral.DeviceCredential
@@ -1042,8 +1040,7 @@ Module Cisco_Config_Management
     Public Sub TestCiscoBackupRunningConfigToTFTP()
         Try
 
-            Dim devices As List(Of DeviceSettings) = New List(Of DeviceSettings)
-            devices = mgr.getDeviceSettingsByDeviceOID("1.3.6.1.4.1.9")
+            Dim devices As List(Of DeviceSettings) = mgr.getDeviceSettingsByDeviceOID("1.3.6.1.4.1.9")
 
             Dim TestBackup As NetworkBackupLocation
             TestBackup = New NetworkBackupLocation
@@ -1090,8 +1087,7 @@ Module Cisco_Config_Management
     Public Sub TestCiscoBackupRunningConfigToFTPBySNMP_NetworkAgent()
         Try
 
-            Dim devices As List(Of DeviceSettings) = New List(Of DeviceSettings)
-            devices = mgr.getDeviceSettingsByDeviceOID("1.3.6.1.4.1.9")
+            Dim devices As List(Of DeviceSettings) = mgr.getDeviceSettingsByDeviceOID("1.3.6.1.4.1.9")
 
             'Backup Credentials
             Dim BackupCred As New FGGeneral.DeviceCredential
@@ -1308,8 +1304,7 @@ Module Cisco_Config_Management
     Public Sub TestCiscoBackupRunningConfigToSFTPBySNMP()
         Try
 
-            Dim devices As List(Of DeviceSettings) = New List(Of DeviceSettings)
-            devices = mgr.getDeviceSettingsByDeviceOID("1.3.6.1.4.1.9")
+            Dim devices As List(Of DeviceSettings) = mgr.getDeviceSettingsByDeviceOID("1.3.6.1.4.1.9")
 
             'Backup Credentials
             Dim BackupCred As New FGGeneral.DeviceCredential

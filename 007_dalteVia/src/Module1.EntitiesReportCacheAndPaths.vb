@@ -251,8 +251,7 @@ Partial Module Module1
 
             Dim _w As New Stopwatch
             _w.Start()
-            Dim _credentials As New List(Of DeviceCredential)
-            _credentials = mgr.GetAllDeviceCredentials
+            Dim _credentials As List(Of DeviceCredential) = mgr.GetAllDeviceCredentials
             Dim discoverySettings As New DiscoverySettings
             discoverySettings.Descriptions = "Discovery Test"
             discoverySettings.NetworkAgentID = NetworkAgentID

@@ -99,8 +99,7 @@ Partial Module Module1
         Try
 
 
-            Dim TR As New ReportTime
-            TR = SetPredefinedReportTime(TimeRange, DateTime.MinValue)
+            Dim TR As ReportTime = SetPredefinedReportTime(TimeRange, DateTime.MinValue)
 
             ' Only samples with zero loss count as available. A sample with partial loss counts in
             ' neither Avail nor Loss but does count in Total. For example, 90 samples at 0, 5 at

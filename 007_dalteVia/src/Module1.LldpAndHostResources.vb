@@ -55,9 +55,7 @@ Partial Module Module1
                             Dim dRow As New SNMP_lldpRemManAddr
                             Dim OIDPart() As String = Split(row.OID.Replace("1.0.8802.1.1.2.1.4.2.1.3.", ""), ".")
                             Dim ipAdd As String = ""
-                            Dim oidlist As New List(Of String)
-
-                            oidlist = OIDPart.ToList()
+                            Dim oidlist As List(Of String) = OIDPart.ToList()
 
                             dRow.lldpRemManAddrIfSubtype = CInt(row.Value)
 

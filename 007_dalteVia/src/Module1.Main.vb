@@ -540,9 +540,7 @@ Partial Module Module1
                         ' addresses against it.
                         Dim iptoMedia As List(Of FGGeneral.SNMP_ipnetToMediaTable) = SNMPModule.getSNMP_ipNetToMediaTable(NetworkAgentID, agentip, dc, 10000)
 
-                        Dim MacAddresTablelist As New List(Of FGGeneral.SNMP_MacAddressTable)
-
-                        MacAddresTablelist = SNMPModule.getSNMP_ShowMacAddressTable(NetworkAgentID, deviceip, dc, 10000, 0)
+                        Dim MacAddresTablelist As List(Of FGGeneral.SNMP_MacAddressTable) = SNMPModule.getSNMP_ShowMacAddressTable(NetworkAgentID, deviceip, dc, 10000, 0)
 
                         ' The interface list comes from the server by device IP, not through the
                         ' agent.

@@ -322,16 +322,14 @@ Module SNMPModule
         Try
             getSNMP_CiscoActiveVLANS(NetworkAgentID, IPAddress, Cred, 3000)
 
-            Dim InterfaceAccess As New List(Of FGGeneral.SNMP_InterfaceAccess)
-            InterfaceAccess = getCiscoVlanAccessByIfIndex(NetworkAgentID, IPAddress, Cred, 3000)
+            Dim InterfaceAccess As List(Of FGGeneral.SNMP_InterfaceAccess) = getCiscoVlanAccessByIfIndex(NetworkAgentID, IPAddress, Cred, 3000)
 
             Dim SW As New Stopwatch
             SW.Start()
             Dim Interfaces As List(Of FGGeneral.SNMP_Interface) = mgr.SNMPGetAllInterfacesByDeviceAsList(IPAddress)
             SW.Stop()
 
-            Dim InterfaceTrunkState As New List(Of FGGeneral.SNMP_InterfaceTrunkState)
-            InterfaceTrunkState = getCiscoVlanTrunkStatusByIfIndex(NetworkAgentID, IPAddress, Cred, 3000)
+            Dim InterfaceTrunkState As List(Of FGGeneral.SNMP_InterfaceTrunkState) = getCiscoVlanTrunkStatusByIfIndex(NetworkAgentID, IPAddress, Cred, 3000)
             Dim InterfaceVlanConfiguration As New List(Of FGGeneral.SNMP_Interface_VLAN_conf)
             For Each inti As FGGeneral.SNMP_Interface In Interfaces
                 ' Only interfaces whose IfType is 6 get a VLAN configuration entry. All others are
@@ -557,8 +555,7 @@ Module SNMPModule
                         End If
 
                     Case tmp.OID.StartsWith("1.3.6.1.2.1.3.1.1.3.")
-                        Dim tmpData As New FGGeneral.SNMP_ipnetToMediaTable
-                        tmpData = ReturnData.Find(Function(Entry) Entry.ID = GID)
+                        Dim tmpData As FGGeneral.SNMP_ipnetToMediaTable = ReturnData.Find(Function(Entry) Entry.ID = GID)
                         Dim SS As New System.Text.UTF8Encoding
                         tmpData.IPAddress = tmp.Value.ToString
                 End Select
@@ -722,8 +719,7 @@ Module SNMPModule
                             ReturnData.Add(tmpData)
 
                         Case tmp.OID.StartsWith("1.3.6.1.4.1.9.9.46.1.3.1.1.3")
-                            Dim tmpData As New FGGeneral.SNMP_vtpVLAN
-                            tmpData = ReturnData.Find(Function(Entry) Entry.VLANIndex = GID)
+                            Dim tmpData As FGGeneral.SNMP_vtpVLAN = ReturnData.Find(Function(Entry) Entry.VLANIndex = GID)
 
                             Select Case tmp.Value
                                 Case 1
@@ -741,12 +737,10 @@ Module SNMPModule
                             End Select
 
                         Case tmp.OID.StartsWith("1.3.6.1.4.1.9.9.46.1.3.1.1.4")
-                            Dim tmpData As New FGGeneral.SNMP_vtpVLAN
-                            tmpData = ReturnData.Find(Function(Entry) Entry.VLANIndex = GID)
+                            Dim tmpData As FGGeneral.SNMP_vtpVLAN = ReturnData.Find(Function(Entry) Entry.VLANIndex = GID)
                             tmpData.VLANName = tmp.Value.ToString
                         Case tmp.OID.StartsWith("1.3.6.1.4.1.9.9.46.1.3.1.1.5")
-                            Dim tmpData As New FGGeneral.SNMP_vtpVLAN
-                            tmpData = ReturnData.Find(Function(Entry) Entry.VLANIndex = GID)
+                            Dim tmpData As FGGeneral.SNMP_vtpVLAN = ReturnData.Find(Function(Entry) Entry.VLANIndex = GID)
                             tmpData.VLANMTU = tmp.Value
                     End Select
                 Next
@@ -827,8 +821,7 @@ Module SNMPModule
                         ' The status row is matched by MAC text. If a status arrives for a MAC
                         ' with no row yet, Find gives Nothing, the assignment throws, and the
                         ' whole table for this VLAN is returned as Nothing.
-                        Dim tmpData As New FGGeneral.SNMP_MacAddressTable
-                        tmpData = ReturnData.Find(Function(Entry) Entry.PhysAddress = MACAddress)
+                        Dim tmpData As FGGeneral.SNMP_MacAddressTable = ReturnData.Find(Function(Entry) Entry.PhysAddress = MACAddress)
                         tmpData.Status = CInt(tmp.Value)
                 End Select
             Next
@@ -898,8 +891,7 @@ Module SNMPModule
 
 
                     Case tmp.OID.StartsWith("1.3.6.1.2.1.4.22.1.3.")
-                        Dim tmpData As New FGGeneral.SNMP_ipnetToMediaTable
-                        tmpData = ReturnData.Find(Function(Entry) Entry.ID = GID)
+                        Dim tmpData As FGGeneral.SNMP_ipnetToMediaTable = ReturnData.Find(Function(Entry) Entry.ID = GID)
                         Dim SS As New System.Text.UTF8Encoding
                         tmpData.IPAddress = tmp.Value.ToString
 

@@ -42,9 +42,7 @@ Partial Public Class SNMP_Info
             Try
 
                 Dim interfaces As ArrayList = Nothing
-                Dim idxList As ArrayList = New ArrayList
-
-                idxList = getSNMP_InterfaceIndexNumber(ipaddress, readcommunity, writeCommunity)
+                Dim idxList As ArrayList = getSNMP_InterfaceIndexNumber(ipaddress, readcommunity, writeCommunity)
 
                 Dim ifStruct As ArrayList = New ArrayList
                 ifStruct.Add("1.3.6.1.2.1.2.2.1.1") 'ifIndex

@@ -1189,7 +1189,7 @@ Module Cisco_Config_Management
                             If Not IsNothing(d.CredentialSNMP) Then
                                 ' Status 1 counts as up. Devices with any other status are passed
                                 ' over without a message.
-                                If d.Status = 1 Then 'Check if Device Is UP
+                                If d.Status = DeviceStatus.StatusUp Then 'Check if Device Is UP
                                     If Verify Then
                                         Console.WriteLine("  Verified device " & d.IPAddress & " ready for backup")
                                     Else
@@ -1256,8 +1256,8 @@ Module Cisco_Config_Management
     Public Sub AnalyseDeviceSettingsBeforeCopy(ByVal DeviceList As List(Of DeviceSettings))
         Try
 
-            Dim DevicesUp As Integer = DeviceList.AsEnumerable.Count(Function(d As DeviceSettings) d.Status = 1 And d.State = DeviceState.Active)
-            Dim DevicesDown As Integer = DeviceList.AsEnumerable.Count(Function(d As DeviceSettings) d.Status = 0 And d.State = DeviceState.Active)
+            Dim DevicesUp As Integer = DeviceList.AsEnumerable.Count(Function(d As DeviceSettings) d.Status = DeviceStatus.StatusUp And d.State = DeviceState.Active)
+            Dim DevicesDown As Integer = DeviceList.AsEnumerable.Count(Function(d As DeviceSettings) d.Status = DeviceStatus.StatusDown And d.State = DeviceState.Active)
 
             Console.WriteLine("Device Up " & DevicesUp)
             Console.WriteLine("Device Down " & DevicesDown)

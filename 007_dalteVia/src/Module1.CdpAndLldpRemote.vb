@@ -255,7 +255,7 @@ Partial Module Module1
                                     ' Port subtype 3 is formatted through ByteToMacAddress from
                                     ' the raw bytes. All other subtypes keep the Value text as it
                                     ' is.
-                                    Case 3
+                                    Case LldpPortIdSubtype.macAddress
                                         If Not String.IsNullOrEmpty(entry.Value) Then
                                             re7.lldpRemPortId = mdSyslogFunctions.ByteToMacAddress(entry.Raw)
                                         Else

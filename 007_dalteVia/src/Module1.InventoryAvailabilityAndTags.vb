@@ -37,7 +37,7 @@ Partial Module Module1
             If IsNothing(D) = False Then
                 If String.IsNullOrEmpty(D.SNMP_SysObjectID) = False Then
                     If D.SNMP_SysObjectID.Contains("1.3.6.1.4.1.9") = True Then
-                        If D.Status = 1 Then
+                        If D.Status = DeviceStatus.StatusUp Then
                             If D.SNMP_SysObjectID = "1.3.6.1.4.1.9.12.3.1.3.1812" Or D.SNMP_SysObjectID = "1.3.6.1.4.1.9.12.3.1.3.1824" Then
                                 SNMPGetOctetStringByDeviceSettings(D, "1.3.6.1.2.1.47.1.1.1.1.2.149")
                                 SNMPGetOctetStringByDeviceSettings(D, "1.3.6.1.2.1.47.1.1.1.1.11.22")

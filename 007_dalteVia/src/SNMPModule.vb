@@ -1012,7 +1012,7 @@ Module SNMPModule
                     Case 2
                         NewInterface.TrunkState = FGGeneral.Interface_TrunkState.Access
                     Case Else
-                        NewInterface.TrunkState = 0
+                        NewInterface.TrunkState = FGGeneral.Interface_TrunkState.Undefined
                 End Select
                 LR.Add(NewInterface)
             Next

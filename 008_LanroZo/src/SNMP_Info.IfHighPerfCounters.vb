@@ -190,7 +190,7 @@ Partial Public Class SNMP_Info
                         End Select
                     Catch ex As SnmpClassException
 
-                        If CInt(ex.Status) = -5 Then
+                        If ex.Status = SnmpStatusCode.SnmpTimeout Then
                             RaiseEvent ReturnError("Error in getSNMP_IfInterfaceHighPerfCounter -" & ipaddress, "Check the configuration for the device, the community name is wrong or the server is not allowed to query the device " & ex.Message)
                             RaiseEvent ReturnError("Error in getSNMP_IfInterfaceHighPerfCounter -" & ipaddress, "OID = " & oid)
                             ' Each failure overwrites the message, so only the last one survives

@@ -175,10 +175,10 @@ Partial Public Class SNMP_Info
                         Dim c64 As TimeTicks = CType(aAmount, Org.Snmp.Snmp_pp.TimeTicks)
                         val = CLng(val)
                         val = c64.ValueAsInt64
-                    ' Syntaxes 68 and 69, like any syntax not listed above, are returned as text
+                    ' Opaque and NsapAddress, like any syntax not listed above, are returned as text
                     ' with their syntax as DataType.
-                    Case 68
-                    Case 69
+                    Case SmiSyntax.SMI_OPAQUE
+                    Case SmiSyntax.SMI_NSAP
                     Case SmiSyntax.SNMP_SYNTAX_NOSUCHOBJECT, SmiSyntax.SNMP_SYNTAX_NOSUCHINSTANCE, SmiSyntax.SMI_ENDOFMIBVIEW
                         Throw New Exception(aAmount.SmiSyntax.ToString)
                 End Select
@@ -275,8 +275,8 @@ Partial Public Class SNMP_Info
                         val = c64.ValueAsInt64
                     ' As in getSNMP_Data, an unlisted syntax is returned as text with its syntax
                     ' as DataType.
-                    Case 68
-                    Case 69
+                    Case SmiSyntax.SMI_OPAQUE
+                    Case SmiSyntax.SMI_NSAP
                     Case SmiSyntax.SNMP_SYNTAX_NOSUCHOBJECT, SmiSyntax.SNMP_SYNTAX_NOSUCHINSTANCE, SmiSyntax.SMI_ENDOFMIBVIEW
                         Throw New Exception(aAmount.SmiSyntax.ToString)
                 End Select

@@ -191,7 +191,7 @@ Partial Public Class SNMP_Info
                         OneItem.DataType = smis.SmiSyntax.ToString
                         OneItem.Value = FoundData
                         ' An entry with this syntax code ends the walk before it is added.
-                        If CInt(smis.SmiSyntax) = &H82 Then
+                        If smis.SmiSyntax = Org.Snmp.Snmp_pp.SmiSyntax.SMI_ENDOFMIBVIEW Then
                             Exit Do
                         End If
                         ' The returned varbind becomes the next request, so each GETNEXT continues
@@ -395,7 +395,7 @@ Partial Public Class SNMP_Info
                     OneItem.Value = FoundData
                     OneItem.Raw = bytes
                     ' An entry with this syntax code ends the walk before it is added.
-                    If CInt(smis.SmiSyntax) = &H82 Then
+                    If smis.SmiSyntax = Org.Snmp.Snmp_pp.SmiSyntax.SMI_ENDOFMIBVIEW Then
                         Exit Do
                     End If
                     ' The next GETNEXT starts from the OID just received.

@@ -29,7 +29,7 @@ Partial Public Class SNMP_Info
         Dim objOID As Snmp_pp.Oid
         Dim objVbCtl As Snmp_pp.Vb
         Dim objAddress As Snmp_pp.UdpAddress
-        Dim objOctetStr As SnmpInt32
+        Dim objValue As SnmpInt32
         Dim objTargetVersion As SnmpVersion
         Dim intResult As Integer
         Dim result As Snmp_pp.Vb()
@@ -62,7 +62,7 @@ Partial Public Class SNMP_Info
                 ' Only one variable is requested, so the answer is read from Vbs(0). If the device
                 ' returns any type other than SnmpInt32, CType throws, and the inner Catch handles
                 ' it.
-                objOctetStr = CType(objSNMP.Invoke(objPduSet, objTarget).Vbs(0).Value, SnmpInt32)
+                objValue = CType(objSNMP.Invoke(objPduSet, objTarget).Vbs(0).Value, SnmpInt32)
 
                 ' The session is disposed on the success path here and on the failure path in the
                 ' Catch, so neither path leaves it open.
@@ -70,7 +70,7 @@ Partial Public Class SNMP_Info
                 objSNMP = Nothing
                 objOID = Nothing
                 objPduSet = Nothing
-                Return objOctetStr.Value
+                Return objValue.Value
 
             Catch ex As Exception
                 RaiseEvent ReturnError("getSNMPCiscoOldCPU5Min - SNMP " & IPAddress, ex.Message)
@@ -187,7 +187,7 @@ Partial Public Class SNMP_Info
         Dim objOID As Snmp_pp.Oid
         Dim objVbCtl As Snmp_pp.Vb
         Dim objAddress As Snmp_pp.UdpAddress
-        Dim objOctetStr As Snmp_pp.Gauge32
+        Dim objValue As Snmp_pp.Gauge32
         Dim objTargetVersion As SnmpVersion
         Dim intResult As Integer
         Dim result As Snmp_pp.Vb()
@@ -211,7 +211,7 @@ Partial Public Class SNMP_Info
                 objPduSet = New Snmp_pp.Pdu(Snmp_pp.PduType.Get, objOID)
 
                 ' A reply that is not Gauge32 makes CType throw, and the Catch reports it.
-                objOctetStr = CType(objSNMP.Invoke(objPduSet, objTarget).Vbs(0).Value, Snmp_pp.Gauge32)
+                objValue = CType(objSNMP.Invoke(objPduSet, objTarget).Vbs(0).Value, Snmp_pp.Gauge32)
 
                 objSNMP.Dispose()
                 objSNMP = Nothing
@@ -220,7 +220,7 @@ Partial Public Class SNMP_Info
                 Dim xMem As Long
                 ' ValueAsInt64 keeps the full unsigned 32-bit range. For example, 4294967295 stays
                 ' positive in the Long, where an Integer would overflow.
-                xMem = CType(objOctetStr, SnmpUInt32).ValueAsInt64
+                xMem = CType(objValue, SnmpUInt32).ValueAsInt64
                 Return xMem
 
             Catch ex As Exception
@@ -246,7 +246,7 @@ Partial Public Class SNMP_Info
         Dim objOID As Snmp_pp.Oid
         Dim objVbCtl As Snmp_pp.Vb
         Dim objAddress As Snmp_pp.UdpAddress
-        Dim objOctetStr As Snmp_pp.SnmpInt32
+        Dim objValue As Snmp_pp.SnmpInt32
         Dim objTargetVersion As SnmpVersion
         Dim intResult As Integer
         Dim result As Snmp_pp.Vb()
@@ -272,14 +272,14 @@ Partial Public Class SNMP_Info
                 objVbCtl = New Snmp_pp.Vb(objOID)
                 objPduSet = New Snmp_pp.Pdu(Snmp_pp.PduType.Get, objOID)
 
-                objOctetStr = CType(objSNMP.Invoke(objPduSet, objTarget).Vbs(0).Value, Snmp_pp.SnmpInt32)
+                objValue = CType(objSNMP.Invoke(objPduSet, objTarget).Vbs(0).Value, Snmp_pp.SnmpInt32)
 
                 objSNMP.Dispose()
                 objSNMP = Nothing
                 objOID = Nothing
                 objPduSet = Nothing
 
-                Return objOctetStr.Value
+                Return objValue.Value
 
             Catch ex As Exception
 
@@ -305,7 +305,7 @@ Partial Public Class SNMP_Info
         Dim objOID As Snmp_pp.Oid
         Dim objVbCtl As Snmp_pp.Vb
         Dim objAddress As Snmp_pp.UdpAddress
-        Dim objOctetStr As Snmp_pp.SnmpInt32
+        Dim objValue As Snmp_pp.SnmpInt32
         Dim objTargetVersion As SnmpVersion
         Dim intResult As Integer
         Dim result As Snmp_pp.Vb()
@@ -331,14 +331,14 @@ Partial Public Class SNMP_Info
                 objVbCtl = New Snmp_pp.Vb(objOID)
                 objPduSet = New Snmp_pp.Pdu(Snmp_pp.PduType.Get, objOID)
 
-                objOctetStr = CType(objSNMP.Invoke(objPduSet, objTarget).Vbs(0).Value, Snmp_pp.SnmpInt32)
+                objValue = CType(objSNMP.Invoke(objPduSet, objTarget).Vbs(0).Value, Snmp_pp.SnmpInt32)
 
                 objSNMP.Dispose()
                 objSNMP = Nothing
                 objOID = Nothing
                 objPduSet = Nothing
 
-                Return objOctetStr.Value
+                Return objValue.Value
 
             Catch ex As Exception
 
@@ -433,7 +433,7 @@ Partial Public Class SNMP_Info
         Dim objOID As Snmp_pp.Oid
         Dim objVbCtl As Snmp_pp.Vb
         Dim objAddress As Snmp_pp.UdpAddress
-        Dim objOctetStr As Snmp_pp.Gauge32
+        Dim objValue As Snmp_pp.Gauge32
         Dim objTargetVersion As SnmpVersion
         Dim intResult As Integer
         Dim result As Snmp_pp.Vb()
@@ -458,14 +458,14 @@ Partial Public Class SNMP_Info
                 objVbCtl = New Snmp_pp.Vb(objOID)
                 objPduSet = New Snmp_pp.Pdu(Snmp_pp.PduType.Get, objOID)
 
-                objOctetStr = CType(objSNMP.Invoke(objPduSet, objTarget).Vbs(0).Value, Snmp_pp.Gauge32)
+                objValue = CType(objSNMP.Invoke(objPduSet, objTarget).Vbs(0).Value, Snmp_pp.Gauge32)
 
                 objSNMP.Dispose()
                 objSNMP = Nothing
                 objOID = Nothing
                 objPduSet = Nothing
                 Dim xMem As Long
-                xMem = CType(objOctetStr, SnmpUInt32).ValueAsInt64
+                xMem = CType(objValue, SnmpUInt32).ValueAsInt64
                 Return xMem
             Catch ex As Exception
 

@@ -59,9 +59,9 @@ Partial Public Class SNMP_Info
 
                 snmpNode = New Snmp_pp.Snmp(False)
 
-                Dim buddy As Snmp_pp.Address = New Snmp_pp.UdpAddress(ipaddress)
+                Dim agentAddress As Snmp_pp.Address = New Snmp_pp.UdpAddress(ipaddress)
                 Dim version As Snmp_pp.SnmpVersion = Snmp_pp.SnmpVersion.VER1
-                Dim target As Snmp_pp.CTarget = New Snmp_pp.CTarget(buddy, version, readcommunity, writeCommunity)
+                Dim target As Snmp_pp.CTarget = New Snmp_pp.CTarget(agentAddress, version, readcommunity, writeCommunity)
                 Dim oidSysGroup1 As Snmp_pp.Oid = New Snmp_pp.Oid("1.3.6.1.2.1.2.1.0")
                 Dim vbNumOfIf As Snmp_pp.Vb = New Snmp_pp.Vb(oidSysGroup1)
                 Dim pduNumOfIf As Snmp_pp.Pdu = New Snmp_pp.Pdu(Snmp_pp.PduType.get, oidSysGroup1)

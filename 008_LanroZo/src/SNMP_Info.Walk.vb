@@ -35,12 +35,12 @@ Partial Public Class SNMP_Info
             ok = True
             Dim cl = New Snmp(False)
             Try
-                Dim hscFMAddr As UdpAddress = New UdpAddress(ip)
+                Dim agentAddress As UdpAddress = New UdpAddress(ip)
                 ' A version other than 1, 2 or 3 leaves v at the default SnmpVersion value.
                 If version = 1 Then v = SnmpVersion.Ver1
                 If version = 2 Then v = SnmpVersion.Ver2
                 If version = 3 Then v = SnmpVersion.Ver3
-                Dim HscTarget As CTarget = New CTarget(hscFMAddr, v, community, community)
+                Dim HscTarget As CTarget = New CTarget(agentAddress, v, community, community)
 
                 Dim gettableOid As Oid = OidList("system")
                 Dim nextvb As New Vb(gettableOid)
@@ -251,11 +251,11 @@ Partial Public Class SNMP_Info
             ok = True
             Dim cl = New Snmp(False)
             Try
-                Dim hscFMAddr As UdpAddress = New UdpAddress(ip, Port)
+                Dim agentAddress As UdpAddress = New UdpAddress(ip, Port)
                 If version = 1 Then v = SnmpVersion.Ver1
                 If version = 2 Then v = SnmpVersion.Ver2
                 If version = 3 Then v = SnmpVersion.Ver3
-                Dim HscTarget As CTarget = New CTarget(hscFMAddr, v, community, community)
+                Dim HscTarget As CTarget = New CTarget(agentAddress, v, community, community)
 
                 Dim gettableOid As Oid = New Oid("1.3.6")
                 Dim nextvb As New Vb(gettableOid)
@@ -460,8 +460,8 @@ Partial Public Class SNMP_Info
                 Dim usmDb As Org.Snmp.Snmp_pp.UsmDatabase = Org.Snmp.Snmp_pp.V3MP.Instance.Usm
                 Org.Snmp.Snmp_pp.V3MP.Instance.Usm.AddUsmUser("snmpuser", Org.Snmp.Snmp_pp.AuthProtocol.HMACSHA, Org.Snmp.Snmp_pp.PrivProtocol.DES, "<auth-password>", "<priv-password>")
 
-                Dim hscFMAddr As Org.Snmp.Snmp_pp.UdpAddress = New Org.Snmp.Snmp_pp.UdpAddress(ipaddress)
-                Dim HscTarget As Org.Snmp.Snmp_pp.UTarget = New Org.Snmp.Snmp_pp.UTarget(hscFMAddr, "snmpuser", Org.Snmp.Snmp_pp.SecurityModel.Version3)
+                Dim agentAddress As Org.Snmp.Snmp_pp.UdpAddress = New Org.Snmp.Snmp_pp.UdpAddress(ipaddress)
+                Dim HscTarget As Org.Snmp.Snmp_pp.UTarget = New Org.Snmp.Snmp_pp.UTarget(agentAddress, "snmpuser", Org.Snmp.Snmp_pp.SecurityModel.Version3)
                 ' sysDescr.0 from the MIB-II system group.
                 Dim gettableOid As Oid = New Oid("1.3.6.1.2.1.1.1.0")
 

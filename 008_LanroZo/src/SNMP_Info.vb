@@ -81,9 +81,9 @@ Partial Public Class SNMP_Info
 
                 SNMPHost = New Snmp(False)
 
-                Dim adOutUctets As Address = New UdpAddress(ipaddress)
+                Dim agentAddress As Address = New UdpAddress(ipaddress)
 
-                target = New CTarget(adOutUctets, versionUsed, readcommunity, writeCommunity)
+                target = New CTarget(agentAddress, versionUsed, readcommunity, writeCommunity)
 
                 Dim oOids As Oid
                 Dim oVbs As Vb
@@ -162,9 +162,9 @@ Partial Public Class SNMP_Info
 
                 SNMPHost = New Snmp(False)
 
-                Dim adOutUctets As Address = New UdpAddress(ipaddress)
+                Dim agentAddress As Address = New UdpAddress(ipaddress)
 
-                target = New CTarget(adOutUctets, versionUsed, readcommunity, writeCommunity)
+                target = New CTarget(agentAddress, versionUsed, readcommunity, writeCommunity)
 
                 Dim oOids As Oid
                 Dim oVbs As Vb
@@ -247,9 +247,9 @@ Partial Public Class SNMP_Info
 
                 SNMPHost = New Snmp(False)
 
-                Dim adOutUctets As Address = New UdpAddress(ipaddress)
+                Dim agentAddress As Address = New UdpAddress(ipaddress)
 
-                target = New CTarget(adOutUctets, versionUsed, readcommunity, writeCommunity)
+                target = New CTarget(agentAddress, versionUsed, readcommunity, writeCommunity)
 
                 Dim oOids As Oid
                 Dim oVbs As Vb
@@ -330,7 +330,7 @@ Partial Public Class SNMP_Info
 
                 SNMPHost = New Snmp_pp.Snmp(False)
 
-                Dim adOutUctets As Address = New Snmp_pp.UdpAddress(ipaddress)
+                Dim agentAddress As Address = New Snmp_pp.UdpAddress(ipaddress)
 
                 ' Any version other than 1 or 2 leaves versionUsed at the enum's default value.
                 If version = 1 Then
@@ -341,7 +341,7 @@ Partial Public Class SNMP_Info
                 ' Timeout and retry go straight into this target, so this method neither reads nor
                 ' changes the shared SnmpTarget defaults. The constructor takes retry before
                 ' Timeout.
-                target = New CTarget(adOutUctets, versionUsed, readcommunity, writeCommunity, retry, Timeout)
+                target = New CTarget(agentAddress, versionUsed, readcommunity, writeCommunity, retry, Timeout)
 
                 Dim oOids As Oid
                 Dim oVbs As Vb
@@ -415,9 +415,9 @@ Partial Public Class SNMP_Info
 
                 SNMPHost = New Snmp(False)
 
-                Dim adOutUctets As Address = New UdpAddress(ipaddress)
+                Dim agentAddress As Address = New UdpAddress(ipaddress)
 
-                target = New CTarget(adOutUctets, versionUsed, readcommunity, writeCommunity)
+                target = New CTarget(agentAddress, versionUsed, readcommunity, writeCommunity)
 
                 Dim oOids As Oid
                 Dim oVbs As Vb

@@ -138,7 +138,7 @@ Public Class CalnoVikTests
     End Sub
 
     <Fact>
-    Public Sub C4_RedfishCredentialFromTheDMTFMenuIsGroupedAndKept()
+    Public Sub C4_RedfishCredentialFromTheDMTFMenuIsGroupedEditedAndKept()
         Using creds As New frmCredentials
             creds.Show()
             creds.DTMFRedfishToolStripMenuItem.PerformClick()
@@ -151,14 +151,37 @@ Public Class CalnoVikTests
             web.cmdApply.PerformClick()
             Dim itm As ListViewItem = creds.lstViewCredentials.Items.Cast(Of ListViewItem)().Single()
             Assert.Equal("DTMF Redfish", itm.Group.Header)
+            ' edit opens the same form on the selected credential
+            itm.Selected = True
+            creds.ToolStripSNMPEditCred.PerformClick()
+            Dim edit As frmCredentialWeb = Application.OpenForms.OfType(Of frmCredentialWeb)().Single()
+            Assert.Equal("admin", edit.txtUsername.Text)
+            edit.txtUsername.Text = "operator"
+            edit.cmdApply.PerformClick()
         End Using
         ' credentials.xml keeps it across a restart
         Module1.Credentials = Nothing
         Module1.Credentials = Module1.LoadDeviceCredentials(Path.Combine(Dir, "credentials.xml"))
         Dim c As DeviceCredential = Module1.Credentials.Single()
-        Assert.Equal({"bmc", "admin", "redfish", "HTTPS"}, {c.Name, c.Username, c.Password, c.AuthProtocol})
+        Assert.Equal({"bmc", "operator", "redfish", "HTTPS"}, {c.Name, c.Username, c.Password, c.AuthProtocol})
         Assert.Equal(DeviceCredentialType.Redfish, c.CredentialType)
         Assert.Equal(8443, c.Port)
+    End Sub
+
+    <Fact>
+    Public Sub SNMPCommunityDialogWithNoEntryAddsOneAndAnUnknownNameIsNotFound()
+        Dim added As SNMPCommunity = Nothing
+        Using frm As New frmSNMPCred
+            AddHandler frm.AddSNMPCred, Sub(c) added = c
+            frm.Show()
+            frm.EditSNMPCredentials(Nothing)
+            frm.TextBox1.Text = "private"
+            frm.cmdOk.PerformClick()
+        End Using
+        Assert.Equal("private", added.CommunityName)
+        Dim list As New SNMPCommunityCollection
+        list.Add(added)
+        Assert.Equal({0, -1}, {list.Find("private"), list.Find("public")})
     End Sub
 
     <Fact>
@@ -173,6 +196,9 @@ Public Class CalnoVikTests
         Assert.Equal({"ten", Nothing}, loaded.Select(Function(d) d.DNSName).ToArray())
         Assert.Equal({True, False}, loaded.Select(Function(d) d.Active).ToArray())
         Assert.Equal(-1L, loaded(1).RTT)
+        ' a folder that does not exist: the error reaches the menu, which shows it
+        Assert.ThrowsAny(Of IOException)(Sub() Module1.SaveDeviceCollection(Path.Combine(Dir, "missing", "devices.xml"), list))
+        Assert.ThrowsAny(Of IOException)(Sub() Module1.SaveCSVReport(Path.Combine(Dir, "missing", "report.csv"), list))
     End Sub
 
     <Fact>

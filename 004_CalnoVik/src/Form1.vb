@@ -590,7 +590,7 @@ Public Class Form1
                 Module1.SaveCSVReport(SaveFileDialog1.FileName, ScannedDeviceList)
             End If
         Catch ex As Exception
-
+            MsgBox("Error in Save CSV Report " + ex.Message)
         End Try
     End Sub
 

@@ -94,8 +94,7 @@ Module Module1
     End Function
 
     ''' <summary>
-    ''' FileMode.Create overwrites any existing file. Errors are swallowed, so the caller gets no
-    ''' sign of failure.
+    ''' FileMode.Create overwrites any existing file. An error goes on to the caller.
     ''' </summary>
     Public Sub SaveDeviceCollection(ByVal Apppath As String, ByVal DeviceCollection As List(Of DiscoveredDevice))
 
@@ -114,7 +113,7 @@ Module Module1
             serializer = Nothing
 
         Catch ex As Exception
-
+            Throw
         End Try
 
     End Sub
@@ -360,7 +359,7 @@ Module Module1
             End Using
 
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
 

@@ -116,7 +116,7 @@ Public Class SNMPCommunityCollection
         Catch ex As Exception
 
         End Try
-
+        Return -1
 
     End Function
     ''' <summary>

@@ -106,15 +106,24 @@ Public Class frmCredentials
 
     Private Sub ToolStripSNMPEditCred_Click(sender As Object, e As EventArgs) Handles ToolStripSNMPEditCred.Click
         Try
-            ' Nothing happens unless exactly one row is selected.
+            ' Nothing happens unless exactly one row is selected. The row's Tag is its
+            ' DeviceCredential, edited in the form that adds that type.
             If Me.lstViewCredentials.SelectedItems.Count = 1 Then
-                For Each cred As SNMPCommunity In SNMPCommunityArray
-                    If cred.ID = Me.lstViewCredentials.SelectedItems(0).Tag Then
-                        Dim frm As New frmSNMPCred
-                        frm.EditSNMPCredentials(cred)
-                        frm.Show()
-                    End If
-                Next
+                Dim cred As DeviceCredential = CType(Me.lstViewCredentials.SelectedItems(0).Tag, DeviceCredential)
+                Select Case cred.CredentialType
+                    Case DeviceCredentialType.WMI
+                        Dim frm As New frmCredentialWMI
+                        AddHandler frm.CredentialAddedSucessfully, AddressOf SaveDeviceCredentials
+                        frm.EditCredential(cred)
+                    Case DeviceCredentialType.SNMP
+                        Dim frm As New frmCredentialSNMP
+                        AddHandler frm.CredentialAddedSucessfully, AddressOf SaveDeviceCredentials
+                        frm.EditCredential(cred)
+                    Case DeviceCredentialType.HTTP, DeviceCredentialType.HTTPS, DeviceCredentialType.Redfish
+                        Dim frm As New frmCredentialWeb
+                        AddHandler frm.CredentialAddedSucessfully, AddressOf SaveDeviceCredentials
+                        frm.EditCredential(cred)
+                End Select
             End If
         Catch ex As Exception
         End Try

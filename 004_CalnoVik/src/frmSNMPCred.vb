@@ -10,9 +10,9 @@ Public Class frmSNMPCred
     ''' </summary>
     Public Sub EditSNMPCredentials(ByVal Cred As SNMPCommunity)
         Try
-            ' Set first, so from here on OK always takes the edit path and updates EditCredentials
-            ' instead of building a new entry.
-            Edit = True
+            ' With an entry to edit, OK takes the edit path and updates EditCredentials instead of
+            ' building a new entry.
+            Edit = Not IsNothing(Cred)
             If Not (IsNothing(Cred)) Then
                 Select Case Cred.SNMPVersion
                     Case 1

@@ -393,8 +393,7 @@ Public Class netScannerClass
 
     Private Function ScanWMI(ByVal device As String, ByVal Creds As List(Of DeviceCredential), ByVal discovereddevice As DiscoveredDevice) As DiscoveredDevice
         Try
-            ' Only the first non-Nothing credential is ever tried, because both connection
-            ' outcomes return immediately.
+            ' Each credential is tried in turn until one connects.
             For Each w As DeviceCredential In Creds
                 If Not IsNothing(w) Then
                     Dim newWMI As New NSWMI.WMIClass(w, device, False)
@@ -413,7 +412,6 @@ Public Class netScannerClass
                         Else
                             'WMI not working with this user
                             discovereddevice.WMISupport = False
-                            Return discovereddevice
                         End If
                     Else
                         newWMI = Nothing

@@ -78,11 +78,13 @@ Public Class LanroZoTests
 
     <Fact>
     Public Sub AgentErrorsGiveNoValue()
-        ' no such object (v1 noSuchName, v2c noSuchObject), and a set on the read-only community
+        ' no such object (v1 noSuchName, v2c noSuchObject), a set on the read-only community, and a set of a type
+        ' that SNMPSet does not send
         Assert.False(Info.getSNMP_Data(Agent, "public", "", "1.3.6.1.2.1.1.99.0").Status)
         Assert.False(Info.getSNMP_Data(Agent, "public", "", "1.3.6.1.2.1.1.99.0", 2).Status)
         Assert.Equal("", Info.SNMPGet(Agent, "public", 1, "1.3.6.1.4.1.9.9.42.1.2.10.1.2.99"))
         Assert.False(Info.SNMPSet(Agent, "public", 2, "1.3.6.1.2.1.1.6.0", "x", SNMP_DataType.String).Status)
+        Assert.False(Info.SNMPSet(Agent, "private", 2, "1.3.6.1.2.1.1.6.0", 5, SNMP_DataType.Gauge32).Status)
     End Sub
 
     ''' <summary>An OID value, a Counter64 over v2c, and the OID that answered a GetNext.</summary>
@@ -97,6 +99,21 @@ Public Class LanroZoTests
 
     ' ---- interfaces, counters, CPU and memory, Cisco tables, discovery, writes, v3, OID names ----
 
+    ''' <summary>An interface with index 1000 (a bridge made for the test): the count is not the last index.</summary>
+    <Fact>
+    Public Sub InterfaceCountIsTheNumberOfInterfaces()
+        Process.Start("ip", "link add lanrozo0 index 1000 type bridge").WaitForExit()
+        Try
+            Dim until As Date = Date.Now.AddSeconds(20)
+            Do Until Cli("snmpwalk", "public", "1.3.6.1.2.1.2.2.1.1").Last() = "1000" OrElse Date.Now > until
+                Threading.Thread.Sleep(500)
+            Loop
+            Assert.Equal(Cli("snmpwalk", "public", "1.3.6.1.2.1.2.2.1.1").Length, Info.getSNMP_InterfaceCount(Agent, "public", ""))
+        Finally
+            Process.Start("ip", "link del lanrozo0").WaitForExit()
+        End Try
+    End Sub
+
     <Fact>
     Public Sub L4_InterfaceInventory()
         Dim descr() As String = Cli("snmpwalk", "public", "1.3.6.1.2.1.2.2.1.2")
@@ -105,7 +122,7 @@ Public Class LanroZoTests
             Assert.Equal(descr, table.Cast(Of SNMP_IfIndexOperationalStatus).Select(Function(i) i.NodeDescr).ToArray())
             Assert.Equal(indexes, table.Cast(Of SNMP_IfIndexOperationalStatus).Select(Function(i) CStr(i.NodeIndex)).ToArray())
         Next
-        Assert.Equal(CInt(indexes.Last()), Info.getSNMP_InterfaceCount(Agent, "public", ""))
+        Assert.Equal(indexes.Length, Info.getSNMP_InterfaceCount(Agent, "public", ""))
         Assert.Equal(indexes, Info.getSNMP_InterfaceIndexNumber(Agent, "public", "").Cast(Of Object).Select(Function(i) CStr(i)).ToArray())
     End Sub
 

@@ -106,10 +106,6 @@ Partial Public Class SNMP_Info
                     result = s.Invoke(reqPdu, t)
                     vbRes = result.Vbs(0)
                     If Not vbRes.Oid.StartsWith(frameIdentifier) Then Exit While
-                    ' Each row of the walk overwrites valueReceived, so the number returned is the
-                    ' value of the last row in the column. The Get result above is returned only
-                    ' when the column has no rows.
-                    valueReceived = vbRes.Value
                     varBind = result(0)
                     If Not varBind.Oid.StartsWith(frameIdentifier) Then Exit While
                     reqPdu = reqPdu.Clone(varBind)

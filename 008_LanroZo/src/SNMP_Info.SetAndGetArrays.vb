@@ -54,10 +54,9 @@ Partial Public Class SNMP_Info
                 Case SNMP_DataType.Address
                     Dim setVal4 As New Org.Snmp.Snmp_pp.IpAddress(CStr(Value))
                     vb = New Org.Snmp.Snmp_pp.Vb(oid1, setVal4)
-                ' An unhandled type leaves vb Nothing. No request is sent, yet the method still
-                ' reports success.
+                ' An unhandled type sends no request and is reported as a failure.
                 Case Else
-
+                    Throw New ArgumentException("SNMP data type " & snmpValue.ToString & " is not supported")
             End Select
 
             If Not IsNothing(vb) Then

@@ -330,7 +330,7 @@ Public Class DalteViaDeviceTests
     End Sub
 
     <Fact>
-    Public Sub CDPRows_ColumnsJoinOnTheDeviceIndex()
+    Public Sub CDPRows_ColumnsJoinOnTheInterfaceAndDeviceIndex()
         Dim cdp As List(Of SNMP_CiscoCDPCacheEntry) = dalteVia.Module1.NetworkAgent_getCiscoCDPCacheTable(DalteViaDevices.AgentID, "127.0.0.11", Cred, 3000)
         Dim ap As SNMP_CiscoCDPCacheEntry = cdp.Single(Function(c) c.cdpCacheDeviceIndex = 2)
         Assert.Equal(10102, ap.cdpCacheIfIndex)
@@ -338,6 +338,10 @@ Public Class DalteViaDeviceTests
         Assert.Equal("ap-floor2", ap.cdpCacheDeviceId)
         Assert.Equal("GigabitEthernet0", ap.cdpCacheDevicePort)
         Assert.Equal("cisco AIR-AP2802I-E-K9", ap.cdpCachePlatform)
+        ' device index 1 on two interfaces: two neighbours, each with its own columns
+        Dim phone As SNMP_CiscoCDPCacheEntry = cdp.Single(Function(c) c.cdpCacheIfIndex = 10103)
+        Assert.Equal({"127.0.0.23", "phone-desk3", "Port 1"}, {phone.cdpCacheAddress, phone.cdpCacheDeviceId, phone.cdpCacheDevicePort})
+        Assert.Equal("dist-switch-1", cdp.Single(Function(c) c.cdpCacheIfIndex = 10101).cdpCacheDeviceId)
     End Sub
 
     ' D4: hardware health
@@ -415,6 +419,12 @@ Public Class DalteViaDeviceTests
     Public Sub Job40_44_NetScalerTables(Choice As String, Line As String)
         Dim output As String = D.Run("1|" & Choice & "|127.0.0.31|")
         Assert.Contains(Line, output)
+    End Sub
+
+    <Fact>
+    Public Sub NetScalerVServiceReaderReadsTheVServerTable()
+        Dim vservers As List(Of Citrix_vServer) = dalteVia.Citrix_Netscaler.getSNMP_Citrix_Netscaler_vService_NetworkAgent(DalteViaDevices.AgentID, "127.0.0.31", Cred)
+        Assert.Equal("127.0.0.40", vservers.Single(Function(v) v.Name = "vs-web").IPAddress)
     End Sub
 
 End Class

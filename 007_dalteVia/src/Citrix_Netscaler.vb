@@ -96,11 +96,11 @@ Module Citrix_Netscaler
 
     ''' <summary>
     ''' Walks subtree 1.3.6.1.4.1.5951.4.1.3.1 and passes the rows to
-    ''' WalkTo_Citrix_ServiceGroupList. It yields Nothing on an empty agent id, on no data, or on an
+    ''' WalkTo_Citrix_vServerList. It yields Nothing on an empty agent id, on no data, or on an
     ''' exception.
     ''' </summary>
-    Public Function getSNMP_Citrix_Netscaler_vService_NetworkAgent(ByVal NetwordAgentID As String, IPAddress As String, Cred As DeviceCredential) As List(Of Citrix_ServiceGroup)
-        Dim ReturnValue As List(Of Citrix_ServiceGroup)
+    Public Function getSNMP_Citrix_Netscaler_vService_NetworkAgent(ByVal NetwordAgentID As String, IPAddress As String, Cred As DeviceCredential) As List(Of Citrix_vServer)
+        Dim ReturnValue As List(Of Citrix_vServer)
         Dim WalkData As List(Of SNMP_Walk_Data)
         Try
             If Cred.Timeout = 0 Then
@@ -110,7 +110,7 @@ Module Citrix_Netscaler
                 WalkData = mgr.NetworkAgent_SNMPWalk(NetwordAgentID, IPAddress, "1.3.6.1.4.1.5951.4.1.3.1", Cred, Cred.Timeout, SNMPWalkMethod.WalkEachOID)
             End If
             If IsNothing(WalkData) = False Then
-                ReturnValue = WalkTo_Citrix_ServiceGroupList(WalkData)
+                ReturnValue = WalkTo_Citrix_vServerList(WalkData)
                 Return ReturnValue
             End If
         Catch ex As Exception

@@ -64,10 +64,10 @@ Partial Module Module1
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
                         ' Later columns find their row by Index, and only column 3 sets Index. The
                         ' walk returns columns in ascending order, so column 3 rows exist before
-                        ' columns 4 to 24 arrive. Find returns the first row whose Index equals
-                        ' the last OID component. If no row matches, the assignment throws and the
+                        ' columns 4 to 24 arrive. Find returns the row whose Index and interface
+                        ' index equal the last and second-to-last OID components. If no row matches, the assignment throws and the
                         ' catch returns the rows built so far.
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ' Address type 1 is converted from the raw bytes with
                         ' SNMPDataRawToIPAddress. Any other type keeps the Value text.
                         If ccEntry.cdpCacheAddressType = 1 Then ' ipv4
@@ -78,83 +78,83 @@ Partial Module Module1
 
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.5.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCacheVersion = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.6.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCacheDeviceId = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.7.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCacheDevicePort = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.8.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCachePlatform = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.9.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCacheCapabilities = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.10.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCacheVTPMgmtDomain = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.11.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCacheNativeVLAN = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.12.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCacheDuplex = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.13.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCacheApplianceID = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.14.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCacheVlanID = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.15.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCachePowerConsumption = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.16.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCacheMTU = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.17.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCacheSysName = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.18.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCacheSysObjectID = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.19.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCachePrimaryMgmtAddrType = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.20.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCachePrimaryMgmtAddr = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.21.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCachePrimaryMgmtAddrType = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.22.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCacheSecondaryMgmtAddr = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.23.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCachePhysLocation = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.24.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex)
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
                         ccEntry.cdpCacheLastChange = entry.Value
                 End Select
 

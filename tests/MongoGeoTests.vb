@@ -49,8 +49,17 @@ Public Class MongoGeoTests
     End Sub
 
     <Fact>
-    Public Sub PeerAboveEveryBlockGivesNothing()
+    Public Sub PeerAboveEveryBlockOrBetweenBlocksGivesNothing()
         Assert.Null(dalteVia.IPStackLocationAPI.getIPGeoLocation("223.0.0.1"))
+        ' 198.51.101.5 lies between the blocks 198.51.100.0/24 and 203.0.113.0/24
+        Assert.Null(dalteVia.IPStackLocationAPI.getIPGeoLocation("198.51.101.5"))
+    End Sub
+
+    ''' <summary>The web service's answer keeps a region code of letters and a postal code with a leading zero.</summary>
+    <Fact>
+    Public Sub WebServiceAnswerKeepsRegionAndPostalCodeAsText()
+        Dim loc As dalteVia.IPStackLocation = dalteVia.IPStackLocationAPI.ReadJsonDataIPStackLocation("{""ip"": ""192.0.2.1"", ""region_code"": ""MA"", ""zip"": ""02108""}", "")
+        Assert.Equal({"MA", "02108"}, {loc.region_code, loc.zip})
     End Sub
 
     ''' <summary>

@@ -195,8 +195,9 @@ Module IPStackLocationAPI
     End Function
 
     ''' <summary>
-    ''' Picks the block with the smallest IPStop at or above the address. For example, with blocks
-    ''' ending at 100 and 200, address 150 gets the block ending at 200.
+    ''' Picks the block with the smallest IPStop at or above the address, and gives Nothing when that
+    ''' block starts above the address. For example, with blocks 1-100 and 151-200, address 160 gets
+    ''' the block 151-200, and address 150 gets Nothing.
     ''' </summary>
     Public Function findGeoLocationByIP(IPAddress As String)
         Dim ipAsUint32 = INET_ATON(IPAddress)
@@ -226,6 +227,7 @@ Module IPStackLocationAPI
                     ' First throws when no block ends at or above the address. The Catch turns
                     ' that into Nothing.
                     Dim bsonDoc = IPMaxmindCollection.AsQueryable.Where(Function(x) x.IPStop >= ipAsUint32).OrderBy(Function(x) x.IPStop).First()
+                    If bsonDoc.IPStart > ipAsUint32 Then Return Nothing
                     Return bsonDoc
                 End If
             End If

@@ -11,17 +11,10 @@ Public Class IPStackLocation
     Private _continent_name As String
     Private _country_name As String
     Private _country_code As String
-    ''' <summary>
-    ''' The JSON value is converted to Integer, so a region code containing letters cannot be held
-    ''' here.
-    ''' </summary>
-    Private _region_code As Integer
+    Private _region_code As String
     Private _region_name As String
     Private _city As String
-    ''' <summary>
-    ''' Stored as a number, so leading zeros are lost. For example, "01234" becomes 1234.
-    ''' </summary>
-    Private _zip As Integer
+    Private _zip As String
     ''' <summary>
     ''' Kept as text. The database path copies the block's string as is, and the JSON path converts
     ''' the number to a string.
@@ -83,11 +76,11 @@ Public Class IPStackLocation
         End Set
     End Property
 
-    Property region_code As Integer
+    Property region_code As String
         Get
             Return _region_code
         End Get
-        Set(value As Integer)
+        Set(value As String)
             _region_code = value
         End Set
     End Property
@@ -110,11 +103,11 @@ Public Class IPStackLocation
         End Set
     End Property
 
-    Property zip As Integer
+    Property zip As String
         Get
             Return _zip
         End Get
-        Set(value As Integer)
+        Set(value As String)
             _zip = value
         End Set
     End Property

@@ -9,7 +9,7 @@ Module LDAP
     ''' <summary>
     ''' Searches BaseDN (the whole directory when empty) on Hostname:Cred.Port with Query and
     ''' returns up to Limit objects with the PropertiesToLoad (all when Nothing). Timeout is in
-    ''' seconds. Cred.CredentialType LDAPS uses the secure port protocol.
+    ''' seconds. The logon is Secure; Cred.CredentialType LDAPS adds SSL to it.
     ''' </summary>
     Public Function LDAPQuery(ByVal Hostname As String, ByVal Cred As DeviceCredential, ByVal Timeout As Integer, ByVal BaseDN As String, ByVal Query As String, ByVal PropertiesToLoad As List(Of String), ByVal Limit As Integer) As LDAPResults
         Dim res As New LDAPResults
@@ -22,11 +22,11 @@ Module LDAP
             Else
                 Username = Cred.Domain & "\" & Cred.Username
             End If
-            Path = If(Cred.CredentialType = DeviceCredentialType.LDAPS, "LDAPS://", "LDAP://") & Hostname
+            Path = "LDAP://" & Hostname
             If Cred.Port > 0 Then Path = Path & ":" & Cred.Port
             If Not String.IsNullOrEmpty(BaseDN) Then Path = Path & "/" & BaseDN
 
-            Using Entry As DirectoryEntry = If(String.IsNullOrEmpty(Username), New DirectoryEntry(Path), New DirectoryEntry(Path, Username, Cred.Password, AuthenticationTypes.None))
+            Using Entry As DirectoryEntry = If(String.IsNullOrEmpty(Username), New DirectoryEntry(Path), New DirectoryEntry(Path, Username, Cred.Password, If(Cred.CredentialType = DeviceCredentialType.LDAPS, AuthenticationTypes.Secure Or AuthenticationTypes.SecureSocketsLayer, AuthenticationTypes.Secure)))
                 Using Searcher As New DirectorySearcher(Entry, If(String.IsNullOrEmpty(Query), "(objectClass=*)", Query))
                     If Not IsNothing(PropertiesToLoad) Then
                         For Each prop In PropertiesToLoad

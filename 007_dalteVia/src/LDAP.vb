@@ -130,11 +130,11 @@ Module LDAP
             End Select
 
             If String.IsNullOrEmpty(Username) Or String.IsNullOrEmpty(Password) Then
-                DirectoryEntry = New DirectoryServices.DirectoryEntry("LDAP://" & Hostname & ":" & Port)
+                DirectoryEntry = New DirectoryServices.DirectoryEntry("LDAP://" & Hostname & ":" & Port & If(String.IsNullOrEmpty(BaseDN), "", "/" & BaseDN))
             Else
-                DirectoryEntry = New DirectoryServices.DirectoryEntry("LDAP://" & Hostname & ":" & Port, Username, Password, DirectoryServices.AuthenticationTypes.Secure)
+                DirectoryEntry = New DirectoryServices.DirectoryEntry("LDAP://" & Hostname & ":" & Port & If(String.IsNullOrEmpty(BaseDN), "", "/" & BaseDN), Username, Password, DirectoryServices.AuthenticationTypes.Secure)
             End If
-            DirectoryEntry.AuthenticationType = DirectoryServices.AuthenticationTypes.None
+            DirectoryEntry.AuthenticationType = DirectoryServices.AuthenticationTypes.Secure
             Searcher = New DirectoryServices.DirectorySearcher(DirectoryEntry, Query)
 
             If Not IsNothing(PropertiesToLoad) Then
@@ -236,13 +236,15 @@ Module LDAP
 
             End If
 
-            ldapConn.AuthType = DirectoryServices.Protocols.AuthType.Basic
+            ldapConn.AuthType = If(Cred.CredentialType = FGGeneral.DeviceCredentialType.LDAPS, DirectoryServices.Protocols.AuthType.Basic, DirectoryServices.Protocols.AuthType.Negotiate)
 
             ldapConn.Bind()
 
             Dim query2 = ""
             query2 = Query
-            Dim bdn = "dc=corp,dc=example"
+            ' The directory's own naming context, read from its root entry.
+            Dim rootDse As DirectoryServices.Protocols.SearchResponse = ldapConn.SendRequest(New DirectoryServices.Protocols.SearchRequest("", "(objectClass=*)", Protocols.SearchScope.Base, "defaultNamingContext"))
+            Dim bdn = rootDse.Entries(0).Attributes("defaultNamingContext")(0).ToString
             Dim lsr = New DirectoryServices.Protocols.searchRequest(bdn, query2, Protocols.SearchScope.Subtree, PropertiesToLoad.ToArray)
             lsr.SizeLimit = Limit
 
@@ -263,7 +265,7 @@ Module LDAP
 
                     For i = 0 To attrib.Count - 1
                         Dim v = New FGGeneral.LDAPPropertyValue
-                        v.Value = attrib(i).ToString
+                        v.Value = attrib(i)
                         v.PropertyType = attrib(i).GetType.ToString
                         p.Values.Add(v)
 
@@ -313,7 +315,8 @@ Module LDAP
         Dim Username As String = ""
         Dim Password As String = ""
         Dim Port As Integer
-        Dim Protocol As String = ""
+        Dim Protocol As String = "LDAP"
+        Dim Authentication As DirectoryServices.AuthenticationTypes = DirectoryServices.AuthenticationTypes.Secure
 
         Try
             w.Reset()
@@ -332,15 +335,17 @@ Module LDAP
                 Case FGGeneral.DeviceCredentialType.LDAP
                     Protocol = "LDAP"
                 Case FGGeneral.DeviceCredentialType.LDAPS
-                    Protocol = "LDAPS"
+                    ' The provider is LDAP here too: SSL is a flag of the Secure logon.
+                    Protocol = "LDAP"
+                    Authentication = Authentication Or DirectoryServices.AuthenticationTypes.SecureSocketsLayer
             End Select
 
             If String.IsNullOrEmpty(Username) Or String.IsNullOrEmpty(Password) Then
-                DirectoryEntry = New DirectoryServices.DirectoryEntry(Protocol & "://" & Hostname & ":" & Port)
+                DirectoryEntry = New DirectoryServices.DirectoryEntry(Protocol & "://" & Hostname & ":" & Port & If(String.IsNullOrEmpty(BaseDN), "", "/" & BaseDN))
             Else
-                DirectoryEntry = New DirectoryServices.DirectoryEntry(Protocol & "://" & Hostname & ":" & Port, Username, Password, DirectoryServices.AuthenticationTypes.Secure)
+                DirectoryEntry = New DirectoryServices.DirectoryEntry(Protocol & "://" & Hostname & ":" & Port & If(String.IsNullOrEmpty(BaseDN), "", "/" & BaseDN), Username, Password, Authentication)
             End If
-            DirectoryEntry.AuthenticationType = DirectoryServices.AuthenticationTypes.None
+            DirectoryEntry.AuthenticationType = Authentication
             Searcher = New DirectoryServices.DirectorySearcher(DirectoryEntry, Query)
 
             If Not IsNothing(PropertiesToLoad) Then

@@ -16,13 +16,19 @@ Public Class MongoDB_COntext
     Private _MongoDatabaseSettings As MongoDB.Driver.MongoDatabaseSettings
     Private _ConnectionString As String = "mongodb://10.1.101.223:27017"
     ''' <summary>
-    ''' The client and both collections come from _ConnectionString and "testdatabase". If this
-    ''' fails, the collections stay Nothing and InsertSyslog writes nothing.
+    ''' The client and both collections come from Server (port 27017) and Database; a Username logs
+    ''' on to Database. If this fails, the collections stay Nothing and InsertSyslog writes nothing.
     ''' </summary>
     Public Sub New(Server As String, Username As String, Password As String, Database As String)
         Try
-            _MongoClient = New MongoDB.Driver.MongoClient(_ConnectionString)
-            _MongoDatabase = _MongoClient.GetDatabase("testdatabase")
+            _Server = Server
+            _Username = Username
+            _Password = Password
+            _ServerPort = 27017
+            Dim clientSettings As New MongoClientSettings With {.Server = New MongoServerAddress(_Server, _ServerPort)}
+            If Not String.IsNullOrEmpty(_Username) Then clientSettings.Credential = MongoCredential.CreateCredential(Database, _Username, _Password)
+            _MongoClient = New MongoDB.Driver.MongoClient(clientSettings)
+            _MongoDatabase = _MongoClient.GetDatabase(Database)
             _syslogCollection = _MongoDatabase.GetCollection(Of BsonDocument)("syslog")
             _FirepowerCollection = _MongoDatabase.GetCollection(Of BsonDocument)("Firepower")
         Catch ex As Exception

@@ -24,6 +24,7 @@ Partial Module Module1
             For Each entry As SNMP_Walk_Data In walkedOID
                 Dim indexes As String()
                 Dim subIndex As Integer
+                Dim ifIndex As Integer
                 Dim addressType As Integer
 
                 ' Prefixes are compared without a leading dot, so a leading dot from the walker is
@@ -36,6 +37,8 @@ Partial Module Module1
                 ' "1.3.6.1.4.1.9.9.23.1.2.1.1.6.10001.3", subIndex is 3. A component that is not
                 ' numeric, or that is too large for Integer, throws and ends the loop.
                 subIndex = CInt(indexes(indexes.Length - 1))
+                ' The second-to-last component is the interface index of the row.
+                ifIndex = CInt(indexes(indexes.Length - 2))
 
                 Select Case True
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.1.")
@@ -65,9 +68,9 @@ Partial Module Module1
                         ' Later columns find their row by Index, and only column 3 sets Index. The
                         ' walk returns columns in ascending order, so column 3 rows exist before
                         ' columns 4 to 24 arrive. Find returns the row whose Index and interface
-                        ' index equal the last and second-to-last OID components. If no row matches, the assignment throws and the
-                        ' catch returns the rows built so far.
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        ' index equal the last and second-to-last OID components. If no row
+                        ' matches, the assignment throws and the catch returns the rows built so far.
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ' Address type 1 is converted from the raw bytes with
                         ' SNMPDataRawToIPAddress. Any other type keeps the Value text.
                         If ccEntry.cdpCacheAddressType = 1 Then ' ipv4
@@ -78,83 +81,83 @@ Partial Module Module1
 
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.5.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCacheVersion = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.6.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCacheDeviceId = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.7.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCacheDevicePort = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.8.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCachePlatform = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.9.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCacheCapabilities = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.10.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCacheVTPMgmtDomain = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.11.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCacheNativeVLAN = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.12.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCacheDuplex = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.13.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCacheApplianceID = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.14.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCacheVlanID = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.15.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCachePowerConsumption = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.16.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCacheMTU = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.17.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCacheSysName = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.18.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCacheSysObjectID = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.19.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCachePrimaryMgmtAddrType = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.20.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCachePrimaryMgmtAddr = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.21.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCachePrimaryMgmtAddrType = entry.Value
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.22.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCacheSecondaryMgmtAddr = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.23.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCachePhysLocation = entry.Value.ToString
                     Case entry.OID.StartsWith("1.3.6.1.4.1.9.9.23.1.2.1.1.24.")
                         Dim iccIndex = CLng(indexes(indexes.Length - 1))
-                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = CInt(indexes(indexes.Length - 2)))
+                        Dim ccEntry As SNMP_CiscoCDPCacheEntry = result.Find(Function(s) s.Index = iccIndex AndAlso s.cdpCacheIfIndex = ifIndex)
                         ccEntry.cdpCacheLastChange = entry.Value
                 End Select
 

@@ -129,10 +129,11 @@ Module LDAP
 
             End Select
 
+            Dim EntryPath As String = "LDAP://" & Hostname & ":" & Port & If(String.IsNullOrEmpty(BaseDN), "", "/" & BaseDN)
             If String.IsNullOrEmpty(Username) Or String.IsNullOrEmpty(Password) Then
-                DirectoryEntry = New DirectoryServices.DirectoryEntry("LDAP://" & Hostname & ":" & Port & If(String.IsNullOrEmpty(BaseDN), "", "/" & BaseDN))
+                DirectoryEntry = New DirectoryServices.DirectoryEntry(EntryPath)
             Else
-                DirectoryEntry = New DirectoryServices.DirectoryEntry("LDAP://" & Hostname & ":" & Port & If(String.IsNullOrEmpty(BaseDN), "", "/" & BaseDN), Username, Password, DirectoryServices.AuthenticationTypes.Secure)
+                DirectoryEntry = New DirectoryServices.DirectoryEntry(EntryPath, Username, Password, DirectoryServices.AuthenticationTypes.Secure)
             End If
             DirectoryEntry.AuthenticationType = DirectoryServices.AuthenticationTypes.Secure
             Searcher = New DirectoryServices.DirectorySearcher(DirectoryEntry, Query)
@@ -335,15 +336,15 @@ Module LDAP
                 Case FGGeneral.DeviceCredentialType.LDAP
                     Protocol = "LDAP"
                 Case FGGeneral.DeviceCredentialType.LDAPS
-                    ' The provider is LDAP here too: SSL is a flag of the Secure logon.
-                    Protocol = "LDAP"
+                    ' The provider stays LDAP: SSL is a flag of the Secure logon.
                     Authentication = Authentication Or DirectoryServices.AuthenticationTypes.SecureSocketsLayer
             End Select
 
+            Dim EntryPath As String = Protocol & "://" & Hostname & ":" & Port & If(String.IsNullOrEmpty(BaseDN), "", "/" & BaseDN)
             If String.IsNullOrEmpty(Username) Or String.IsNullOrEmpty(Password) Then
-                DirectoryEntry = New DirectoryServices.DirectoryEntry(Protocol & "://" & Hostname & ":" & Port & If(String.IsNullOrEmpty(BaseDN), "", "/" & BaseDN))
+                DirectoryEntry = New DirectoryServices.DirectoryEntry(EntryPath)
             Else
-                DirectoryEntry = New DirectoryServices.DirectoryEntry(Protocol & "://" & Hostname & ":" & Port & If(String.IsNullOrEmpty(BaseDN), "", "/" & BaseDN), Username, Password, Authentication)
+                DirectoryEntry = New DirectoryServices.DirectoryEntry(EntryPath, Username, Password, Authentication)
             End If
             DirectoryEntry.AuthenticationType = Authentication
             Searcher = New DirectoryServices.DirectorySearcher(DirectoryEntry, Query)
